@@ -4,7 +4,7 @@ Partial Public Class EMR_PrintPreview
 #Region "LoadLabResultNew"
     Private Function LoadLabResultNew() As String
 
-        Dim objCLabresult As New Cylaza.Mediware.CAS.Domain.LabResultBLL()
+        Dim objCLabresult As New Cylaza.Sysatro.CAS.Domain.LabResultBLL()
         Dim objDBL As New ClassDbFunctions
         Dim LabResult As New DataTable
         Dim FilteredLabResult() As DataRow = Nothing
@@ -21,7 +21,7 @@ Partial Public Class EMR_PrintPreview
         Dim scm As New System.Text.StringBuilder
         Dim haavahh As New DataTable
         Dim Hopital As New DataTable
-        Dim objHosp As New Cylaza.Mediware.CAS.Domain.HospitalBLL()
+        Dim objHosp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL()
         Dim resPath As String = ""
         Dim vpdcode As String = ""
         Dim vbmcslno As String = ""
@@ -43,8 +43,8 @@ Partial Public Class EMR_PrintPreview
         Dim ShowRestrict As Boolean = False
         Dim vservername As String = ""
         'Settings
-        Dim objSettBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
-        Dim DoctorSettings As New Cylaza.Mediware.CAS.Core.DoctorSettingsDto()
+        Dim objSettBLL As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim DoctorSettings As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto()
         Dim dInterPretation As New DataTable
         Dim dtblSmearUrine As New DataTable
         Dim tblBCP As New DataTable
@@ -382,7 +382,7 @@ Partial Public Class EMR_PrintPreview
                                     scm.Clear()
                                     scm.Append("")
 
-                                    Dim HospitalSettings As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+                                    Dim HospitalSettings As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
                                     HospitalSettings = objSettBLL.GetHospitalSettings()
                                     Dim r As DataRow() = objCLabresult.GetHistopathology(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT")).Select("TSC_MAIN_PDCODESUB='" & FilteredLabResult(Counter).Item("PD_CODE") & "'")
 
@@ -573,7 +573,7 @@ Partial Public Class EMR_PrintPreview
 
                                         scm.Append("<div ><article>" + strAddendum + "</article></div>")
 
-                                        Dim objCLabresult1 As New Cylaza.Mediware.CAS.Domain.LabResultBLL()
+                                        Dim objCLabresult1 As New Cylaza.Sysatro.CAS.Domain.LabResultBLL()
                                         Dim dInterPretation1 As DataTable
                                         dInterPretation1 = objCLabresult1.GetInterPretation(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT"), FilteredLabResult(Counter).Item("PD_CODE"), FilteredLabResult(Counter).Item("PD_CODE"), "N", "Y", "P")
                                         If Not dInterPretation1 Is Nothing AndAlso dInterPretation1.Rows.Count > 0 AndAlso Not IsDBNull(dInterPretation1.Rows(0)("interepretation")) Then
@@ -918,7 +918,7 @@ Partial Public Class EMR_PrintPreview
 
                                             End If
 
-                                            Dim objCLabresult1 As New Cylaza.Mediware.CAS.Domain.LabResultBLL()
+                                            Dim objCLabresult1 As New Cylaza.Sysatro.CAS.Domain.LabResultBLL()
                                             Dim dInterPretation1 As DataTable
                                             dInterPretation1 = objCLabresult1.GetInterPretation(FreeFormTable.Rows(Counter1).Item("bmc_slno"), FreeFormTable.Rows(Counter1).Item("bmc_cnt"), FreeFormTable.Rows(Counter1).Item("pd_code"), FreeFormTable.Rows(Counter1).Item("pd_code"), "N", "Y", "N")
                                             If Not dInterPretation1 Is Nothing AndAlso dInterPretation1.Rows.Count > 0 AndAlso Not IsDBNull(dInterPretation1.Rows(0)("interepretation")) Then

@@ -212,7 +212,7 @@ Partial Public Class EMR_PrintPreview
 
 
             If PDFFORMAT = "Y" Then
-                Dim pdf As New Cylaza.Mediware.PdfGenerator.PDFGenerator
+                Dim pdf As New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                 pdf.SourceHtmlString = strTemplate
                 Dim strPdfFileName As String = "MRIRequest_" + Request.Item("pt_no") + ".pdf"
                 pdf.GenerateAndDownloadPdf(strPdfFileName, False, False)

@@ -50,7 +50,7 @@ Partial Class EMR_PrintPreview
         Dim ReferenceNoteDefaultValue As String = ""
         Dim PrevCount_styleBold As String = ""
         Dim objSettingsBLL As New SettingsBLL
-        Dim objDoctorSettingsDto As New Cylaza.Mediware.CAS.Core.DoctorSettingsDto()
+        Dim objDoctorSettingsDto As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto()
         Dim dtGroupCaption As DataTable = New DataTable()
         Dim dtResultCaption As DataTable = New DataTable()
         Dim dtSetSettings As New DataTable
@@ -432,7 +432,7 @@ Partial Class EMR_PrintPreview
                         gralsesttind.Clear()
                         gralsesttind.Append("")
 
-                        Dim objHosdto = New Cylaza.Mediware.CAS.Core.HospitalSettingsDto()
+                        Dim objHosdto = New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto()
                         objHosdto = objSettingsBLL.GetHospitalSettings()
                         Dim drHist() As DataRow
                         drHist = BLL.GetHistopathology(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT")).Select("TSC_MAIN_PDCODESUB='" & DRTest(j).Item("PD_CODE") & "'")
@@ -611,7 +611,7 @@ Partial Class EMR_PrintPreview
                             End If
                             gralsesttind.Append("<div ><article>" & sourceAddendum & "</article></div>")
 
-                            Dim dtInterpretation As DataTable = (New Cylaza.Mediware.CAS.Domain.LabResultBLL()).GetInterPretation(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT"), DRTest(j).Item("PD_CODE"), DRTest(j).Item("PD_CODE"), "N"c, "Y"c, "P")
+                            Dim dtInterpretation As DataTable = (New Cylaza.Sysatro.CAS.Domain.LabResultBLL()).GetInterPretation(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT"), DRTest(j).Item("PD_CODE"), DRTest(j).Item("PD_CODE"), "N"c, "Y"c, "P")
 
                             If (dtInterpretation IsNot Nothing AndAlso dtInterpretation.Rows.Count > 0) _
                             AndAlso Not IsDBNull(dtInterpretation.Rows(0)("interepretation")) Then
@@ -1013,7 +1013,7 @@ Partial Class EMR_PrintPreview
 
                                 'footer note of formatted free form
 
-                                Dim dtInterpretation As DataTable = (New Cylaza.Mediware.CAS.Domain.LabResultBLL()).GetInterPretation(dtMultiResult.Rows(Formated).Item("bmc_slno"), dtMultiResult.Rows(Formated).Item("bmc_cnt"), dtMultiResult.Rows(Formated).Item("pd_code"), dtMultiResult.Rows(Formated).Item("pd_code"), "N"c, "Y"c, "N")
+                                Dim dtInterpretation As DataTable = (New Cylaza.Sysatro.CAS.Domain.LabResultBLL()).GetInterPretation(dtMultiResult.Rows(Formated).Item("bmc_slno"), dtMultiResult.Rows(Formated).Item("bmc_cnt"), dtMultiResult.Rows(Formated).Item("pd_code"), dtMultiResult.Rows(Formated).Item("pd_code"), "N"c, "Y"c, "N")
                                 If (dtInterpretation IsNot Nothing AndAlso dtInterpretation.Rows.Count > 0) _
                            AndAlso Not IsDBNull(dtInterpretation.Rows(0)("interepretation")) Then
 

@@ -25,7 +25,7 @@ Partial Class EMR_PrintPreview
         Dim GenFun As New GenFunction
         Dim dtPatientBasicDetails As New DataTable
         Dim _OpConsultDto As OpConsultDto
-        Dim sbr As New Text.StringBuilder
+        Dim sbr As New System.Text.StringBuilder
         sbr.Append("")
         Dim dtPreviousDetails As New DataTable
         Dim myStrsample As String
@@ -494,7 +494,7 @@ Partial Class EMR_PrintPreview
 
 
 
-                Dim sbSign As New Text.StringBuilder
+                Dim sbSign As New System.Text.StringBuilder
                 Dim objRegistrationBLL As New CANewRegistrationBLL
                 Dim dtDoctors As New DataTable
                 Dim dtDr, dtDrAuth As New DataTable

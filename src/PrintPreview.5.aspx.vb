@@ -17,7 +17,7 @@ Partial Public Class EMR_PrintPreview
         Dim objDtImmunization As New DataTable()
         Dim strImmunization As String = ""
         Dim FrmDate As DateTime
-        Dim sbPatientDetails As New Text.StringBuilder()
+        Dim sbPatientDetails As New System.Text.StringBuilder()
         Dim objGenFun As New GenFunction()
         Dim reader As StreamReader
         Dim strFilePath As String = ""
@@ -54,7 +54,7 @@ Partial Public Class EMR_PrintPreview
             '----------------------------Date Related Changes[Start]-----------------------------'
             If (Not Request("VisitDate") Is Nothing) AndAlso Request("VisitDate") <> "" Then
                 objGenFun.ConvertToDate(Request("VisitDate"), FrmDate, "dd/MM/yyyy")
-                strImmunization = strImmunization.Replace("[DoVisit]", FrmDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                strImmunization = strImmunization.Replace("[DoVisit]", FrmDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             Else
                 strImmunization = strImmunization.Replace("[DoVisit]", "")
             End If
@@ -185,7 +185,7 @@ Partial Public Class EMR_PrintPreview
             '----------------------------Date Related Changes[Start]-----------------------------'
             If Not (Request("VisitDate") Is Nothing) AndAlso Request("VisitDate") <> "" Then
                 genfun.ConvertToDate(Request("VisitDate"), CalFrom, "dd/MM/yyyy")
-                strReturn = strReturn.Replace("[DoVisit]", CalFrom.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                strReturn = strReturn.Replace("[DoVisit]", CalFrom.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             Else
                 strReturn = strReturn.Replace("[DoVisit]", "")
             End If

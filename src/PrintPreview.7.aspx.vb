@@ -187,7 +187,7 @@ Partial Class EMR_PrintPreview
                     PrintDate = ""
 
                 Else
-                    PrintDate = CDate(TblSource.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                    PrintDate = CDate(TblSource.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                 End If
                 _FileData = _FileData.Replace("[DOB]", PrintDate)
@@ -209,7 +209,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 _FileData = _FileData.Replace("[SourceOfInromation]", HtmlText(TblSource.Rows(0)("SourceOfInformation").ToString()))
-                _FileData = _FileData.Replace("[RegDate]", If(IsDBNull(TblSource.Rows(0)("PTD_DATE")), "", CDate(TblSource.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)))
+                _FileData = _FileData.Replace("[RegDate]", If(IsDBNull(TblSource.Rows(0)("PTD_DATE")), "", CDate(TblSource.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)))
 
                 _FileData = _FileData.Replace("[Age]", "")
 
@@ -217,16 +217,16 @@ Partial Class EMR_PrintPreview
                     PrintDate = ""
 
                 Else
-                    PrintDate = CDate(TblSource.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                    PrintDate = CDate(TblSource.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                 End If
-                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
 
                 _FileData = _FileData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
 
 
 
-                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
 
                 _FileData = _FileData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
 
@@ -269,7 +269,7 @@ Partial Class EMR_PrintPreview
                             PrintDate = ""
 
                         Else
-                            PrintDate = CDate(TblGetPatientInfoFromVisit.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                            PrintDate = CDate(TblGetPatientInfoFromVisit.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                         End If
                         _FileData = _FileData.Replace("[DOB]", PrintDate)
@@ -283,7 +283,7 @@ Partial Class EMR_PrintPreview
                             PrintDate = ""
 
                         Else
-                            PrintDate = CDate(TblAppointment.Rows(0)("Dob")).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                            PrintDate = CDate(TblAppointment.Rows(0)("Dob")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
                         End If
                         _FileData = _FileData.Replace("[DOB]", PrintDate)
@@ -318,7 +318,7 @@ Partial Class EMR_PrintPreview
                 End If
 
 
-                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                _FileData = _FileData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
 
                 _FileData = _FileData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
 
@@ -362,9 +362,6 @@ Partial Class EMR_PrintPreview
         PatientDetails = True
     End Function
 
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 #End Region
 
 #Region "VerifyRenderingInServerForm"

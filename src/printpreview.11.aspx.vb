@@ -13,7 +13,7 @@ Partial Class EMR_PrintPreview
 
 #Region "DischargeSummary"
     Public Function LoadPreDischargeSummary() As Object
-        Dim objSummaryBLL As New Cylaza.Mediware.CAS.Domain.ClinicalSummaryBLL
+        Dim objSummaryBLL As New Cylaza.Sysatro.CAS.Domain.ClinicalSummaryBLL
         Dim dtTemplate As DataTable
         Dim htmlText As String
         Dim fnEmr As New GenFunction

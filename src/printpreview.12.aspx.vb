@@ -81,11 +81,11 @@ Partial Class EMR_PrintPreview
                 AdmitDate = CDate(ipHd.Rows(0)("IPD_DATE")).ToString("dd/MM/yyyy hh:mm:ss tt")
                 _Details = _Details.Replace("[AdmitDate]", AdmitDate)
                 If Not (hidFdte.Value = "") And Not hidTdte.Value = "" Then
-                    txtFrom.Value = fDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
-                    txtTo.Value = tDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                    txtFrom.Value = fDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                    txtTo.Value = tDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 Else
-                    txtFrom.Value = fromDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
-                    txtTo.Value = Tdy.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                    txtFrom.Value = fromDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                    txtTo.Value = Tdy.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
             End If

@@ -62,7 +62,7 @@ Partial Public Class EMR_PrintPreview
                     ' The date is formatted with InvariantCulture so the slashes do not depend on
                     ' server culture. For example, 5 March 2001 prints as "05/03/2001". A DBNull
                     ' DOB prints blank.
-                    strhtmlcontent = strhtmlcontent.Replace("[DOB]", CType(dtPatient.Rows(0)("PTD_DOB"), DateTime).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                    strhtmlcontent = strhtmlcontent.Replace("[DOB]", CType(dtPatient.Rows(0)("PTD_DOB"), DateTime).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 End If
 
                 ' VisitDate must be present in the query, because Trim is called on it directly.
@@ -79,12 +79,12 @@ Partial Public Class EMR_PrintPreview
                 strhtmlcontent = strhtmlcontent.Replace("[Nationality]", HttpUtility.HtmlEncode(dtPatient.Rows(0)("PTC_NATIONALITY").ToString()))
                 ' A 12-hour clock with an AM/PM marker is used. For example, 14:05:09 on 5 March
                 ' 2024 prints as "05/03/2024 02:05:09 PM".
-                strhtmlcontent = strhtmlcontent.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                strhtmlcontent = strhtmlcontent.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 ' A DBNull registration date prints blank rather than failing the cast.
                 If IsDBNull(dtPatient.Rows(0)("PTD_DATE")) Then
                     dob = ""
                 Else
-                    dob = CType(dtPatient.Rows(0)("PTD_DATE"), DateTime).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+                    dob = CType(dtPatient.Rows(0)("PTD_DATE"), DateTime).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
                 strhtmlcontent = strhtmlcontent.Replace("[RegDate]", dob)
@@ -241,7 +241,7 @@ Partial Public Class EMR_PrintPreview
                 myStringDecode = myStringDecode.Replace("[PTNO]", HttpUtility.HtmlEncode(CStr(.PtNo)))
                 myStringDecode = myStringDecode.Replace("[OPPTNO]", HttpUtility.HtmlEncode(CStr(.OpPtno)))
                 myStringDecode = myStringDecode.Replace("[IPPTNO]", HttpUtility.HtmlEncode(CStr(.IpPtno)))
-                myStringDecode = myStringDecode.Replace("[DTEXAM]", .DTExam.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                myStringDecode = myStringDecode.Replace("[DTEXAM]", .DTExam.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 myStringDecode = myStringDecode.Replace("[PTNAME]", HttpUtility.HtmlEncode(CStr(.PtName)))
                 myStringDecode = myStringDecode.Replace("[AGE]", HttpUtility.HtmlEncode(CStr(.PtAge)))
                 myStringDecode = myStringDecode.Replace("[RELIGION]", HttpUtility.HtmlEncode(CStr(.PtRelegion)))
@@ -272,8 +272,8 @@ Partial Public Class EMR_PrintPreview
                 ' Comparing a DateTime to Nothing tests for DateTime.MinValue, so an unset
                 ' admission or discharge date prints blank. IIf evaluates both arms, so the
                 ' ToString call runs either way.
-                myStringDecode = myStringDecode.Replace("[ADMDATE]", IIf(.AdmDate = Nothing, "", .AdmDate.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)))
-                myStringDecode = myStringDecode.Replace("[DISDATE]", IIf(.DisDate = Nothing, "", .DisDate.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)))
+                myStringDecode = myStringDecode.Replace("[ADMDATE]", IIf(.AdmDate = Nothing, "", .AdmDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)))
+                myStringDecode = myStringDecode.Replace("[DISDATE]", IIf(.DisDate = Nothing, "", .DisDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)))
                 myStringDecode = myStringDecode.Replace("[CONDIS]", HttpUtility.HtmlEncode(CStr(.DisCondition)))
                 myStringDecode = myStringDecode.Replace("[OPNINJ]", HttpUtility.HtmlEncode(CStr(.InjuryOpinion)))
                 ' The hospital code from the session is quoted the same way before it goes into
@@ -292,8 +292,8 @@ Partial Public Class EMR_PrintPreview
                 myStringDecode = myStringDecode.Replace("[PLACEOFACCIDENT]", HttpUtility.HtmlEncode(CStr(.AccePlace)))
                 ' InfoDate is split across two tokens: the date part here and the 12-hour time
                 ' with AM/PM on the next line. An unset date leaves both blank.
-                myStringDecode = myStringDecode.Replace("[DATEINFORM]", IIf(.InfoDate = Nothing, "", .InfoDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)))
-                myStringDecode = myStringDecode.Replace("[TIMEINFORM]", IIf(.InfoDate = Nothing, "", .InfoDate.ToString("hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)))
+                myStringDecode = myStringDecode.Replace("[DATEINFORM]", IIf(.InfoDate = Nothing, "", .InfoDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)))
+                myStringDecode = myStringDecode.Replace("[TIMEINFORM]", IIf(.InfoDate = Nothing, "", .InfoDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)))
                 myStringDecode = myStringDecode.Replace("[DIAGNOSIS]", HttpUtility.HtmlEncode(CStr(.diagnosis)))
                 myStringDecode = myStringDecode.Replace("[WEAPON]", HttpUtility.HtmlEncode(CStr(.WponorPoisn)))
                 myStringDecode = myStringDecode.Replace("[REMARKS]", HttpUtility.HtmlEncode(CStr(.Remarks)))
@@ -310,13 +310,13 @@ Partial Public Class EMR_PrintPreview
                     myStringDecode = myStringDecode.Replace("[PAYMENTNO]", HttpUtility.HtmlEncode(CStr(.PayNo)))
                 End If
                 myStringDecode = myStringDecode.Replace("[MEDICALOFFICER]", "Dr." & HttpUtility.HtmlEncode(CStr(.MedOfficer)))
-                myStringDecode = myStringDecode.Replace("[DATE]", .DOI.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                myStringDecode = myStringDecode.Replace("[DATE]", .DOI.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 myStringDecode = myStringDecode.Replace("[ISSUED]", HttpUtility.HtmlEncode(CStr(.IssuedTo)))
                 myStringDecode = myStringDecode.Replace("[REQNO]", HttpUtility.HtmlEncode(CStr(.ReqNo)))
 
 
                 '--- End Accident Register Information
-                myStringDecode = myStringDecode.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                myStringDecode = myStringDecode.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 myStringDecode = myStringDecode.Replace("[UserName]", StrConv(CType(Session("UserName"), String), VbStrConv.ProperCase))
             End With
 
@@ -462,7 +462,7 @@ Partial Public Class EMR_PrintPreview
 
 
 
-                strhtmlcontent = strhtmlcontent.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture))
+                strhtmlcontent = strhtmlcontent.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 strhtmlcontent = strhtmlcontent.Replace("[UserName]", StrConv(CType(Session("UserName"), String), VbStrConv.ProperCase))
 
                 Me.PrintAreaDiv.InnerHtml = strhtmlcontent

@@ -21,7 +21,7 @@ Partial Public Class EMR_PrintPreview
 
 
     Private Sub LoadAnasthesiaRecord()
-        Dim ObjAnotesBll As New Datamate.Mediware.CAS.Domain.OperationNotesBLL
+        Dim ObjAnotesBll As New Cylaza.Sysatro.CAS.Domain.OperationNotesBLL
         Dim dtVitals As New DataTable
         Dim CheckHTML As String = ""
 
@@ -40,7 +40,7 @@ Partial Public Class EMR_PrintPreview
         Dim PDFFlag As String = "N"
         Dim dtDetail As New DataTable
         Dim dt As New DataTable
-        Dim hset As New Datamate.Mediware.CAS.Core.HospitalSettingsDto
+        Dim hset As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
         Try
             Dim strFolderPath As String = Server.MapPath("~") & "\html\"
             ObjInputFile = New FileInfo(strFolderPath & "AnasthesiaRecord.htm")
@@ -54,13 +54,13 @@ Partial Public Class EMR_PrintPreview
             If CheckHTML.IndexOf("PDFFORMAT") > 0 Then
                 PDFFlag = "Y"
             End If
-            Dim DocObj As New Datamate.Mediware.CAS.Core.DoctorDto
-            Dim DocBll As New Datamate.Mediware.CAS.Domain.DoctorBLL
-            Dim IPConsultBLL As New Datamate.Mediware.CAS.Domain.IPConsultBLL
-            Dim RetrieveDoctor As New Datamate.Mediware.CAS.Core.Criteria
+            Dim DocObj As New Cylaza.Sysatro.CAS.Core.DoctorDto
+            Dim DocBll As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+            Dim IPConsultBLL As New Cylaza.Sysatro.CAS.Domain.IPConsultBLL
+            Dim RetrieveDoctor As New Cylaza.Sysatro.CAS.Core.Criteria
 
-            Dim SetBLL As New Datamate.Mediware.CAS.Domain.SettingsBLL
-            Dim DocSet As New Datamate.Mediware.CAS.Core.DoctorSettingsDto
+            Dim SetBLL As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+            Dim DocSet As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto
 
             hset = SetBLL.GetHospitalSettings()
             DocSet = SetBLL.GetDoctorSettings(Request("DoCode"))
@@ -375,7 +375,7 @@ Partial Public Class EMR_PrintPreview
 
             Dim VitalSB As New StringBuilder
             If Request("OPIP") = "OP" Or Request("OPIP") = "O" Then
-                Dim ObjVBBLL As New Datamate.Mediware.CAS.Domain.VitalsBLL
+                Dim ObjVBBLL As New Cylaza.Sysatro.CAS.Domain.VitalsBLL
                 Dim VisitDate As DateTime
                 Dim isChartIntegerate As Boolean
                 ObjGenFun.ConvertToDate(Request("VisitDate"), VisitDate, "dd/MM/yyyy")
@@ -486,7 +486,7 @@ Partial Public Class EMR_PrintPreview
                     VitalSB.AppendLine("</div></td></tr></table>")
                 End If
             Else
-                Dim ObjVBBLL As New Datamate.Mediware.CAS.Domain.IPVitalSignsBLL
+                Dim ObjVBBLL As New Cylaza.Sysatro.CAS.Domain.IPVitalSignsBLL
                 dtVitals = ObjVBBLL.GetIPPatientVitals(Request("IPNO"), Nothing, "", "")
                 If (dtVitals.Rows.Count > 0) Then
                     VitalSB.AppendLine("<div ID='divVitals' style='width:100%;'>")

@@ -19,7 +19,7 @@ Partial Public Class EMR_PrintPreview
     Private Function LoadPostOPOrderSchedule() As String
         Dim htmlreader As StreamReader
         Dim PrintBody As New StringBuilder
-        Dim objIPPrescMast As New Cylaza.Mediware.CAS.Domain.IPPrescriptionBLL
+        Dim objIPPrescMast As New Cylaza.Sysatro.CAS.Domain.IPPrescriptionBLL
         Dim dtPresc, dtMultiFremultiPeriod As New DataTable
         Dim dRows() As DataRow
         Dim ordeTime As New DateTime
@@ -59,11 +59,11 @@ Partial Public Class EMR_PrintPreview
                 objgen.ConvertToDate(dtPresc.Rows(i)("PrescDate"), strdate3, "dd/MM/yyyy hh:mm:ss tt")
                 ' Invariant culture keeps this string identical to the one built for the
                 ' comparison below, whatever culture the server runs under.
-                PrescDate = strdate3.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
+                PrescDate = strdate3.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                 If dtDatesToGoupBy.Columns("IPDate").ToString.Contains(PrescDate) Then
                     Continue For
                 Else
-                    dr4.Item("IPDate") = strdate3.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
+                    dr4.Item("IPDate") = strdate3.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                     dtDatesToGoupBy.Rows.Add(dr4)
                 End If
             Next
@@ -86,7 +86,7 @@ Partial Public Class EMR_PrintPreview
                 Dim strdate As DateTime
                 objgen.ConvertToDate(row1("IPDate"), strdate, "dd/MM/yyyy hh:mm:ss tt")
                 PrintBody.AppendLine("<tr>")
-                PrintBody.AppendLine("<td class='TableData' style='font-weight: bold; color :red;'>" & strdate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "</td>")
+                PrintBody.AppendLine("<td class='TableData' style='font-weight: bold; color :red;'>" & strdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                 PrintBody.AppendLine("</tr>")
                 Dim index As Integer = 0
                 For Each row As DataRow In dtPresc.Rows

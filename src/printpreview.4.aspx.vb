@@ -595,8 +595,4 @@ Partial Class EMR_PrintPreview
         End Try
     End Sub
 
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 End Class

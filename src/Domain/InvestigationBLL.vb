@@ -1,0 +1,31 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+    Public Class InvestigationBLL
+        Public Function GetMRIRequest(ByVal ptNo As String, ByVal doCode As String, ByVal visitNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetMRIStudies(ByVal mrSlNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadConsent(ByVal ptNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal consentCode As Long) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadConsentProcedures(ByVal consentCode As Long, ByVal consentType As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadDischargeInvgst(ByVal ipNo As String, ByVal doCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadElectroNeurophysiology(ByVal ptNo As String, ByVal visitNo As String, ByVal doCode As String, ByVal enCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function LoadInvestigations(ByVal opnKey As Long, ByVal investigationType As InvestigationDto.InvestigationType, ByVal doCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,23 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+    Public Class OpConsultBLL
+        Public Function GetAdmissionHistory(ByVal ptNo As String, ByVal visitNo As String, ByVal opIp As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetHeightAndWeightDetails(ByVal visitSlNo As String, ByVal ptNo As String, ByVal doCode As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetOpConsultation(ByVal opnKey As Long) As OpConsultDto
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetSavedPatientImages(ByVal ptNo As String, ByVal visitNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal option1 As Integer) As DataTable
+            Throw New NotImplementedException()
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+    ''' <summary>Registered patients.</summary>
+    Public Class PatientBLL
+        ''' <summary>The patient registered under this number, with the age in years (PtAge).
+        ''' The other arguments are passed empty by every caller.</summary>
+        Public Function GetPatientById(ByVal PtNo As String, Optional ByVal Arg2 As String = "", Optional ByVal Arg3 As String = "", Optional ByVal Arg4 As String = "", Optional ByVal Arg5 As String = "") As DataTable
+            Return GetTable("SELECT p.*, date_part('year', age(p.ptd_dob))::int AS ptage FROM patient p WHERE p.pt_no = @p0", PtNo)
+        End Function
+
+        Public Function GetPatientIPDetails(ByVal PtNo As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+    End Class
+End Namespace
