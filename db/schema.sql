@@ -102,3 +102,173 @@ CREATE TABLE appointment (
     pt_no text,
     PRIMARY KEY (apbk_slno, apbk_localhospitalcode)
 );
+
+-- certificates and consent forms (wound certificate, police intimation, surgery request and declaration, informed consent)
+CREATE TABLE IF NOT EXISTS usermenu (
+    mh_code text NOT NULL,
+    usc_code text NOT NULL,
+    cmenu_uniqueid text NOT NULL,
+    PRIMARY KEY (mh_code, usc_code, cmenu_uniqueid)
+);
+
+CREATE TABLE IF NOT EXISTS accidentregister (
+    ar_slno text PRIMARY KEY,
+    pt_no text NOT NULL,
+    vs_slno text,
+    do_code text,
+    pt_type text,
+    howpoliceinformed text,
+    opptno text,
+    ipptno text,
+    dtexam timestamp,
+    ptname text,
+    ptage text,
+    ptrelegion text,
+    ptoccupation text,
+    ptfname text,
+    ptsex text,
+    ptaddr text,
+    idf1 text,
+    idf2 text,
+    whombrt text,
+    cause text,
+    clinicalinj text,
+    sheets text,
+    dying boolean,
+    pminformplace text,
+    policestation text,
+    invgst text,
+    admdate timestamp,
+    disdate timestamp,
+    discondition text,
+    injuryopinion text,
+    station text,
+    patientphoto text,
+    policerptno text,
+    acceplace text,
+    infodate timestamp,
+    diagnosis text,
+    wponorpoisn text,
+    remarks text,
+    paytype text,
+    payno text,
+    medofficer text,
+    doi date,
+    issuedto text,
+    reqno text
+);
+
+CREATE TABLE IF NOT EXISTS accidentprintlog (
+    apl_slno serial PRIMARY KEY,
+    ar_slno text NOT NULL,
+    pt_no text,
+    visit_no text,
+    rights text,
+    print_date timestamp NOT NULL DEFAULT now()
+);
+
+CREATE TABLE IF NOT EXISTS policeintimation (
+    pirefno text PRIMARY KEY,
+    pt_no text NOT NULL,
+    vs_slno text,
+    do_code text,
+    pito text,
+    pidate timestamp,
+    piptname text,
+    piptage text,
+    piptaddr1 text,
+    piptaddr2 text,
+    piptaddr3 text,
+    piptphno text,
+    piptinjcause text,
+    piptcmo text,
+    pioption text,
+    pidata1 text,
+    pidata2 text
+);
+
+CREATE TABLE IF NOT EXISTS allergies (
+    al_slno text PRIMARY KEY,
+    pt_no text NOT NULL,
+    al_type text NOT NULL,
+    genericname text,
+    medicineitem text,
+    algytype text,
+    otherallergy text
+);
+
+CREATE TABLE IF NOT EXISTS surgeryrequest (
+    sr_slno text PRIMARY KEY,
+    pt_no text,
+    do_code text,
+    reqdate timestamp,
+    surgdesc text,
+    schdate timestamp,
+    surgduration text,
+    ancdesc text,
+    src_remarks text,
+    spc_desc text
+);
+
+CREATE TABLE IF NOT EXISTS surgerydiagnosis (
+    sr_slno text NOT NULL,
+    src_code text NOT NULL,
+    ic_code text NOT NULL,
+    icc_desc text,
+    sdn_primary int,
+    sdn_report int,
+    PRIMARY KEY (sr_slno, src_code, ic_code)
+);
+
+CREATE TABLE IF NOT EXISTS surgerydeclaration (
+    tb_slno text PRIMARY KEY,
+    pt_no text NOT NULL,
+    do_code text,
+    act_date date,
+    dpc_desc text,
+    diagnosis text,
+    msc_desc text,
+    major_complictn text,
+    bkd_date timestamp,
+    pat_type text,
+    ip_no text
+);
+
+CREATE TABLE IF NOT EXISTS surgerydeclarationitem (
+    tb_slno text NOT NULL,
+    src_code text NOT NULL,
+    src_desc text,
+    PRIMARY KEY (tb_slno, src_code)
+);
+
+CREATE TABLE IF NOT EXISTS admissionhistory (
+    pt_no text NOT NULL,
+    visit_no text NOT NULL,
+    op_ip text NOT NULL,
+    ahn_cost text,
+    PRIMARY KEY (pt_no, visit_no, op_ip)
+);
+
+CREATE TABLE IF NOT EXISTS ipadmission (
+    ip_no text PRIMARY KEY,
+    pt_no text NOT NULL,
+    nsc_desc text,
+    bdc_no text
+);
+
+CREATE TABLE IF NOT EXISTS consent (
+    consent_code bigint PRIMARY KEY,
+    pt_no text NOT NULL,
+    ip_no text,
+    do_code text,
+    treatment text,
+    surgeon_code text,
+    surgery_date timestamp
+);
+
+CREATE TABLE IF NOT EXISTS consentprocedure (
+    consent_code bigint NOT NULL,
+    consent_type text NOT NULL,
+    description text NOT NULL,
+    PRIMARY KEY (consent_code, consent_type, description)
+);

@@ -1,7 +1,7 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class OpConsultBLL
         Public Function GetAdmissionHistory(ByVal ptNo As String, ByVal visitNo As String, ByVal opIp As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM admissionhistory WHERE pt_no = @p0 AND visit_no = @p1 AND op_ip = @p2", ptNo, visitNo, opIp)
         End Function
 
         Public Function GetHeightAndWeightDetails(ByVal visitSlNo As String, ByVal ptNo As String, ByVal doCode As String) As DataTable
