@@ -137,7 +137,7 @@ Partial Class EMR_PrintPreview
 
                 'Spec NVR
                 If Not IsDBNull(spectacledt.Rows(0)("NEAR_RIGHT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("RIGHT_NEAR")) Then
-                    If Not IsDBNull(spectacledt.Rows(0)("RIGHT_NEAR")) Then
+                    If Not IsDBNull(spectacledt.Rows(0)("NEAR_RIGHT_PLUS")) Then
                         html = html.Replace("[SPHNVR]", spectacledt.Rows(0)("NEAR_RIGHT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("RIGHT_NEAR")).ToString("0.00"))
                         html = html.Replace("[SPHNVRADD]", "(Add)")
                     Else

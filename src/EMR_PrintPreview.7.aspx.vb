@@ -132,8 +132,8 @@ Partial Public Class EMR_PrintPreview
                     strSymptoms = strSymptoms + "<tr><td>Bleeding Abnormality:</td><td><b>" + strIVE + "</b></td></tr>"
                 End If
                 strIVE = String.Empty
-                If Not IsDBNull(dt.Rows(0)("ABNORMAL_BLEEDING")) Then
-                    If dt.Rows(0)("ABNORMAL_BLEEDING").ToString() = "Y" Then
+                If Not IsDBNull(dt.Rows(0)("PSORIASIS")) Then
+                    If dt.Rows(0)("PSORIASIS").ToString() = "Y" Then
                         strIVE = "Yes"
                     Else
                         strIVE = "No"
@@ -310,8 +310,8 @@ Partial Public Class EMR_PrintPreview
                     strSymptoms = strSymptoms + "<tr><td>Bleeding Abnormality:</td><td><b>" + strIVE + "</b></td></tr>"
                 End If
                 strIVE = String.Empty
-                If Not IsDBNull(dt.Rows(0)("ABNORMAL_BLEEDING")) Then
-                    If dt.Rows(0)("ABNORMAL_BLEEDING").ToString() = "Y" Then
+                If Not IsDBNull(dt.Rows(0)("PSORIASIS")) Then
+                    If dt.Rows(0)("PSORIASIS").ToString() = "Y" Then
                         strIVE = "Yes"
                     Else
                         strIVE = "No"

@@ -9,12 +9,51 @@ Partial Class EMR_PrintPreview
 
     ''' <summary>The visit's eye examination, as HTML, for the eye examination summary.</summary>
     Private Function EyeExamSummary(ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String, ByVal Type As String) As String
-        Throw New NotImplementedException()
+        Dim objBLL As New SpectacleBLL
+        Dim dtEye As DataTable
+        Dim sb As New System.Text.StringBuilder
+        ' Signed values are kept as a sign ("+" or "-") and the number.
+        Dim Lens = Function(Sign As Object, Value As Object) If(IsDBNull(Value), "", Sign.ToString() & Convert.ToDecimal(Value).ToString("0.00"))
+        If Type = "IP" Then
+            dtEye = objBLL.GetSpectaclePrescriptionforprint(PtNo, VisitNo, DoCode, Val(Request("EyeCode")))
+        Else
+            dtEye = objBLL.GetSpectaclePrescriptionforprint(PtNo, VisitNo, DoCode, 0)
+        End If
+        If dtEye.Rows.Count = 0 Then Return ""
+        With dtEye.Rows(0)
+            sb.AppendLine("<div class='PrintSubTitle'>Eye Examination</div>")
+            sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'>Eye</td><td class='TableHead'>Sph</td><td class='TableHead'>Cyl</td><td class='TableHead'>Axis</td><td class='TableHead'>Near (Add)</td><td class='TableHead'>Remarks</td></tr>")
+            sb.AppendLine("<tr><td>Right</td><td>" & Lens(.Item("SPHRIGHT_PLUS"), .Item("SP_RIGHT_VAL")) & "</td><td>" & Lens(.Item("CYLRIGHT_PLUS"), .Item("CYL_RIGHT_VAL")) & "</td><td>" & HttpUtility.HtmlEncode("" & .Item("CYL_RIGHT_AXIS")) &
+                          "</td><td>" & Lens(.Item("NEAR_RIGHT_PLUS"), .Item("RIGHT_NEAR")) & "</td><td>" & HttpUtility.HtmlEncode("" & .Item("ANT_RIGHT_REMARK")) & "</td></tr>")
+            sb.AppendLine("<tr><td>Left</td><td>" & Lens(.Item("SPHLEFT_PLUS"), .Item("SP_LEFT_VAL")) & "</td><td>" & Lens(.Item("CYLLEFT_PLUS"), .Item("CYL_LEFT_VAL")) & "</td><td>" & HttpUtility.HtmlEncode("" & .Item("CYL_LEFT_AXIS")) &
+                          "</td><td>" & Lens(.Item("NEAR_LEFT_PLUS"), .Item("LEFT_NEAR")) & "</td><td>" & HttpUtility.HtmlEncode("" & .Item("ANT_LEFT_REMARK")) & "</td></tr>")
+            sb.AppendLine("</table>")
+            sb.AppendLine("<div>Advice: " & HttpUtility.HtmlEncode("" & .Item("eec_Advice")) & "</div>")
+        End With
+        Return sb.ToString()
     End Function
 
     ''' <summary>The visit's eye examination, as HTML, for the eye examination summary (second layout).</summary>
     Private Function EyeExaminSummary(ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String) As String
-        Throw New NotImplementedException()
+        Dim objBLL As New SpectacleBLL
+        Dim dtEye As DataTable
+        Dim sb As New System.Text.StringBuilder
+        Dim Lens = Function(Value As Object) If(IsDBNull(Value), "", If(Convert.ToDecimal(Value) > 0, "+", "") & Convert.ToDecimal(Value).ToString("0.00"))
+        Dim Plain = Function(Value As Object) HttpUtility.HtmlEncode("" & Value)
+        dtEye = objBLL.GetSpectaclePrescriptionforprint(PtNo, VisitNo, DoCode, 0)
+        If dtEye.Rows.Count = 0 Then Return ""
+        With dtEye.Rows(0)
+            sb.AppendLine("<div class='PrintSubTitle'>Eye Examination</div>")
+            sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'></td><td class='TableHead'>Sph</td><td class='TableHead'>Cyl</td><td class='TableHead'>Axis</td><td class='TableHead'>Vision</td></tr>")
+            sb.AppendLine("<tr><td>Right distance</td><td>" & Lens(.Item("eec_dvrsph")) & "</td><td>" & Lens(.Item("eec_dvrcyl")) & "</td><td>" & Plain(.Item("een_dvrAxis")) & "</td><td>" & Plain(.Item("eec_dvrVision")) & "</td></tr>")
+            sb.AppendLine("<tr><td>Right near</td><td>" & Lens(.Item("eec_nvrsph")) & "</td><td>" & Lens(.Item("eec_nvrcyl")) & "</td><td>" & Plain(.Item("een_nvrAxis")) & "</td><td>" & Plain(.Item("eec_nvrVision")) & "</td></tr>")
+            sb.AppendLine("<tr><td>Left distance</td><td>" & Lens(.Item("eec_dvlsph")) & "</td><td>" & Lens(.Item("eec_dvlcyl")) & "</td><td>" & Plain(.Item("een_dvlAxis")) & "</td><td>" & Plain(.Item("eec_dvlVision")) & "</td></tr>")
+            sb.AppendLine("<tr><td>Left near</td><td>" & Lens(.Item("eec_nvlsph")) & "</td><td>" & Lens(.Item("eec_nvlcyl")) & "</td><td>" & Plain(.Item("een_nvlAxis")) & "</td><td>" & Plain(.Item("eec_nvlVision")) & "</td></tr>")
+            sb.AppendLine("</table>")
+            sb.AppendLine("<div>IPD: " & Plain(.Item("eec_ipd")) & " Bifocals: " & Plain(.Item("eec_Bifocals")) & " Tint: " & Plain(.Item("eec_Tint")) & "</div>")
+            sb.AppendLine("<div>Advice: " & Plain(.Item("eec_Advice")) & "</div>")
+        End With
+        Return sb.ToString()
     End Function
 
 End Class

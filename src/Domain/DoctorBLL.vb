@@ -19,16 +19,20 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The laser hair removal record of this doctor's visit (at this hospital; of this consultation when OpnKey is not "").</summary>
         Public Function GetLaserTreatmentDetails(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String, ByVal OpnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM laserhairremoval WHERE do_code = @p0 AND pt_no = @p1 AND vsc_slno = @p2 AND mh_code = @p3 AND (@p4::text = '' OR opn_key::text = @p4::text)", DoCode, PtNo, VisitNo, HoCode, OpnKey)
         End Function
 
+        ''' <summary>The laser treatment sessions of the same record, with their date as dd/MM/yyyy (TrDate), in Slno order.</summary>
         Public Function GetTreatmentDetails(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String, ByVal OpnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT opn_key, slno, to_char(trdate, 'DD/MM/YYYY') AS trdate, fluence, pulsewidth, treatmentarea, sideeffect, remark FROM lasertreatment " &
+                            "WHERE do_code = @p0 AND pt_no = @p1 AND vsc_slno = @p2 AND mh_code = @p3 AND (@p4::text = '' OR opn_key::text = @p4::text) ORDER BY slno", DoCode, PtNo, VisitNo, HoCode, OpnKey)
         End Function
 
+        ''' <summary>The medicines asked about in the same record, MED_TAKEN 'Y' for those the patient took, in entry order.</summary>
         Public Function GetMedicineTaken(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String, ByVal OpnKey As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM lasermedicine WHERE do_code = @p0 AND pt_no = @p1 AND vsc_slno = @p2 AND mh_code = @p3 AND (@p4::text = '' OR opn_key::text = @p4::text) ORDER BY med_slno", DoCode, PtNo, VisitNo, HoCode, OpnKey)
         End Function
 
         Public Function GetOpnKey(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String) As DataTable
