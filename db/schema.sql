@@ -102,3 +102,57 @@ CREATE TABLE appointment (
     pt_no text,
     PRIMARY KEY (apbk_slno, apbk_localhospitalcode)
 );
+
+-- physiotherapy
+CREATE TABLE physiotherapy (
+    physiocode text PRIMARY KEY,
+    pt_no text NOT NULL,
+    opip text,
+    visitno text,
+    do_code text,
+    reqdate date,
+    refereddoctor text,
+    physiotherapist text,
+    phy_startdate date,
+    phn_duration integer,
+    treatment text
+);
+
+CREATE TABLE physiodiagnosis (
+    physiocode text NOT NULL,
+    slno integer NOT NULL,
+    diag_desc text,
+    pdc_remarks text,
+    PRIMARY KEY (physiocode, slno)
+);
+
+CREATE TABLE physiosession (
+    psc_code integer PRIMARY KEY,
+    psc_desc text
+);
+
+CREATE TABLE physioresult (
+    physiocode text NOT NULL,
+    phycnt integer NOT NULL,
+    slno integer NOT NULL,
+    phy_resultdate date NOT NULL,
+    sessioncode integer NOT NULL DEFAULT 0,
+    pdc_desc text,
+    machine text,
+    sresult text,
+    advice text,
+    physiotherapists text,
+    PRIMARY KEY (physiocode, phycnt, slno)
+);
+
+CREATE TABLE physioschedule (
+    physiocode text NOT NULL,
+    slno integer NOT NULL,
+    phy_date date NOT NULL,
+    sessioncode integer NOT NULL DEFAULT 0,
+    pdc_desc text,
+    phy_remarks text,
+    phy_stopdate date,
+    phy_stopreason text,
+    PRIMARY KEY (physiocode, slno)
+);

@@ -190,6 +190,7 @@ Partial Public Class EMR_PrintPreview
             strPreviewContent = strPreviewContent.Replace("[REQDATE]", String.Empty)
             strPreviewContent = strPreviewContent.Replace("[CAPREQDOCTOR]", String.Empty)
             strPreviewContent = strPreviewContent.Replace("[REQDOCTOR]", String.Empty)
+            strPreviewContent = strPreviewContent.Replace("[DiagRemark]", String.Empty)
             strResult.Clear()
             Dim strDiag As New System.Text.StringBuilder
 
@@ -334,7 +335,7 @@ Partial Public Class EMR_PrintPreview
                 strPreviewContent = strPreviewContent.Replace("[REQDATE]", String.Concat(" : ", genFun.GetDateString(RDate, "dd/MM/yyyy")))
                 strPreviewContent = strPreviewContent.Replace("[CAPREQDOCTOR]", "Requested Doctor:")
                 ' A null DOC_QUAL adds nothing, so only the name is printed.
-                Dim ReqDoctor As String = dtPreviousResultDates.Rows(0).Item("DOC_NAME") & IIf(IsDBNull(dtPreviousResultDates.Rows(0).Item("DOC_QUAL")), "", dtPreviousResultDates.Rows(0).Item("DOC_QUAL"))
+                Dim ReqDoctor As String = dtPreviousResultDates.Rows(0).Item("DOC_NAME") & IIf(IsDBNull(dtPreviousResultDates.Rows(0).Item("DOC_QUAL")), "", "," & dtPreviousResultDates.Rows(0).Item("DOC_QUAL"))
                 strPreviewContent = strPreviewContent.Replace("[REQDOCTOR]", " : Dr. " & HttpUtility.HtmlEncode(ReqDoctor))
                 ' The serial counter i is not reset for each date, so numbering runs on across
                 ' dates: three procedures on the first date and two on the second print as 1 to 5.
@@ -430,6 +431,10 @@ Partial Public Class EMR_PrintPreview
                     End If
                 Next
                 strPreviewContent = strPreviewContent.Replace("[Details]", strResult.ToString)
+            Else
+                For Each token As String In {"[Details]", "[capStartDate]", "[StartDate]", "[capDuration]", "[Duration]", "[CAPREQDATE]", "[REQDATE]", "[CAPREQDOCTOR]", "[REQDOCTOR]"}
+                    strPreviewContent = strPreviewContent.Replace(token, String.Empty)
+                Next
             End If
             strResult.Clear()
             ' The single-result placeholders are blanked here, since in this view the note date
