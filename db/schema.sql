@@ -271,6 +271,8 @@ CREATE TABLE IF NOT EXISTS consentprocedure (
     consent_type text NOT NULL,
     description text NOT NULL,
     PRIMARY KEY (consent_code, consent_type, description)
+);
+
 -- eye, skin and graphical printouts
 CREATE TABLE eyeexamination (
     eye_code bigserial PRIMARY KEY,
@@ -348,6 +350,8 @@ CREATE TABLE patientimage (
     phy_desc text,
     filename text,
     description text
+);
+
 -- physiotherapy
 CREATE TABLE physiotherapy (
     physiocode text PRIMARY KEY,
