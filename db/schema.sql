@@ -102,3 +102,61 @@ CREATE TABLE appointment (
     pt_no text,
     PRIMARY KEY (apbk_slno, apbk_localhospitalcode)
 );
+
+-- Patient records: patient files, immunization, nurse assessment, dynamic pages
+
+CREATE TABLE phyfile (
+    phy_slno text PRIMARY KEY,
+    phy_foldername text
+);
+
+CREATE TABLE patientfile (
+    pfileid integer PRIMARY KEY,
+    pt_no text NOT NULL,
+    physlno text,
+    ds_slno text,
+    ftpfilename text,
+    description text,
+    docdate date
+);
+
+CREATE TABLE immunization (
+    pt_no text NOT NULL,
+    im_type text,
+    age text,
+    vaccination text,
+    due_date date,
+    end_duedate date,
+    given_date date,
+    isoptional boolean NOT NULL DEFAULT false,
+    selected boolean NOT NULL DEFAULT false,
+    sortorder integer
+);
+
+CREATE TABLE caredesksettings (
+    mh_code text PRIMARY KEY
+);
+
+CREATE TABLE nurseassessment (
+    pt_no text NOT NULL,
+    visitno text NOT NULL,
+    section text,
+    question text,
+    answer text,
+    sortorder integer
+);
+
+CREATE TABLE dynpagecontrol (
+    edn_slno integer PRIMARY KEY,
+    edn_type text NOT NULL,
+    edn_parentslno integer,
+    edc_controltype text,
+    edn_label text
+);
+
+CREATE TABLE dynpagedata (
+    icn_slno text NOT NULL,
+    edn_slno integer NOT NULL,
+    icc_data text,
+    PRIMARY KEY (icn_slno, edn_slno)
+);

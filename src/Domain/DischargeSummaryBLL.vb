@@ -4,8 +4,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The patient's files attached to this discharge summary (PFILEID, FTPFILENAME, DESCRIPTION, DOCDATE).</summary>
         Public Function Loadfile(ByVal ptNo As String, ByVal dsSlNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM patientfile WHERE pt_no = @p0 AND ds_slno = @p1 ORDER BY pfileid", ptNo, dsSlNo)
         End Function
     End Class
 End Namespace

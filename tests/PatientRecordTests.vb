@@ -1,0 +1,65 @@
+Public Class PatientRecordTests
+    Private Shared Function NewPatient(ByVal name As String) As String
+        Dim ptNo As String = NewKey("PT")
+        Sql("INSERT INTO patient (pt_no, ptc_ptname, ptc_sex, ptd_dob) VALUES (@p0, @p1, 'M', '2019-06-01')", ptNo, name)
+        Return ptNo
+    End Function
+
+    <Fact>
+    Public Sub ImmunizationPrintsTheVaccinesOfTheTypeButNotTheOptionalOnesUnlessAsked()
+        Dim ptNo As String = NewPatient("DAN IMMUNE")
+        Sql("INSERT INTO immunization VALUES (@p0, 'NAT', 'At birth', 'bcg', '2019-06-01', '2019-06-10', '2019-06-02', false, false, 1), " &
+            "(@p0, 'NAT', '6 weeks', 'polio one', '2019-07-13', '2019-07-20', NULL, false, false, 2), " &
+            "(@p0, 'NAT', '6 weeks', 'rota extra', '2019-07-13', '2019-07-20', NULL, true, false, 3)", ptNo)
+        Dim page As String = "/EMR/PrintPreview.aspx?Page=IMMUNIZATIONDET&Type=NAT&PrintSelected=false&VisitDate=05/06/2024&PT_NO=" & ptNo
+        Dim text As String = PlainText(GetPage(page & "&OptionalVaccine=false"))
+        Assert.Contains("Dan Immune", text)
+        Assert.Contains("At birth BCG 01/06/2019 10/06/2019 02/06/2019", text)
+        Assert.Contains("POLIO ONE 13/07/2019 20/07/2019", text)
+        Assert.DoesNotContain("ROTA EXTRA", text)
+        Assert.Contains("ROTA EXTRA", GetPage(page & "&OptionalVaccine=true"))
+    End Sub
+
+    <Fact>
+    Public Sub NurseAssessmentSummaryPrintsEachSectionWithItsAnswers()
+        Dim ptNo As String = NewPatient("EVE ASSESSED")
+        Sql("INSERT INTO doctor (do_code, docname) VALUES ('TESTDOC', 'Test Doctor') ON CONFLICT DO NOTHING")
+        Dim visitNo As String = NewKey("V")
+        Sql("INSERT INTO nurseassessment VALUES (@p0, @p1, 'Pain', 'Pain score', '4 of 10', 1), (@p0, @p1, 'Pain', 'Site', 'Left knee', 2), " &
+            "(@p0, @p1, 'Falls', 'Fall risk', 'Low', 3)", ptNo, visitNo)
+        Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=NURSEASSESSMENTSUMMARY&AssDoCode=TESTDOC&VisitDate=05/06/2024&PT_NO=" & ptNo & "&VisitNo=" & visitNo))
+        Assert.Contains("Eve Assessed", text)
+        Assert.Contains("Doctor Test Doctor", text)
+        Assert.Contains("Pain Pain score 4 of 10 Site Left knee Falls Fall risk Low", text)
+    End Sub
+
+    <Fact>
+    Public Sub DynamicPagePrintFillsTheLayoutWithTheSavedEntry()
+        Dim ptNo As String = NewPatient("FAY DYNAMIC")
+        Dim pageType As String = NewKey("PG")
+        Dim entry As String = NewKey("IC")
+        Dim first As Integer = CInt(DateTime.UtcNow.Ticks Mod 100000000) * 10
+        Sql("INSERT INTO dynpagecontrol VALUES (@p0, @p1, NULL, 'NEWDIV', 'Social history'), (@p0 + 1, @p1, @p0, 'TEXT', 'Smoker'), (@p0 + 2, @p1, @p0, 'TEXT', 'Alcohol')", first, pageType)
+        Sql("INSERT INTO dynpagedata VALUES (@p0, @p1 + 1, 'Ten a day'), (@p0, @p1 + 2, 'Never')", entry, first)
+        Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EMR_DYNAMICPAGEPRINT&PageFor=OP&PAGENAME=History&PageAction=Consultation&UserName=nurse&EntDate=01/01/2024&PT_NO=" &
+                                               ptNo & "&PAGETYPE=" & pageType & "&ICNSLNO=" & entry))
+        Assert.Contains("Fay Dynamic", text)
+        Assert.Contains("Social history Smoker Ten a day Alcohol Never", text)
+        Assert.Contains("01/01/2024 &nbsp By nurse", text)
+    End Sub
+
+    <Fact>
+    Public Sub DischargeSummaryFilePrintsOnlyTheChosenFiles()
+        Dim ptNo As String = NewPatient("GUS FILED")
+        Dim dsNo As String = NewKey("DS")
+        Dim id As Integer = CInt(DateTime.UtcNow.Ticks Mod 100000000) * 10
+        Sql("INSERT INTO doctor (do_code, docname) VALUES ('TESTDOC', 'Test Doctor') ON CONFLICT DO NOTHING")
+        Sql("INSERT INTO patientfile VALUES (@p0, @p1, NULL, @p2, 'xray.png', 'Chest X-ray', '2021-03-04'), (@p0 + 1, @p1, NULL, @p2, 'ecg.png', 'Resting ECG', NULL), " &
+            "(@p0 + 2, @p1, NULL, @p2, 'old.png', 'Old scan', NULL)", id, ptNo, dsNo)
+        Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=DSPATIENTFILE&DoCode=TESTDOC&PT_NO=" & ptNo & "&dsslno=" & dsNo & "&imgCode=" & id & "-" & id + 1)
+        Assert.Contains("/PatientFiles/" & ptNo & "//xray.png", html)
+        Assert.Contains("Chest X-ray Document Date:04/03/2021", PlainText(html))
+        Assert.Contains("Resting ECG", html)
+        Assert.DoesNotContain("Old scan", html)
+    End Sub
+End Class
