@@ -1,11 +1,13 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class InvestigationBLL
+        ''' <summary>The doctor's latest MRI request for the patient at this visit (MRIREQUEST).</summary>
         Public Function GetMRIRequest(ByVal ptNo As String, ByVal doCode As String, ByVal visitNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM mrirequest WHERE pt_no = @p0 AND do_code = @p1 AND visit_no = @p2 ORDER BY mr_slno DESC", ptNo, doCode, visitNo)
         End Function
 
+        ''' <summary>The studies asked for in an MRI request (MRISTUDY): MRI_TYPE R routine, S special, O other.</summary>
         Public Function GetMRIStudies(ByVal mrSlNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM mristudy WHERE mr_slno = @p0", mrSlNo)
         End Function
 
         Public Function LoadConsent(ByVal ptNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal consentCode As Long) As DataTable
@@ -20,8 +22,11 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The electroneurophysiology request with this code made by the doctor at this visit or admission
+        ''' (ELECTRONEURO), with the doctor's name (DOC_NAME).</summary>
         Public Function LoadElectroNeurophysiology(ByVal ptNo As String, ByVal visitNo As String, ByVal doCode As String, ByVal enCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT e.*, d.docname AS doc_name FROM electroneuro e LEFT JOIN doctor d ON d.do_code = e.do_code " &
+                            "WHERE e.pt_no = @p0 AND e.visit_no = @p1 AND e.do_code = @p2 AND e.en_code::text = @p3", ptNo, visitNo, doCode, enCode)
         End Function
 
         Public Function LoadInvestigations(ByVal opnKey As Long, ByVal investigationType As InvestigationDto.InvestigationType, ByVal doCode As String) As DataTable
