@@ -46,6 +46,10 @@ Public Class PatientRecordTests
         Assert.Contains("Fay Dynamic", text)
         Assert.Contains("Social history Smoker Ten a day Alcohol Never", text)
         Assert.Contains("01/01/2024 &nbsp By nurse", text)
+        Dim ipNo As String = NewKey("IP")
+        Sql("INSERT INTO ipadmission (ip_no, pt_no, ipd_date, nsc_desc, bdc_no) VALUES (@p0, @p1, '2024-02-03 10:00', 'Ward Nine', 'B-7')", ipNo, ptNo)
+        text = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EMR_DYNAMICPAGEPRINT&PageFor=IP&PAGENAME=History&PT_NO=" & ptNo & "&IPNO=" & ipNo & "&PAGETYPE=" & pageType & "&ICNSLNO=" & entry))
+        Assert.Contains("IP No " & ipNo & " Admitted 03/02/2024 Ward / Bed Ward Nine / B-7", text)
     End Sub
 
     <Fact>

@@ -7,8 +7,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return GetTable("SELECT p.*, date_part('year', age(p.ptd_dob))::int AS ptage FROM patient p WHERE p.pt_no = @p0", PtNo)
         End Function
 
+        ''' <summary>The patient's admissions (IP_NO, IPD_DATE ...).</summary>
         Public Function GetPatientIPDetails(ByVal PtNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM ipadmission WHERE pt_no = @p0 ORDER BY ipd_date", PtNo)
         End Function
     End Class
 End Namespace
