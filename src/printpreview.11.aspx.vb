@@ -129,7 +129,7 @@ Partial Class EMR_PrintPreview
                     End If
 
                     sbBuff.AppendLine("<tr>")
-                    sbBuff.AppendLine("<td style='font-weight: bold;width: 36%;'>Surgery Date</td>")
+                    sbBuff.AppendLine("<td style='font-weight: bold;width: 36%;'>Surgery Name</td>")
                     If Not IsDBNull(drSurgery("SP_NAME")) Then
                         sbBuff.AppendLine("<td>: " & Server.HtmlEncode(Convert.ToString(drSurgery("SP_NAME"))) & "</td>")
                     Else

@@ -1,7 +1,9 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class DischargeSummaryBLL
+        ''' <summary>The admission's latest discharge summary (DS_SLNO), of this visit / treatment when given.</summary>
         Public Function GetDischargeSummary(ByVal ipNo As String, ByVal cvSlNo As String, ByVal trSlNo As String, ByVal status As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM dischargesummary WHERE ip_no = @p0 AND (coalesce(@p1, '') = '' OR cv_slno = @p1) AND (coalesce(@p2, '') = '' OR tr_slno = @p2) ORDER BY ds_slno DESC LIMIT 1",
+                            ipNo, cvSlNo, trSlNo)
         End Function
 
         Public Function Loadfile(ByVal ptNo As String, ByVal dsSlNo As String) As DataTable
