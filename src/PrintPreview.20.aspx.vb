@@ -228,7 +228,7 @@ Partial Class EMR_PrintPreview
                 Dim objEmrItem As New EMRItemBLL
                 Dim DtLoadComp As DataTable = objEmrItem.LoadCompExam(OpnKey, Nothing, "", "", "", "", 0)
                 Dim strArray() As String = {"chief complaints", "history of present illness", "past history", "provisional diagnosis", "advice", "menstrual"}
-                Dim strCondition As String = String.Join(" OR ", strArray.Select(Function(str) "DESCRIPTION='" & str & "'"))
+                Dim strCondition As String = String.Join(" OR ", strArray.Select(Function(str) BuildDescriptionFilter(str)))
                 Dim DtProcedure() As DataRow = DtLoadComp.Select(strCondition)
                 If (DtProcedure.Length > 0) Then
                     DtLoadComp = DtProcedure.CopyToDataTable()

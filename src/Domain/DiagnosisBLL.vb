@@ -1,7 +1,8 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class DiagnosisBLL
+        ''' <summary>The consultation's diagnoses (ICD_LEVEL 1 principal, 2 secondary; ICD_TYPE, ICD_CODE, ICD_DESC).</summary>
         Public Function LoadDiagnosis(ByVal ptNo As String, ByVal opnKey As Long, Optional ByVal icdCode As String = "", Optional ByVal diagType As String = "") As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM diagnosis WHERE pt_no = @p0 AND opn_key = @p1::int AND (coalesce(@p2, '') = '' OR icd_code = @p2) AND (coalesce(@p3, '') = '' OR icd_type::text = @p3) ORDER BY dg_slno", ptNo, opnKey, icdCode, diagType)
         End Function
     End Class
 End Namespace

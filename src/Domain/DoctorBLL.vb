@@ -31,8 +31,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The key (OPN_KEY) of the doctor's consultation of the patient at this visit in this hospital.</summary>
         Public Function GetOpnKey(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT opnkey AS opn_key FROM opconsult WHERE doctorcode = @p0 AND patientno = @p1 AND visitslno = @p2 AND mh_code = @p3 ORDER BY opnkey DESC", DoCode, PtNo, VisitNo, HoCode)
         End Function
     End Class
 End Namespace

@@ -1,15 +1,17 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class OpConsultBLL
+        ''' <summary>The admission history of the visit (OP) or admission (IP), with the preparing doctor's name (PreParedDoc).</summary>
         Public Function GetAdmissionHistory(ByVal ptNo As String, ByVal visitNo As String, ByVal opIp As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT a.*, d.docname AS prepareddoc FROM admissionhistory a LEFT JOIN doctor d ON d.do_code = a.do_code WHERE a.pt_no = @p0 AND a.visit_no = @p1 AND (coalesce(@p2, '') = '' OR a.op_ip = @p2)", ptNo, visitNo, opIp)
         End Function
 
         Public Function GetHeightAndWeightDetails(ByVal visitSlNo As String, ByVal ptNo As String, ByVal doCode As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The outpatient consultation with this key.</summary>
         Public Function GetOpConsultation(ByVal opnKey As Long) As OpConsultDto
-            Throw New NotImplementedException()
+            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE opnkey = @p0::bigint", opnKey))
         End Function
 
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
