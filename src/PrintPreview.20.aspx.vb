@@ -570,6 +570,9 @@ Partial Class EMR_PrintPreview
                     myStrsample = myStrsample.Replace("[Hospital]", "")
                 End If
                 myStrsample = myStrsample.Replace("[Arrivaldate]", "")
+                myStrsample = myStrsample.Replace("[DateOfAdmission]", "")
+                myStrsample = myStrsample.Replace("[otherInstructions]", "")
+                myStrsample = myStrsample.Replace("[DoctorNotes]", "")
                 myStrsample = myStrsample.Replace("[Discahrgedate]", "")
                 myStrsample = myStrsample.Replace("[ReasonOfAdmission]", "")
                 myStrsample = myStrsample.Replace("[CoMorbid]", "")
