@@ -1,25 +1,25 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class OpConsultBLL
+        ''' <summary>The admission history of the visit (OP) or admission (IP), with the preparing doctor's name (PreParedDoc).</summary>
         Public Function GetAdmissionHistory(ByVal ptNo As String, ByVal visitNo As String, ByVal opIp As String) As DataTable
-            Return GetTable("SELECT * FROM admissionhistory WHERE pt_no = @p0 AND visit_no = @p1 AND op_ip = @p2", ptNo, visitNo, opIp)
+            Return GetTable("SELECT a.*, d.docname AS prepareddoc FROM admissionhistory a LEFT JOIN doctor d ON d.do_code = a.do_code WHERE a.pt_no = @p0 AND a.visit_no = @p1 AND (coalesce(@p2, '') = '' OR a.op_ip = @p2)", ptNo, visitNo, opIp)
         End Function
 
         Public Function GetHeightAndWeightDetails(ByVal visitSlNo As String, ByVal ptNo As String, ByVal doCode As String) As DataTable
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The outpatient consultation with this key.</summary>
         Public Function GetOpConsultation(ByVal opnKey As Long) As OpConsultDto
-            Throw New NotImplementedException()
+            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE opnkey = @p0::bigint", opnKey))
         End Function
 
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
             Throw New NotImplementedException()
         End Function
 
-        ''' <summary>The images this doctor saved for the patient at this visit (OP visit number or IP number), in the order saved,
-        ''' each with its folder (Phy_DESC), file name and description. option1 is 0 at every caller.</summary>
         Public Function GetSavedPatientImages(ByVal ptNo As String, ByVal visitNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal option1 As Integer) As DataTable
-            Return GetTable("SELECT * FROM patientimage WHERE pt_no = @p0 AND (vsc_slno = @p1 OR ip_no = @p2) AND do_code = @p3 ORDER BY img_slno", ptNo, visitNo, ipNo, doCode)
+            Throw New NotImplementedException()
         End Function
     End Class
 End Namespace
