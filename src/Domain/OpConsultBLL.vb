@@ -18,8 +18,10 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The images this doctor saved for the patient at this visit (OP visit number or IP number), in the order saved,
+        ''' each with its folder (Phy_DESC), file name and description. option1 is 0 at every caller.</summary>
         Public Function GetSavedPatientImages(ByVal ptNo As String, ByVal visitNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal option1 As Integer) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM patientimage WHERE pt_no = @p0 AND (vsc_slno = @p1 OR ip_no = @p2) AND do_code = @p3 ORDER BY img_slno", ptNo, visitNo, ipNo, doCode)
         End Function
     End Class
 End Namespace
