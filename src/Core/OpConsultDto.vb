@@ -11,7 +11,7 @@ Namespace Cylaza.Sysatro.CAS.Core
         Public Property InsuranceSlNo As String
         Public Property HistoryOfComplaints As String
         Public Property OtherDiagnosis As String
-        Public Property OtherInvgst As String
+        Public Property OtherInvgst As String = ""
         Public Property OtherPrescriptionAdvices As String
         Public Property SignAuthorized As String
     End Class

@@ -23,8 +23,9 @@ Namespace Cylaza.Sysatro.CAS.Core
     Public Class PrintTableList
         Public Property PrintTables As New List(Of PrintTable)
 
+        ''' <summary>The table of this name (any case), or Nothing.</summary>
         Public Function GetPrintTable(ByVal Name As String) As PrintTable
-            Throw New NotImplementedException()
+            Return PrintTables.FirstOrDefault(Function(t) String.Equals(t.Name, Name, StringComparison.OrdinalIgnoreCase))
         End Function
     End Class
 End Namespace

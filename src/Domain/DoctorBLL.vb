@@ -15,8 +15,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return GetTable("SELECT A.*, A.do_code AS docode FROM doctor A WHERE " & Condition)
         End Function
 
+        ''' <summary>The doctor's signature image (SIG).</summary>
         Public Function GetDoctorSignature(ByVal DoCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT sig FROM doctorsignature WHERE do_code = @p0", DoCode)
         End Function
 
         Public Function GetLaserTreatmentDetails(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal HoCode As String, ByVal OpnKey As String) As DataTable

@@ -4,8 +4,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The admission with this IP number (IPD_DATE the admission date).</summary>
         Public Function Get_IPAdmissDetails(ByVal ipNo As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM ipadmission WHERE ip_no = @p0", ipNo)
         End Function
     End Class
 End Namespace

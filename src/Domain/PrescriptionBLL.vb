@@ -1,7 +1,9 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class PrescriptionBLL
+        ''' <summary>The token of the patient's appointment with the doctor on that day, or "" when none is booked.</summary>
         Public Function GetToken(ByVal doCode As String, ByVal ptNo As String, ByVal reviewDate As Date) As String
-            Throw New NotImplementedException()
+            Dim dt As DataTable = GetTable("SELECT apbk_tokenno FROM appointment WHERE apbk_doctorcode = @p0 AND pt_no = @p1 AND apbk_date = @p2::date AND apbk_tokenno IS NOT NULL ORDER BY apbk_slno LIMIT 1", doCode, ptNo, reviewDate)
+            Return If(dt.Rows.Count > 0, dt.Rows(0)(0).ToString(), "")
         End Function
 
         Public Function LoadERInfusions(ByVal opnKey As Long) As DataTable
@@ -12,12 +14,17 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>The dosage steps of the consultation's medicines with several frequencies, in their order. Callers read them by
+        ''' position: 3 dosage, 4 period, 7 frequency, 8 period type (Days/Weeks/Hours/Months), 12 remarks; and by ItemCode, VSNORDER, ExtMedCode.
+        ''' The other arguments (item code filter, language) are passed empty or as given by the callers and select nothing more.</summary>
         Public Function LoadMultiDosage(ByVal opnKey As Long, ByVal option1 As String, ByVal option2 As String, Optional ByVal option3 As String = "") As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT opnkey, itemcode, vsnorder, dosage, period, extmedcode, stepno, frequency, periodtype, " &
+                            "uom, route, dosetime, remarks FROM opmultidosage WHERE opnkey = @p0 ORDER BY vsnorder, stepno", opnKey)
         End Function
 
+        ''' <summary>The medicines prescribed in the consultation, in their order (the other arguments select nothing more).</summary>
         Public Function LoadPrescription(ByVal opnKey As Long, ByVal option1 As String, Optional ByVal option2 As String = "", Optional ByVal option3 As String = "", Optional ByVal option4 As String = "") As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT * FROM opprescription WHERE opnkey = @p0 ORDER BY itemslno", opnKey)
         End Function
     End Class
 End Namespace
