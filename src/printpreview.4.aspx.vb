@@ -228,7 +228,7 @@ Partial Class EMR_PrintPreview
                         End If
 
                         If drDiagnosis("ICD_TYPE") = 1 Then
-                            sb.AppendLine("<td style='white-space: normal;word-break: break-word;'>?")
+                            sb.AppendLine("<td style='white-space: normal;word-break: break-word;'>" + Chr(149))
                         Else
                             sb.AppendLine("<td style='white-space: normal;word-break: break-word;'> ")
                         End If
