@@ -19,8 +19,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return GetTable("SELECT description FROM consentprocedure WHERE consent_code = @p0 AND consent_type = @p1 ORDER BY description", consentCode, consentType)
         End Function
 
+        ''' <summary>The investigations the doctor ordered for the admission at discharge (columns as LoadInvestigations).</summary>
         Public Function LoadDischargeInvgst(ByVal ipNo As String, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT type, invgroup AS ""Group"", description, cpt, qty, remarks, futuredate FROM investigation WHERE ip_no = @p0 AND do_code = @p1", ipNo, doCode)
         End Function
 
         ''' <summary>The electroneurophysiology request with this code made by the doctor at this visit or admission
@@ -30,8 +31,10 @@ Namespace Cylaza.Sysatro.CAS.Domain
                             "WHERE e.pt_no = @p0 AND e.visit_no = @p1 AND e.do_code = @p2 AND e.en_code::text = @p3", ptNo, visitNo, doCode, enCode)
         End Function
 
+        ''' <summary>The investigations ordered in the consultation: Type, Group, Description, CPT, Qty, Remarks, FutureDate.
+        ''' The page asks for them all (InvestigationType.All) and filters by Type itself; the doctor is the consultation's.</summary>
         Public Function LoadInvestigations(ByVal opnKey As Long, ByVal investigationType As InvestigationDto.InvestigationType, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT type, invgroup AS ""Group"", description, cpt, qty, remarks, futuredate FROM investigation WHERE opnkey = @p0", opnKey)
         End Function
     End Class
 End Namespace

@@ -5,8 +5,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return GetTable("SELECT a.*, d.docname AS prepareddoc FROM admissionhistory a LEFT JOIN doctor d ON d.do_code = a.do_code WHERE a.pt_no = @p0 AND a.visit_no = @p1 AND (coalesce(@p2, '') = '' OR a.op_ip = @p2)", ptNo, visitNo, opIp)
         End Function
 
+        ''' <summary>Height and weight taken at the visit (OPN_HEIGHT, OPN_WEIGHT).</summary>
         Public Function GetHeightAndWeightDetails(ByVal visitSlNo As String, ByVal ptNo As String, ByVal doCode As String) As DataTable
-            Throw New NotImplementedException()
+            Return GetTable("SELECT opn_height, opn_weight FROM opheightweight WHERE visitslno = @p0 AND pt_no = @p1 AND do_code = @p2", visitSlNo, ptNo, doCode)
         End Function
 
         ''' <summary>The outpatient consultation with this key.</summary>
@@ -14,8 +15,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE opnkey = @p0::bigint", opnKey))
         End Function
 
+        ''' <summary>The patient's consultation with the doctor at this visit, or an empty one.</summary>
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
-            Throw New NotImplementedException()
+            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE visitslno = @p0 AND patientno = @p1 AND doctorcode = @p2 ORDER BY opnkey DESC LIMIT 1", visitNo, ptNo, doCode))
         End Function
 
         ''' <summary>The images this doctor saved for the patient at this visit (OP visit number or IP number), in the order saved,
