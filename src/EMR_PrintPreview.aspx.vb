@@ -17,9 +17,8 @@ Partial Class EMR_PrintPreview
         Dim ReturnVal As String = String.Empty
 
         Dim Converter As New RtfToHtml.Converter
-        ' This is seeded from the tick count, so two converters created in the same tick draw the
-        ' same numbers. The time part of the new names still differs between them.
-        Dim r As New Random(My.Computer.Clock.TickCount)
+        ' One generator for the page, so fragments converted within the same tick still draw different numbers.
+        Static r As New Random()
         ReturnVal = Converter.ConvertString(input)
 
         'the code is added to remove extra margin from the print preview
@@ -55,10 +54,10 @@ Partial Class EMR_PrintPreview
     End Function
 
     ''' <summary>
-    ''' Returns the text unchanged.
+    ''' Returns the text with each line break written as a &lt;br /&gt;.
     ''' </summary>
     Public Function NL2BR(ByVal someText As String) As String
-        Dim res As String = someText
+        Dim res As String = someText.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
         Return res
     End Function
 

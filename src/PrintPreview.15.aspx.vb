@@ -105,7 +105,7 @@ Partial Class EMR_PrintPreview
             strHtml = strHtml.Replace("[Head]", "Radiology Order")
             Dim PrintDate As Date
             dtScheduleItem = objLabBll.GetSavedData(Request("pt_no"), Request("VisitNo"), Request("DoCode"), Nothing)
-            dtScheduleItem = dtScheduleItem.Select("", "Vsd_date").CopyToDataTable()
+            dtScheduleItem = New DataView(dtScheduleItem, "", "Vsd_date", DataViewRowState.CurrentRows).ToTable()
             objGenFunction.ConvertToDate(Request("VisitDate"), PrintDate, "dd/MM/yyyy")
             Dim PrevDate As Date
             If dtScheduleItem.Rows.Count > 0 Then

@@ -1,7 +1,8 @@
 ' Small working replacement for the commercial RTF-to-HTML converter the page calls
 ' (SautinSoft.RtfToHtml.Converter), which no package registry serves. It reads groups, control
 ' words, \par, \tab, \'hh and \uN, skips the font, colour, style and info tables, and returns
-' the text as HTML paragraphs.
+' the text as HTML paragraphs in a whole HTML document (a <style type="text/css"> head and a <body>),
+' as the page reads it.
 Imports System.Text
 
 Namespace SautinSoft.RtfToHtml
@@ -10,7 +11,7 @@ Namespace SautinSoft.RtfToHtml
 
         Public Function ConvertString(ByVal Rtf As String) As String
             If Rtf Is Nothing Then Return ""
-            If Not Rtf.TrimStart().StartsWith("{\rtf") Then Return "<p>" & HttpUtility.HtmlEncode(Rtf) & "</p>"
+            If Not Rtf.TrimStart().StartsWith("{\rtf") Then Return Document("<p>" & HttpUtility.HtmlEncode(Rtf) & "</p>")
             Dim html As New StringBuilder("<p>")
             Dim skipDepth As New Stack(Of Boolean)
             Dim skipping As Boolean = False
@@ -49,7 +50,7 @@ Namespace SautinSoft.RtfToHtml
                         If skipping Then Continue While
                         Select Case word
                             Case "par", "line"
-                                html.Append(If(word = "par", "</p>" & vbLf & "<p>", "<br />"))
+                                html.Append(If(word = "par", "</p><p>", "<br />"))
                             Case "tab"
                                 html.Append("&nbsp;&nbsp;&nbsp;&nbsp;")
                             Case "u"
@@ -77,7 +78,11 @@ Namespace SautinSoft.RtfToHtml
                 End If
             End While
             html.Append("</p>")
-            Return html.ToString().Replace("<p></p>", "")
+            Return Document(html.ToString().Replace("<p></p>", ""))
+        End Function
+
+        Private Shared Function Document(ByVal Body As String) As String
+            Return "<html><head><style type=""text/css"">p { margin: 0; }</style></head><body>" & Body & "</body></html>"
         End Function
     End Class
 End Namespace

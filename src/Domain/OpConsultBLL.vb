@@ -13,7 +13,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
 
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
-            Throw New NotImplementedException()
+            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE visitslno = @p0 AND patientno = @p1 AND doctorcode = @p2", visitNo, ptNo, doCode))
         End Function
 
         Public Function GetSavedPatientImages(ByVal ptNo As String, ByVal visitNo As String, ByVal ipNo As String, ByVal doCode As String, ByVal option1 As Integer) As DataTable
