@@ -47,11 +47,15 @@ Public Class LabRadiologyTests
         Sql("INSERT INTO labsemen (bmc_slno, bmc_cnt, colour, volume, act_motle_first, normal_forms, pus_cells, abs_sperm_normal) VALUES (@p0, 9, 'Greyish', '2.5 ml', '55%', '40%', '1-2', '>39')", s)
         Sql("INSERT INTO laburinemicro VALUES (@p0, 10, '3-4', '1-2', 'Few', 'Oxalate', 'No cast', 'No parasite', 'Urine ok')", s)
         Sql("INSERT INTO labcytology VALUES (@p0, 11, 'CYT', 'Pap smear', 'NILM cytology')", s)
+        Dim ins As String = NewKey("I")
+        Sql("INSERT INTO insurance (ins_slno, pt_no, policynumber, insurancememberid) VALUES (@p0, @p1, 'POL-9', '')", ins, ptNo)
+        Sql("INSERT INTO opconsult (opnkey, visitslno, patientno, doctorcode, insuranceslno) VALUES (@p0, 'V1', @p1, @p2, @p3)", CLng(DateTime.UtcNow.Ticks Mod 2000000000L), ptNo, doCode, ins)
 
         Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=LAB&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit)
         Dim text As String = PlainText(html)
         Assert.Contains("Dora Labtest", html)
         Assert.Contains("Ravi Path MD", text)
+        Assert.Contains("Member ID POL-9", text)
         Assert.Contains("IMM test Positive Negative (NR) Borderline 1 - 5 verified IMM", text)
         For Each part As String In {"Specimen#: Skin piece", "LAB-42", "Left arm", "Lump", "Lipoma?", "2 cm grey", "Fat cells", "Benign lipoma", "No malignancy",
                                     "Footer Note: Histo footer note Addendum: Histo addendum",
