@@ -1,3 +1,6 @@
+Imports System.Net
+Imports Npgsql
+
 Public Class PatientRecordTests
     Private Shared Function NewPatient(ByVal name As String) As String
         Dim ptNo As String = NewKey("PT")
@@ -65,5 +68,46 @@ Public Class PatientRecordTests
         Assert.Contains("Chest X-ray Document Date:04/03/2021", PlainText(html))
         Assert.Contains("Resting ECG", html)
         Assert.DoesNotContain("Old scan", html)
+    End Sub
+
+    <Fact>
+    Public Sub PatientFilePrintsTheChosenFilesWithTheConsultationsComplaintsDiagnosisAndPlan()
+        Dim ptNo As String = NewPatient("HAL FILED")
+        Dim phyNo As String = NewKey("PF")
+        Dim visitNo As String = NewKey("V")
+        Dim key As Long = DateTime.UtcNow.Ticks Mod 1000000000L
+        Dim webPath As String
+        Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=emr;Username=emr;Password=emr"),
+              cmd As New NpgsqlCommand("INSERT INTO hospitalsettings (mh_code, webimagepath) VALUES ('TH', '/PatientImages') " &
+                                       "ON CONFLICT (mh_code) DO UPDATE SET webimagepath = COALESCE(hospitalsettings.webimagepath, EXCLUDED.webimagepath) RETURNING webimagepath", con)
+            con.Open()
+            webPath = CStr(cmd.ExecuteScalar())
+        End Using
+        Dim folder As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../web", webPath.TrimStart("/"c), "PatientFiles", ptNo, "Box 7"))
+        IO.Directory.CreateDirectory(folder)
+        Try
+            IO.File.WriteAllText(IO.Path.Combine(folder, "referral.txt"), "referral letter")
+            IO.File.WriteAllText(IO.Path.Combine(folder, "consent.txt"), "signed consent")
+            Sql("INSERT INTO doctor (do_code, docname) VALUES ('TESTDOC', 'Test Doctor') ON CONFLICT DO NOTHING")
+            Sql("INSERT INTO phyfile VALUES (@p0, 'Box 7')", phyNo)
+            Sql("INSERT INTO patientfile VALUES (@p0, @p1, @p2, NULL, 'referral.txt', 'Referral letter', '2024-01-05'), (@p0 + 1, @p1, @p2, NULL, 'consent.txt', 'Signed consent', NULL)", CInt(key), ptNo, phyNo)
+            Sql("INSERT INTO opconsult (opnkey, visitslno, patientno, doctorcode) VALUES (@p0, @p1, @p2, 'TESTDOC')", key, visitNo, ptNo)
+            Sql("INSERT INTO compexam VALUES (@p1, @p0, 1, 'Cough', 'dry', 3, 0), (@p2, @p0, 8, 'Treatment Plan', 'Rest and fluids', 0, 0)", CInt(key), NewKey("CE"), NewKey("CE"))
+            Sql("INSERT INTO diagnosis VALUES (@p0, @p1, @p2, 1, 1, 'J20', 'Acute bronchitis')", NewKey("DG"), ptNo, CInt(key))
+            Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=PATIENTFILE&DoCode=TESTDOC&PT_NO=" & ptNo & "&VisitNo=" & visitNo & "&physlno=" & phyNo & "&imgCode=" & key & "-" & key + 1)
+            Dim text As String = PlainText(html)
+            Assert.Contains("Referral letter Document Date:05/01/2024", text)
+            Assert.Contains("Signed consent", text)
+            Assert.Contains("Cough (3 Days) dry", text)
+            Assert.Contains("Principal Diagnosis J20 - Acute bronchitis", text)
+            Assert.Contains("Treatment Plan Rest and fluids", text)
+            Dim src As String = webPath & "/PatientFiles/" & ptNo & "/Box 7/consent.txt"
+            Assert.Contains("src='" & src & "'", html)
+            Using response As HttpWebResponse = Send(src)
+                Assert.Equal(HttpStatusCode.OK, response.StatusCode)
+            End Using
+        Finally
+            IO.Directory.Delete(IO.Path.GetDirectoryName(folder), True)
+        End Try
     End Sub
 End Class
