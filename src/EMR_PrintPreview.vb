@@ -1380,7 +1380,7 @@ Partial Class EMR_PrintPreview
                     'GYNAECOLOGY
                     If dtSearch IsNot Nothing AndAlso dtSearch.Rows.Count > 0 Then
                         With dtSearch
-                            strGYN = strGYN + "<tr>"
+                            strGYN = "<tr>"
                             strGYN = strGYN + "<td>"
                             strGYN = strGYN + "                       <div class='SubText'>"
                             strGYN = strGYN + "                           GYNAECOLOGY</div>"
@@ -1600,7 +1600,7 @@ Partial Class EMR_PrintPreview
                 Gen.ConvertToDate(Request("Fromdate"), dInfFromDate, "dd/MM/yyyy")
                 Gen.ConvertToDate(Request("Todate"), dInfToDate, "dd/MM/yyyy")
                 dtOPDetails = infertility.GetInfertilityDatabyDate(Request("pt_no"), dInfFromDate, dInfToDate, Request("DoCode"))
-            ElseIf Request("EntryFrom") = "SHOWALL" Then
+            ElseIf Request("CallFrom") = "SHOWALL" Then
                 dtOPDetails = infertility.GetInfertilityDatabyDate(Request("pt_no"), Nothing, Nothing, Request("DoCode"))
             Else
                 dtOPDetails = infertility.GetInfertilityData(Request("pt_no"), Request("VisitNo"), Request("opn_key"), Request("DoCode"))
@@ -1610,8 +1610,8 @@ Partial Class EMR_PrintPreview
 
                 strInfert = strInfert + "<div class='SubText'>INFERTILITY</div>"
                 For dtOP As Integer = 0 To dtOPDetails.Rows.Count - 1
-                    If Request("EntryFrom") = "RANGEWISE" Or Request("EntryFrom") = "SHOWALL" Then
-                        sb.AppendLine("<br/><br/><div class='SubText'> " & If(IsDBNull(dtOPDetails.Rows(dtOP)("VSD_DATE")), "", CType(dtOPDetails.Rows(dtOP)("VSD_DATE"), Date).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />")
+                    If Request("CallFrom") = "RANGEWISE" Or Request("CallFrom") = "SHOWALL" Then
+                        strInfert = strInfert + "<br/><br/><div class='SubText'> " & If(IsDBNull(dtOPDetails.Rows(dtOP)("VSD_DATE")), "", CType(dtOPDetails.Rows(dtOP)("VSD_DATE"), Date).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />"
                     End If
 
                     strInfert = strInfert + "   <div id='divInfertility' style='width: 100%; padding: 10px;"
