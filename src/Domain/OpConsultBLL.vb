@@ -15,9 +15,11 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE opnkey = @p0::bigint", opnKey))
         End Function
 
-        ''' <summary>The patient's consultation with the doctor at this visit, or an empty one.</summary>
+        ''' <summary>The consultation of this visit of the patient (with this doctor, when given); an empty Dto when
+        ''' there is none. option1 is "N" for every caller.</summary>
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal ptNo As String, ByVal doCode As String, Optional ByVal option1 As String = "N") As OpConsultDto
-            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE visitslno = @p0 AND patientno = @p1 AND doctorcode = @p2 ORDER BY opnkey DESC LIMIT 1", visitNo, ptNo, doCode))
+            Return ToDto(Of OpConsultDto)(GetTable("SELECT * FROM opconsult WHERE visitslno = @p0 AND patientno = @p1 AND (COALESCE(@p2, '') = '' OR doctorcode = @p2) " &
+                                                   "ORDER BY opnkey DESC LIMIT 1", visitNo, ptNo, doCode))
         End Function
 
         ''' <summary>The images this doctor saved for the patient at this visit (OP visit number or IP number), in the order saved,
