@@ -483,9 +483,9 @@ CREATE TABLE dynpagedata (
 CREATE TABLE IF NOT EXISTS ipadmission (
     ip_no text PRIMARY KEY,
     pt_no text NOT NULL,
-    ipd_date timestamp,
     nsc_desc text,
-    bdc_no text
+    bdc_no text,
+    ipd_date timestamp
 );
 
 CREATE TABLE visitrequest (

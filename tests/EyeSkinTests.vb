@@ -1,5 +1,4 @@
 Imports System.Net
-Imports Npgsql
 
 Public Class EyeSkinTests
     Private Shared ReadOnly Rnd As New Random()
@@ -131,13 +130,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub GraphicalAssessmentShowsTheImagesSavedAtTheVisit()
         Dim k As String() = PatientAndDoctor("GIA GRAPHIC")
-        Dim webPath As String
-        Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=emr;Username=emr;Password=emr"),
-              cmd As New NpgsqlCommand("INSERT INTO hospitalsettings (mh_code, webimagepath) VALUES ('TH', '/PatientImages') " &
-                                       "ON CONFLICT (mh_code) DO UPDATE SET webimagepath = COALESCE(hospitalsettings.webimagepath, EXCLUDED.webimagepath) RETURNING webimagepath", con)
-            con.Open()
-            webPath = CStr(cmd.ExecuteScalar())
-        End Using
+        Dim webPath As String = WebImagePath()
         Dim folder As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../web", webPath.TrimStart("/"c), k(0)))
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "Skin"))
         Try

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports Npgsql
 
 Public Class PatientRecordTests
     Private Shared Function NewPatient(ByVal name As String) As String
@@ -76,13 +75,7 @@ Public Class PatientRecordTests
         Dim phyNo As String = NewKey("PF")
         Dim visitNo As String = NewKey("V")
         Dim key As Long = DateTime.UtcNow.Ticks Mod 1000000000L
-        Dim webPath As String
-        Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=emr;Username=emr;Password=emr"),
-              cmd As New NpgsqlCommand("INSERT INTO hospitalsettings (mh_code, webimagepath) VALUES ('TH', '/PatientImages') " &
-                                       "ON CONFLICT (mh_code) DO UPDATE SET webimagepath = COALESCE(hospitalsettings.webimagepath, EXCLUDED.webimagepath) RETURNING webimagepath", con)
-            con.Open()
-            webPath = CStr(cmd.ExecuteScalar())
-        End Using
+        Dim webPath As String = WebImagePath()
         Dim folder As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../web", webPath.TrimStart("/"c), "PatientFiles", ptNo, "Box 7"))
         IO.Directory.CreateDirectory(folder)
         Try

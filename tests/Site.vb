@@ -24,6 +24,16 @@ Public Module Site
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function
 
+    ''' <summary>The test hospital's WebImagePath setting (set to /PatientImages when it has none).</summary>
+    Public Function WebImagePath() As String
+        Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=emr;Username=emr;Password=emr"),
+              cmd As New NpgsqlCommand("INSERT INTO hospitalsettings (mh_code, webimagepath) VALUES ('TH', '/PatientImages') " &
+                                       "ON CONFLICT (mh_code) DO UPDATE SET webimagepath = COALESCE(hospitalsettings.webimagepath, EXCLUDED.webimagepath) RETURNING webimagepath", con)
+            con.Open()
+            Return CStr(cmd.ExecuteScalar())
+        End Using
+    End Function
+
     Public Function Send(ByVal path As String, Optional ByVal signIn As Boolean = True, Optional ByVal method As String = "GET", Optional ByVal body As String = Nothing, Optional ByVal contentType As String = "application/x-www-form-urlencoded") As HttpWebResponse
         If signIn Then EnsureSignedIn()
         Dim request As HttpWebRequest = CType(WebRequest.Create(BaseUrl & path), HttpWebRequest)
