@@ -10,7 +10,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return GetTable("SELECT * FROM antenatalnotes WHERE (@p0::bigint = 0 OR opn_key = @p0::bigint) AND (COALESCE(@p1, '') = '' OR pt_no = @p1) " &
                             "AND (COALESCE(@p2, '') = '' OR do_code = @p2) AND (@p3::date IS NULL OR ant_date >= @p3::date) AND (@p4::date IS NULL OR ant_date <= @p4::date) " &
                             "ORDER BY ant_date, opn_key",
-                            opnKey, ptNo, doCode, If(fromDate = Date.MinValue, Nothing, CObj(fromDate)), If(toDate = Date.MinValue, Nothing, CObj(toDate)))
+                            opnKey, ptNo, doCode, fromDate, toDate)
         End Function
 
         ''' <summary>The patient's previous pregnancies entered at the visit with this key (all of them for key 0),

@@ -3,7 +3,7 @@ Imports Npgsql
 
 Namespace Cylaza.Sysatro.CAS.Domain
     ''' <summary>Runs the BLL classes' queries on the hospital database (connection string "EMR" in web.config).
-    ''' Values always go in as parameters @p0, @p1 ... in the order given.</summary>
+    ''' Values always go in as parameters @p0, @p1 ... in the order given; an empty date as NULL.</summary>
     Friend Module DataAccess
         Private Function Connect() As NpgsqlConnection
             Dim con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("EMR").ConnectionString)
@@ -15,6 +15,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Dim cmd As New NpgsqlCommand(sql, con)
             For i As Integer = 0 To args.Length - 1
                 Dim value As Object = args(i)
+                ' An empty date (Date.MinValue, what Nothing gives a Date) goes in as NULL.
+                If TypeOf value Is Date AndAlso CDate(value) = Date.MinValue Then value = Nothing
                 If value Is Nothing OrElse IsDBNull(value) OrElse TypeOf value Is Byte() Then
                     cmd.Parameters.AddWithValue("p" & i, If(value, DBNull.Value))
                 Else

@@ -12,7 +12,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         Public Function GetGynacDataByDate(ByVal ptNo As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal doCode As String) As DataTable
             Return GetTable("SELECT * FROM gynecology WHERE pt_no = @p0 AND (@p1::date IS NULL OR vsd_date >= @p1::date) AND (@p2::date IS NULL OR vsd_date <= @p2::date) " &
                             "AND (COALESCE(@p3, '') = '' OR do_code = @p3) ORDER BY vsd_date, opn_key",
-                            ptNo, If(fromDate = Date.MinValue, Nothing, CObj(fromDate)), If(toDate = Date.MinValue, Nothing, CObj(toDate)), doCode)
+                            ptNo, fromDate, toDate, doCode)
         End Function
 
         ''' <summary>The name of the marital status with this code; DBNull when there is none.</summary>
