@@ -137,7 +137,7 @@ Public Class CertificateTests
 
     Private Shared Function NewConsent(ByRef ptNo As String, ByRef doCode As String, ByVal ipNo As String) As Long
         ptNo = NewPatientAndDoctor("IRIS TESTER", doCode)
-        Dim code As Long = DateTime.UtcNow.Ticks Mod 1000000000000L
+        Dim code As Long = NewNumber()
         Sql("INSERT INTO consent VALUES (@p0, @p1, @p2, @p3, 'Knee surgery under GA', @p3, '2024-03-12 09:00')", code, ptNo, ipNo, doCode)
         Sql("INSERT INTO consentprocedure VALUES (@p0, 'S', 'Arthroscopy'), (@p0, 'S', 'Meniscectomy'), (@p0, 'A', 'Anaesthesia')", code)
         Return code

@@ -122,20 +122,15 @@ Public Class ConsultationPrintTests
         Next
     End Sub
 
-    Private Shared Function Hmac(ByVal message As String) As String
-        Using h As New Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
-            Return Convert.ToBase64String(h.ComputeHash(Text.Encoding.UTF8.GetBytes(message))).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
-        End Using
-    End Function
 
     <Fact>
     Public Sub ApiFormsPrintOnlyWithTheRightSessionHashAndAHospitalWithPortalSettings()
         Dim v As Visit = NewVisit()
         For Each api As String() In New String()() {New String() {"APIPRESCRIPTIONDET", v.Opn.ToString(), "Paracetamol"}, New String() {"INVESTIGATIONDETAPI&Type=All&IncludeDiag=false&IncludePresc=false", v.Opn.ToString(), "Chest X-Ray"}, New String() {"CERTIFICATEPRINTAPI", v.Cert, "Fit to resume work"}}
             Dim path As String = v.Query(api(0)) & "&HoCode=TH&Session="
-            Assert.Contains(api(2), GetPage(path & Hmac(v.Pt & api(1)), signIn:=False))
-            Assert.StartsWith("Authentication failed", GetPage(path & Hmac(v.Pt & "x"), signIn:=False))
-            Assert.DoesNotContain(api(2), GetPage(path.Replace("HoCode=TH", "HoCode=" & NewKey("H")) & Hmac(v.Pt & api(1)), signIn:=False))
+            Assert.Contains(api(2), GetPage(path & ApiSession(v.Pt & api(1)), signIn:=False))
+            Assert.StartsWith("Authentication failed", GetPage(path & ApiSession(v.Pt & "x"), signIn:=False))
+            Assert.DoesNotContain(api(2), GetPage(path.Replace("HoCode=TH", "HoCode=" & NewKey("H")) & ApiSession(v.Pt & api(1)), signIn:=False))
         Next
     End Sub
 

@@ -1,7 +1,6 @@
 Imports System.Net
 
 Public Class EyeSkinTests
-    Private Shared ReadOnly Rnd As New Random()
 
     ''' <summary>A new patient and a new doctor; returns {ptNo, doCode, visitNo}.</summary>
     Private Shared Function PatientAndDoctor(ByVal name As String) As String()
@@ -11,11 +10,6 @@ Public Class EyeSkinTests
         Return keys
     End Function
 
-    Private Shared Function NewCode() As Long
-        SyncLock Rnd
-            Return 100000000000L + CLng(Rnd.NextDouble() * 800000000000L)
-        End SyncLock
-    End Function
 
     ''' <summary>An eye examination of the visit: right distance +1.25/-0.50 x 90, old layout right near 1.50 with no sign.</summary>
     Private Shared Sub EyeExam(ByVal k As String(), ByVal code As Long, ByVal advice As String)
@@ -29,7 +23,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub SpectaclePrescriptionPrintsTheVisitsRefraction()
         Dim k As String() = PatientAndDoctor("EVE OPTIC")
-        EyeExam(k, NewCode(), "Wear always")
+        EyeExam(k, NewNumber(), "Wear always")
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=SPECTACLEPRESCRIPTION&OPIP=OP&pt_no=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Name Ms. EVE OPTIC", text)
         Assert.Contains("Right distance +1.25 -0.50 90&#176; 6/6 Right near +2.00 (Add)", text)
@@ -41,7 +35,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub OldSpectaclePrescriptionPrintsSignsAndRemarksAndAddOnlyForASignedNearValue()
         Dim k As String() = PatientAndDoctor("EVE OLDLAYOUT")
-        EyeExam(k, NewCode(), "Recheck")
+        EyeExam(k, NewNumber(), "Recheck")
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=SPECTACLEPRESCRIPTIONOLD&OPIP=OP&pt_no=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Right distance +1.25 -0.50 90&#176; 6/6 Right near 1.50 -0.50 90&#176; ", text)
         Assert.Contains("Left near +2.00 (Add)", text)
@@ -51,7 +45,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub AnOPPrintTakesTheVisitsLatestExaminationAndAnIPPrintTheOneItsEyeCodeNames()
         Dim k As String() = PatientAndDoctor("EVE TWICE")
-        Dim first As Long = NewCode()
+        Dim first As Long = NewNumber()
         EyeExam(k, first, "First advice")
         EyeExam(k, first + 1, "Second advice")
         Dim path As String = "/EMR/PrintPreview.aspx?Page=SPECTACLEPRESCRIPTION&pt_no=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)
@@ -64,7 +58,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub EyeExamSummaryPrintsThePatientAndTheOldLayoutExaminationUnderTheDefaultDoctorLabel()
         Dim k As String() = PatientAndDoctor("EVE SUMMARY")
-        EyeExam(k, NewCode(), "Summary advice")
+        EyeExam(k, NewNumber(), "Summary advice")
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMSUMMARY&er=1&Type=OP&VisitDate=01/02/2024&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Emergency Record Patient ID " & k(0) & " Name Eve Summary", text)
         Assert.Contains("Visit date 01/02/2024", text)
@@ -76,7 +70,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub EyeExaminSummaryPrintsTheExaminationUnderTheDoctorsOwnLabel()
         Dim k As String() = PatientAndDoctor("EVE EXAMIN")
-        EyeExam(k, NewCode(), "Examin advice")
+        EyeExam(k, NewNumber(), "Examin advice")
         Sql("INSERT INTO doctorsettings (do_code, defaultdoclabel) VALUES (@p0, 'Optometrist')", k(1))
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMINSUMMARY&VisitDate=01/02/2024&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Patient Treatment Summary Patient ID " & k(0), text)
@@ -105,7 +99,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub LaserHairRemovalPrintsTheRecordTheMedicinesTakenAndTheSessions()
         Dim k As String() = PatientAndDoctor("LIA LASER")
-        LaserRecord(k, NewCode(), "3 sessions in 2023")
+        LaserRecord(k, NewNumber(), "3 sessions in 2023")
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=LASERHAIRREMOVAL&opnkey=&PT_NO=" & k(0) & "&visitno=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Earlier Session Taken 3 sessions in 2023 Last Session Taken March 2024 H/O Herpes Simplex Once, 2019 H/O Keloidal Tendency None", text)
         Assert.Contains("Pregnancy: No Bleeding Abnormality: Yes Psoriasis: No H/O Diabetes : Stable", text)
@@ -117,7 +111,7 @@ Public Class EyeSkinTests
     <Fact>
     Public Sub LaserHairRemovalWithAnOpnKeyPrintsThatConsultationAndAVisitWithNoRecordPrintsNothing()
         Dim k As String() = PatientAndDoctor("LIA TWICE")
-        Dim first As Long = NewCode()
+        Dim first As Long = NewNumber()
         LaserRecord(k, first, "Record one")
         LaserRecord(k, first + 1, "Record two")
         Dim text As String = GetPage("/EMR/PrintPreview.aspx?Page=LASERHAIRREMOVAL&opnkey=" & (first + 1) & "&PT_NO=" & k(0) & "&visitno=" & k(2) & "&DoCode=" & k(1))

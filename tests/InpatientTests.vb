@@ -13,10 +13,6 @@ Public Class InpatientTests
         End Property
     End Class
 
-    Private Shared Function NewNumber() As Integer
-        Return New Random(Guid.NewGuid().GetHashCode()).Next(1000000, Integer.MaxValue)
-    End Function
-
     ''' <summary>A patient admitted on 01/03/2024 by a doctor, with one consultation (and its other advice) unless told otherwise.</summary>
     Private Shared Function Admit(ByVal advice As String, Optional ByVal consult As Boolean = True) As Stay
         Dim s As New Stay()

@@ -16,11 +16,6 @@ Public Class LabRadiologyTests
             "VALUES (@p0, @p1, @p2, @p3, @p3, @p3 || ' test', @p3 || ' test', @p4, 'G' || @p2, @p3 || ' group', @p2, @p3 || ' set', '2024-03-05 10:00', '2024-03-05', 'verified ' || @p3)", ptNo, slNo, cnt, code, kind)
     End Sub
 
-    Private Shared Function Hmac(ByVal message As String) As String
-        Using h As New System.Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
-            Return Convert.ToBase64String(h.ComputeHash(Text.Encoding.UTF8.GetBytes(message))).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
-        End Using
-    End Function
 
     <Fact>
     Public Sub LabPrintsEveryKindOfResult()
@@ -49,7 +44,7 @@ Public Class LabRadiologyTests
         Sql("INSERT INTO labcytology VALUES (@p0, 11, 'CYT', 'Pap smear', 'NILM cytology')", s)
         Dim ins As String = NewKey("I")
         Sql("INSERT INTO insurance (ins_slno, pt_no, policynumber, insurancememberid) VALUES (@p0, @p1, 'POL-9', '')", ins, ptNo)
-        Sql("INSERT INTO opconsult (opnkey, visitslno, patientno, doctorcode, insuranceslno) VALUES (@p0, 'V1', @p1, @p2, @p3)", CLng(DateTime.UtcNow.Ticks Mod 2000000000L), ptNo, doCode, ins)
+        Sql("INSERT INTO opconsult (opnkey, visitslno, patientno, doctorcode, insuranceslno) VALUES (@p0, 'V1', @p1, @p2, @p3)", NewNumber(), ptNo, doCode, ins)
 
         Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=LAB&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit)
         Dim text As String = PlainText(html)
@@ -95,12 +90,12 @@ Public Class LabRadiologyTests
         LabTest(ptNo, s, 1, "GLU", "N")
         Sql("UPDATE labresult SET tsn_result = 93 WHERE bmc_slno = @p0", s)
         Dim path As String = "/EMR/PrintPreview.aspx?Page=LABPRINTPREVIEW&HoCode=" & ho & "&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit & "&Session="
-        Dim text As String = PlainText(GetPage(path & Hmac(ptNo), signIn:=False))
+        Dim text As String = PlainText(GetPage(path & ApiSession(ptNo), signIn:=False))
         Assert.Contains("Portal Hospital", text)
         Assert.Contains("Dora Labtest", text)
         Assert.Contains("GLU test 93", text)
         Assert.Contains("Portal User", text)
-        Assert.DoesNotContain("Dora Labtest", GetPage(path & Hmac(ptNo & "X"), signIn:=False))
+        Assert.DoesNotContain("Dora Labtest", GetPage(path & ApiSession(ptNo & "X"), signIn:=False))
     End Sub
 
     ''' <summary>Two scans of the patient: an RTF chest X-ray on 4 March 2024 (bill serial 1) and an HTML ultrasound on 5 March (serial 2).</summary>

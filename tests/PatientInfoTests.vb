@@ -31,7 +31,7 @@ Public Class PatientInfoTests
     <Fact>
     Public Sub PatientInfoFromAnAppointmentPrintsTheBookingAndTheVisitPatientsInsurances()
         Dim ptNo As String = PatientWithTwoInsurances("CAROL TESTER")
-        Dim serial As Long = CLng(DateTime.UtcNow.Ticks Mod 1000000000000L)
+        Dim serial As Long = NewNumber()
         Sql("INSERT INTO appointment (apbk_slno, apbk_localhospitalcode, apbk_ptname, apbk_ptaddress, apbk_ptphone, apbk_ptmobile, sex, pt_no) " &
             "VALUES (@p0, 'TH', 'CAROL BOOKED', '2 Booking Lane', '111', '222', 'F', @p1)", serial, ptNo)
         Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=PATIENTINFOFROM&AppSerial=" & serial & "&AppLhCode=TH")

@@ -40,7 +40,7 @@ Public Class PatientRecordTests
         Dim ptNo As String = NewPatient("FAY DYNAMIC")
         Dim pageType As String = NewKey("PG")
         Dim entry As String = NewKey("IC")
-        Dim first As Integer = CInt(DateTime.UtcNow.Ticks Mod 100000000) * 10
+        Dim first As Integer = NewNumber()
         Sql("INSERT INTO dynpagecontrol VALUES (@p0, @p1, NULL, 'NEWDIV', 'Social history'), (@p0 + 1, @p1, @p0, 'TEXT', 'Smoker'), (@p0 + 2, @p1, @p0, 'TEXT', 'Alcohol')", first, pageType)
         Sql("INSERT INTO dynpagedata VALUES (@p0, @p1 + 1, 'Ten a day'), (@p0, @p1 + 2, 'Never')", entry, first)
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EMR_DYNAMICPAGEPRINT&PageFor=OP&PAGENAME=History&PageAction=Consultation&UserName=nurse&EntDate=01/01/2024&PT_NO=" &
@@ -58,7 +58,7 @@ Public Class PatientRecordTests
     Public Sub DischargeSummaryFilePrintsOnlyTheChosenFiles()
         Dim ptNo As String = NewPatient("GUS FILED")
         Dim dsNo As String = NewKey("DS")
-        Dim id As Integer = CInt(DateTime.UtcNow.Ticks Mod 100000000) * 10
+        Dim id As Integer = NewNumber()
         Sql("INSERT INTO doctor (do_code, docname) VALUES ('TESTDOC', 'Test Doctor') ON CONFLICT DO NOTHING")
         Sql("INSERT INTO patientfile VALUES (@p0, @p1, NULL, @p2, 'xray.png', 'Chest X-ray', '2021-03-04'), (@p0 + 1, @p1, NULL, @p2, 'ecg.png', 'Resting ECG', NULL), " &
             "(@p0 + 2, @p1, NULL, @p2, 'old.png', 'Old scan', NULL)", id, ptNo, dsNo)
@@ -74,7 +74,7 @@ Public Class PatientRecordTests
         Dim ptNo As String = NewPatient("HAL FILED")
         Dim phyNo As String = NewKey("PF")
         Dim visitNo As String = NewKey("V")
-        Dim key As Long = DateTime.UtcNow.Ticks Mod 1000000000L
+        Dim key As Long = NewNumber()
         Dim webPath As String = WebImagePath()
         Dim folder As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../web", webPath.TrimStart("/"c), "PatientFiles", ptNo, "Box 7"))
         IO.Directory.CreateDirectory(folder)

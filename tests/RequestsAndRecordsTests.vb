@@ -4,9 +4,6 @@ Imports System.Net
 Public Class RequestsAndRecordsTests
     Private Const Tick As String = "&#10004;"
 
-    Private Shared Function Serial() As Long
-        Return BitConverter.ToInt64(Guid.NewGuid().ToByteArray(), 0) And &HFFFFFFFFFFFFL
-    End Function
 
     ''' <summary>A patient with an admission (returned in ipNo) and two doctors (returned in doctors).</summary>
     Private Shared Function Patient(ByRef ipNo As String, ByRef doctors As String()) As String
@@ -25,7 +22,7 @@ Public Class RequestsAndRecordsTests
     End Function
 
     Private Shared Function ReferenceRequest(ByVal ptNo As String, ByVal doctors As String(), ByVal reply As String) As Long
-        Dim slNo As Long = Serial()
+        Dim slNo As Long = NewNumber()
         Sql("INSERT INTO visitrequest VALUES (@p0, @p1, @p2, 'OP', @p3, 'U', 'Please review headaches', '2024-03-05', '2024-03-06 14:15', @p4)",
             slNo, ptNo, doctors(0), doctors(1), If(reply, CObj(DBNull.Value)))
         Return slNo
@@ -61,7 +58,7 @@ Public Class RequestsAndRecordsTests
     Public Sub ElectroNeurophysiologyForAnAdmissionPrintsTheRequestFiledUnderItsIPNumber()
         Dim ipNo As String = Nothing, doctors As String() = Nothing
         Dim ptNo As String = Patient(ipNo, doctors)
-        Dim enCode As Long = Serial()
+        Dim enCode As Long = NewNumber()
         Sql("INSERT INTO electroneuro (en_code, pt_no, visit_no, do_code, pat_type, medication, diagnosis, nerve2, nerve7, poten1, eeg) " &
             "VALUES (@p0, @p1, @p2, @p3, 'I', 'Pregabalin 75mg', 'Peripheral neuropathy', 'Y', 'Y', 'N', 'Y')", enCode, ptNo, ipNo, doctors(0))
         Dim text As String = Print("Page=ELECTRONEURO&PT_NO=" & ptNo & "&DoCode=" & doctors(0) & "&IPNo=" & ipNo & "&encode=" & enCode)
@@ -78,7 +75,7 @@ Public Class RequestsAndRecordsTests
     Public Sub MRIRequestFormPrintsTheRequestAndItsStudiesByType()
         Dim ipNo As String = Nothing, doctors As String() = Nothing
         Dim ptNo As String = Patient(ipNo, doctors)
-        Dim slNo As Long = Serial()
+        Dim slNo As Long = NewNumber()
         Sql("INSERT INTO mrirequest VALUES (@p0, @p1, @p2, 'V1', 'Suspected disc prolapse', 'Back pain', '2024-03-05', '2024-03-04', '2024-03-10 10:00', 'Y', 'Whole spine screening')", slNo, ptNo, doctors(0))
         Sql("INSERT INTO mristudy VALUES (@p0, 'R', 'LUMBAR SPINE'), (@p0, 'R', 'BRAIN PLAIN'), (@p0, 'S', 'MR ANGIOGRAM'), (@p0, 'O', 'CARDIAC MRI')", slNo)
         Dim text As String = Print("Page=MRIREQUESTFORM&PT_NO=" & ptNo & "&DoCode=" & doctors(0) & "&VisitNo=V1")
@@ -88,7 +85,7 @@ Public Class RequestsAndRecordsTests
     End Sub
 
     Private Shared Function MicroRequest(ByVal ptNo As String, ByVal ipNo As String, ByVal visitNo As String, ByVal notes As String) As Long
-        Dim slNo As Long = Serial()
+        Dim slNo As Long = NewNumber()
         Sql("INSERT INTO microrequest VALUES (@p0, 'MB', @p1, @p2, @p3, 'E', @p4, 'Ceftriaxone', '2024-03-05 08:20', '2024-03-04 10:00')",
             slNo, ptNo, If(ipNo, CObj(DBNull.Value)), If(visitNo, CObj(DBNull.Value)), If(notes, CObj(DBNull.Value)))
         Return slNo
@@ -122,7 +119,7 @@ Public Class RequestsAndRecordsTests
     End Sub
 
     Private Shared Function AnaesthesiaRecord(ByVal ptNo As String, ByVal ipNo As String, ByVal doctors As String()) As Long
-        Dim anCode As Long = Serial()
+        Dim anCode As Long = NewNumber()
         Sql("INSERT INTO anaesthesiarecord (an_code, pt_no, ip_no, visit_no, an_date, thc_desc, npostatus, bloodloss, blood_unit, an_medicine) " &
             "VALUES (@p0, @p1, @p2, 'V1', '2024-03-07 07:45', 'OT-3', 'NPO 8 hours', '200', 'ml', 'Propofol <120mg>')", anCode, ptNo, ipNo)
         Sql("INSERT INTO anaesthesiadetail (an_code, det_type, do_code, as_desc, ai_desc, ai_size, src_desc) VALUES " &

@@ -24,6 +24,20 @@ Public Module Site
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10)
     End Function
 
+    Private LastNumber As Integer = CInt(DateTimeOffset.UtcNow.ToUnixTimeSeconds() Mod 2000000L) * 1000
+
+    ''' <summary>A number no other run has used, 10 past the last one (so n + 1 ... n + 9 are free too).</summary>
+    Public Function NewNumber() As Integer
+        Return Threading.Interlocked.Add(LastNumber, 10)
+    End Function
+
+    ''' <summary>The Session value the API routes expect for this message: its HMAC-SHA256 under "ElAPISession", URL-safe Base64.</summary>
+    Public Function ApiSession(ByVal message As String) As String
+        Using h As New System.Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
+            Return Convert.ToBase64String(h.ComputeHash(Text.Encoding.UTF8.GetBytes(message))).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
+        End Using
+    End Function
+
     ''' <summary>The test hospital's WebImagePath setting (set to /PatientImages when it has none).</summary>
     Public Function WebImagePath() As String
         Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=emr;Username=emr;Password=emr"),

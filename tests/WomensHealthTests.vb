@@ -1,13 +1,5 @@
 ''' <summary>INFERTILITY, GYNECOLOGYPREVIEW, ANTENATALSUMMARY and ANTENATALCARD printouts.</summary>
 Public Class WomensHealthTests
-    Private Shared ReadOnly Keys As New Random()
-
-    Private Shared Function NewOpnKey() As Long
-        SyncLock Keys
-            Return Keys.Next(100000000, 2000000000)
-        End SyncLock
-    End Function
-
     Private Shared Function NewPatient() As String
         Dim ptNo As String = NewKey("PT")
         Sql("INSERT INTO patient (pt_no, ptc_ptname, ptc_sex, ptd_dob) VALUES (@p0, 'MARY WOMAN', 'F', '1990-03-02')", ptNo)
@@ -26,7 +18,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub InfertilityPrintsTheVisitWithItsObstetricHistoryAndSemenAnalyses()
-        Dim ptNo As String = NewPatient(), doCode As String = NewDoctor(), key As Long = NewOpnKey()
+        Dim ptNo As String = NewPatient(), doCode As String = NewDoctor(), key As Long = NewNumber()
         Sql("INSERT INTO infertility (pt_no, vsc_slno, opn_key, do_code, vsd_date, infertility, in_husname, in_husocc, in_press, in_pressdata, ifc_chiefcomplaint, ifn_weight, ifn_height, ifc_advice) " &
             "VALUES (@p0, 'V1', @p1, @p2, '2024-03-01', 'P', 'John Husband', 'Farmer', 'Y', '140/90', 'No conception', 60, 160, 'Folic acid')", ptNo, key, doCode)
         Sql("INSERT INTO infertilityobst (pt_no, vsc_slno, opn_key, do_code, obst_slno, obst_spontanious, obst_lbirth) VALUES (@p0, 'V1', @p1, @p2, 1, 'Yes', 'Girl'), (@p0, 'V1', @p1, @p2, 2, 'No', 'Boy')", ptNo, key, doCode)
@@ -47,7 +39,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub InfertilityWithAnUnknownDoctorPrintsNothing()
-        Dim ptNo As String = NewPatient(), key As Long = NewOpnKey()
+        Dim ptNo As String = NewPatient(), key As Long = NewNumber()
         Sql("INSERT INTO infertility (pt_no, vsc_slno, opn_key, infertility, ifc_chiefcomplaint) VALUES (@p0, 'V1', @p1, 'S', 'No conception')", ptNo, key)
         Dim text As String = Print("Page=INFERTILITY&PT_NO=" & ptNo & "&VisitNo=V1&opnkey=" & key & "&DoCode=" & NewKey("NODOC"))
         Assert.DoesNotContain("Mary Woman", text)
@@ -56,7 +48,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub GynecologyPrintsTheVisitWithTheMaritalStatusName()
-        Dim ptNo As String = NewPatient(), doCode As String = NewDoctor(), key As Long = NewOpnKey(), msCode As String = NewKey("MS")
+        Dim ptNo As String = NewPatient(), doCode As String = NewDoctor(), key As Long = NewNumber(), msCode As String = NewKey("MS")
         Sql("INSERT INTO maritalstatus VALUES (@p0, 'Married')", msCode)
         Sql("INSERT INTO gynecology (pt_no, vsc_slno, opn_key, do_code, vsd_date, opc_complaint, g_value, ms_code, lmp, special_comments, dm, blood_group) " &
             "VALUES (@p0, 'V1', @p1, @p2, '2024-03-01', 'Pelvic pain <b>', '2', @p3, '2024-02-11', 'Review in 2 weeks', 'Mother', 'B+')", ptNo, key, doCode, msCode)
@@ -78,7 +70,7 @@ Public Class WomensHealthTests
     Public Sub GynecologyViewAllListsEveryVisitAndDateSearchOnlyThoseInRange()
         Dim ptNo As String = NewPatient()
         Sql("INSERT INTO gynecology (pt_no, vsc_slno, opn_key, vsd_date, opc_complaint) VALUES (@p0, 'V1', @p1, '2024-03-01', 'First complaint'), (@p0, 'V2', @p2, '2024-04-05', 'Second complaint')",
-            ptNo, NewOpnKey(), NewOpnKey())
+            ptNo, NewNumber(), NewNumber())
 
         Dim all As String = Print("Page=GYNECOLOGYPREVIEW&PT_NO=" & ptNo & "&EntryFrom=VIEWALL")
         Assert.Matches("01/03/2024 Complaint : First complaint .*05/04/2024 Complaint : Second complaint", all)
@@ -103,7 +95,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub AntenatalSummaryPrintsTheVisitsDiagnosisHistoryCourseAndRemarks()
-        Dim ptNo As String = NewPatient(), key As Long = NewOpnKey()
+        Dim ptNo As String = NewPatient(), key As Long = NewNumber()
         AddNote(ptNo, key, "V1", "2024-03-01", key, "Asthma", "Breast normal")
         AddCourseAndRemarks(ptNo, key, key, "Now")
         Sql("INSERT INTO prevpregnancy (pt_no, opn_key, pp_slno, pp_year, pp_gender, pp_deltype) VALUES (@p0, @p1, 1, '2019', 'F', 'Normal'), (@p0, @p1, 2, '2021', 'M', 'Caesarean')", ptNo, key)
@@ -126,7 +118,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub AntenatalSummaryShowAllListsEveryVisitOnceAndAllInfertilityVisits()
-        Dim ptNo As String = NewPatient(), first As Long = NewOpnKey(), second As Long = NewOpnKey()
+        Dim ptNo As String = NewPatient(), first As Long = NewNumber(), second As Long = NewNumber()
         AddNote(ptNo, first, "V1", "2024-03-01", first, "Asthma early", "Breast normal")
         AddNote(ptNo, second, "V2", "2024-04-05", first, "Asthma later", Nothing)
         Sql("INSERT INTO infertility (pt_no, vsc_slno, opn_key, vsd_date, ifc_chiefcomplaint) VALUES (@p0, 'V1', @p1, '2024-03-01', 'Complaint one'), (@p0, 'V2', @p2, '2024-04-05', 'Complaint two')", ptNo, first, second)
@@ -139,7 +131,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub AntenatalCardPrintsTheNoteBloodGroupInvestigationsAndCourse()
-        Dim ptNo As String = NewPatient(), key As Long = NewOpnKey(), bgCode As String = NewKey("BG")
+        Dim ptNo As String = NewPatient(), key As Long = NewNumber(), bgCode As String = NewKey("BG")
         Sql("INSERT INTO bloodgroup VALUES (@p0, @p0, 'O Positive')", bgCode)
         AddNote(ptNo, key, "V1", "2024-03-01", key, "Asthma", Nothing)
         Sql("UPDATE antenatalnotes SET bg_code = @p1, anc_maturity = 'Mature' WHERE opn_key = @p0", key, bgCode)
@@ -160,7 +152,7 @@ Public Class WomensHealthTests
 
     <Fact>
     Public Sub AntenatalCardKeepsToThePregnancyOfTheNote()
-        Dim ptNo As String = NewPatient(), older As Long = NewOpnKey(), key As Long = NewOpnKey()
+        Dim ptNo As String = NewPatient(), older As Long = NewNumber(), key As Long = NewNumber()
         AddNote(ptNo, key, "V1", "2024-03-01", key, "Asthma", Nothing)
         AddCourseAndRemarks(ptNo, key, key, "Now")
         AddCourseAndRemarks(ptNo, older, older, "Before")
