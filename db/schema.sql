@@ -106,14 +106,14 @@ CREATE TABLE appointment (
 );
 
 -- certificates and consent forms (wound certificate, police intimation, surgery request and declaration, informed consent)
-CREATE TABLE IF NOT EXISTS usermenu (
+CREATE TABLE usermenu (
     mh_code text NOT NULL,
     usc_code text NOT NULL,
     cmenu_uniqueid text NOT NULL,
     PRIMARY KEY (mh_code, usc_code, cmenu_uniqueid)
 );
 
-CREATE TABLE IF NOT EXISTS accidentregister (
+CREATE TABLE accidentregister (
     ar_slno text PRIMARY KEY,
     pt_no text NOT NULL,
     vs_slno text,
@@ -160,7 +160,7 @@ CREATE TABLE IF NOT EXISTS accidentregister (
     reqno text
 );
 
-CREATE TABLE IF NOT EXISTS accidentprintlog (
+CREATE TABLE accidentprintlog (
     apl_slno serial PRIMARY KEY,
     ar_slno text NOT NULL,
     pt_no text,
@@ -169,7 +169,7 @@ CREATE TABLE IF NOT EXISTS accidentprintlog (
     print_date timestamp NOT NULL DEFAULT now()
 );
 
-CREATE TABLE IF NOT EXISTS policeintimation (
+CREATE TABLE policeintimation (
     pirefno text PRIMARY KEY,
     pt_no text NOT NULL,
     vs_slno text,
@@ -189,7 +189,7 @@ CREATE TABLE IF NOT EXISTS policeintimation (
     pidata2 text
 );
 
-CREATE TABLE IF NOT EXISTS allergies (
+CREATE TABLE allergies (
     al_slno text PRIMARY KEY,
     pt_no text NOT NULL,
     al_type text NOT NULL,
@@ -199,7 +199,7 @@ CREATE TABLE IF NOT EXISTS allergies (
     otherallergy text
 );
 
-CREATE TABLE IF NOT EXISTS surgeryrequest (
+CREATE TABLE surgeryrequest (
     sr_slno text PRIMARY KEY,
     pt_no text,
     do_code text,
@@ -212,7 +212,7 @@ CREATE TABLE IF NOT EXISTS surgeryrequest (
     spc_desc text
 );
 
-CREATE TABLE IF NOT EXISTS surgerydiagnosis (
+CREATE TABLE surgerydiagnosis (
     sr_slno text NOT NULL,
     src_code text NOT NULL,
     ic_code text NOT NULL,
@@ -222,7 +222,7 @@ CREATE TABLE IF NOT EXISTS surgerydiagnosis (
     PRIMARY KEY (sr_slno, src_code, ic_code)
 );
 
-CREATE TABLE IF NOT EXISTS surgerydeclaration (
+CREATE TABLE surgerydeclaration (
     tb_slno text PRIMARY KEY,
     pt_no text NOT NULL,
     do_code text,
@@ -236,14 +236,14 @@ CREATE TABLE IF NOT EXISTS surgerydeclaration (
     ip_no text
 );
 
-CREATE TABLE IF NOT EXISTS surgerydeclarationitem (
+CREATE TABLE surgerydeclarationitem (
     tb_slno text NOT NULL,
     src_code text NOT NULL,
     src_desc text,
     PRIMARY KEY (tb_slno, src_code)
 );
 
-CREATE TABLE IF NOT EXISTS admissionhistory (
+CREATE TABLE admissionhistory (
     pt_no text NOT NULL,
     visit_no text NOT NULL,
     op_ip text NOT NULL,
@@ -270,7 +270,7 @@ CREATE TABLE IF NOT EXISTS admissionhistory (
     PRIMARY KEY (pt_no, visit_no, op_ip)
 );
 
-CREATE TABLE IF NOT EXISTS consent (
+CREATE TABLE consent (
     consent_code bigint PRIMARY KEY,
     pt_no text NOT NULL,
     ip_no text,
@@ -280,7 +280,7 @@ CREATE TABLE IF NOT EXISTS consent (
     surgery_date timestamp
 );
 
-CREATE TABLE IF NOT EXISTS consentprocedure (
+CREATE TABLE consentprocedure (
     consent_code bigint NOT NULL,
     consent_type text NOT NULL,
     description text NOT NULL,
@@ -480,7 +480,7 @@ CREATE TABLE dynpagedata (
 
 -- requests and records: reference request, electroneurophysiology, MRI request, microbiology request, anaesthesia record
 
-CREATE TABLE IF NOT EXISTS ipadmission (
+CREATE TABLE ipadmission (
     ip_no text PRIMARY KEY,
     pt_no text NOT NULL,
     nsc_desc text,
@@ -660,7 +660,7 @@ CREATE TABLE ipvitals (
 
 -- Inpatient printouts: IP investigations and prescriptions, discharge, ER discharge, post-op orders, admission history
 
-CREATE TABLE IF NOT EXISTS ipconsult (
+CREATE TABLE ipconsult (
     opn_key integer PRIMARY KEY,
     ip_no text,
     pt_no text,
@@ -671,7 +671,7 @@ CREATE TABLE IF NOT EXISTS ipconsult (
     ipothradvice text
 );
 
-CREATE TABLE IF NOT EXISTS ipinvestigation (
+CREATE TABLE ipinvestigation (
     inv_slno text PRIMARY KEY,
     opn_key integer,
     ip_no text,
@@ -683,7 +683,7 @@ CREATE TABLE IF NOT EXISTS ipinvestigation (
     reqdate timestamp
 );
 
-CREATE TABLE IF NOT EXISTS ipprescription (
+CREATE TABLE ipprescription (
     presc_slno text PRIMARY KEY,
     opn_key integer,
     ip_no text,
@@ -703,7 +703,7 @@ CREATE TABLE IF NOT EXISTS ipprescription (
     presctype text
 );
 
-CREATE TABLE IF NOT EXISTS ipprescriptiondose (
+CREATE TABLE ipprescriptiondose (
     md_slno text PRIMARY KEY,
     ip_no text,
     itemcode text,
@@ -714,13 +714,13 @@ CREATE TABLE IF NOT EXISTS ipprescriptiondose (
     dosetime text
 );
 
-CREATE TABLE IF NOT EXISTS clinicalsummarytemplate (
+CREATE TABLE clinicalsummarytemplate (
     dtc_slno integer PRIMARY KEY,
     dtc_displaydesc text,
     dtc_predisdbcoulmnname text
 );
 
-CREATE TABLE IF NOT EXISTS clinicalsummary (
+CREATE TABLE clinicalsummary (
     cs_slno text PRIMARY KEY,
     ip_no text,
     pt_no text,
@@ -732,7 +732,7 @@ CREATE TABLE IF NOT EXISTS clinicalsummary (
     hospitalcourse text
 );
 
-CREATE TABLE IF NOT EXISTS otsurgery (
+CREATE TABLE otsurgery (
     ot_slno text PRIMARY KEY,
     ip_no text,
     pt_no text,
@@ -744,7 +744,7 @@ CREATE TABLE IF NOT EXISTS otsurgery (
     postoper text
 );
 
-CREATE TABLE IF NOT EXISTS dischargesummary (
+CREATE TABLE dischargesummary (
     ds_slno bigint PRIMARY KEY,
     ip_no text,
     pt_no text,
@@ -753,7 +753,7 @@ CREATE TABLE IF NOT EXISTS dischargesummary (
     othadvice text
 );
 
-CREATE TABLE IF NOT EXISTS dischargemedicine (
+CREATE TABLE dischargemedicine (
     dm_slno text PRIMARY KEY,
     ds_slno bigint,
     ip_no text,
@@ -773,7 +773,7 @@ CREATE TABLE IF NOT EXISTS dischargemedicine (
     prescdate timestamp
 );
 
-CREATE TABLE IF NOT EXISTS dischargemedicinedose (
+CREATE TABLE dischargemedicinedose (
     dmd_slno text PRIMARY KEY,
     ds_slno bigint,
     ip_no text,
@@ -784,7 +784,7 @@ CREATE TABLE IF NOT EXISTS dischargemedicinedose (
     itemmultiperioddays text
 );
 
-CREATE TABLE IF NOT EXISTS dischargeotheradvice (
+CREATE TABLE dischargeotheradvice (
     ds_slno bigint,
     othitemslno integer,
     ip_no text,
@@ -798,7 +798,7 @@ CREATE TABLE IF NOT EXISTS dischargeotheradvice (
     PRIMARY KEY (ds_slno, othitemslno)
 );
 
-CREATE TABLE IF NOT EXISTS dischargediagnosis (
+CREATE TABLE dischargediagnosis (
     dd_slno text PRIMARY KEY,
     ds_slno bigint,
     pt_no text,
@@ -808,7 +808,7 @@ CREATE TABLE IF NOT EXISTS dischargediagnosis (
     icc_desc text
 );
 
-CREATE TABLE IF NOT EXISTS opconsult (
+CREATE TABLE opconsult (
     opnkey bigint PRIMARY KEY,
     visitslno text,
     patientno text,
@@ -825,7 +825,7 @@ CREATE TABLE IF NOT EXISTS opconsult (
     mh_code text
 );
 
-CREATE TABLE IF NOT EXISTS compexam (
+CREATE TABLE compexam (
     ce_slno text PRIMARY KEY,
     opn_key integer,
     compexamtype integer,
@@ -835,7 +835,7 @@ CREATE TABLE IF NOT EXISTS compexam (
     periodtype integer
 );
 
-CREATE TABLE IF NOT EXISTS diagnosis (
+CREATE TABLE diagnosis (
     dg_slno text PRIMARY KEY,
     pt_no text,
     opn_key integer,
@@ -845,7 +845,7 @@ CREATE TABLE IF NOT EXISTS diagnosis (
     icd_desc text
 );
 
-CREATE TABLE IF NOT EXISTS nursenotes (
+CREATE TABLE nursenotes (
     na_slno integer PRIMARY KEY,
     pt_no text,
     visitno text,
@@ -853,7 +853,7 @@ CREATE TABLE IF NOT EXISTS nursenotes (
     nad_arrivaltime timestamp
 );
 
-CREATE TABLE IF NOT EXISTS erdischarge (
+CREATE TABLE erdischarge (
     odc_slno text PRIMARY KEY,
     do_code text,
     pt_no text,
@@ -874,7 +874,7 @@ CREATE TABLE IF NOT EXISTS erdischarge (
     odc_signauth text
 );
 
-CREATE TABLE IF NOT EXISTS erinfusion (
+CREATE TABLE erinfusion (
     inf_slno text PRIMARY KEY,
     opn_key integer,
     ordered_at timestamp,
@@ -888,7 +888,7 @@ CREATE TABLE IF NOT EXISTS erinfusion (
     checkedby text
 );
 
-CREATE TABLE IF NOT EXISTS ermedication (
+CREATE TABLE ermedication (
     med_slno text PRIMARY KEY,
     opn_key integer,
     edittime timestamp,
@@ -903,7 +903,7 @@ CREATE TABLE IF NOT EXISTS ermedication (
 );
 
 -- prescription, investigation and certificate printouts (issue 3)
-CREATE TABLE IF NOT EXISTS opheightweight (
+CREATE TABLE opheightweight (
     visitslno text NOT NULL,
     pt_no text NOT NULL,
     do_code text NOT NULL,
@@ -912,7 +912,7 @@ CREATE TABLE IF NOT EXISTS opheightweight (
     PRIMARY KEY (visitslno, pt_no, do_code)
 );
 
-CREATE TABLE IF NOT EXISTS opprescription (
+CREATE TABLE opprescription (
     opnkey bigint NOT NULL,
     itemslno int NOT NULL,
     itemcode text,
@@ -937,7 +937,7 @@ CREATE TABLE IF NOT EXISTS opprescription (
 );
 
 -- One line per dosage step of a medicine given with several frequencies (opprescription.multiplefreq = 'true').
-CREATE TABLE IF NOT EXISTS opmultidosage (
+CREATE TABLE opmultidosage (
     opnkey bigint NOT NULL,
     itemcode text,
     vsnorder int,
@@ -954,7 +954,7 @@ CREATE TABLE IF NOT EXISTS opmultidosage (
     PRIMARY KEY (opnkey, vsnorder, stepno)
 );
 
-CREATE TABLE IF NOT EXISTS pharmacybill (
+CREATE TABLE pharmacybill (
     bmc_slno text NOT NULL,
     prescitemcode text NOT NULL,
     drc_salecode text,
@@ -962,12 +962,12 @@ CREATE TABLE IF NOT EXISTS pharmacybill (
     PRIMARY KEY (bmc_slno, prescitemcode)
 );
 
-CREATE TABLE IF NOT EXISTS doctorsignature (
+CREATE TABLE doctorsignature (
     do_code text PRIMARY KEY,
     sig bytea
 );
 
-CREATE TABLE IF NOT EXISTS investigation (
+CREATE TABLE investigation (
     opnkey bigint,
     ip_no text,
     do_code text,
@@ -980,7 +980,7 @@ CREATE TABLE IF NOT EXISTS investigation (
     futuredate text
 );
 
-CREATE TABLE IF NOT EXISTS certificate (
+CREATE TABLE certificate (
     cert_id text PRIMARY KEY,
     pt_no text,
     templatename text,
@@ -989,12 +989,12 @@ CREATE TABLE IF NOT EXISTS certificate (
     doctorcode text
 );
 
-CREATE TABLE IF NOT EXISTS portalsettings (
+CREATE TABLE portalsettings (
     mh_code text PRIMARY KEY,
     psc_defportaluscode text
 );
 
-CREATE TABLE IF NOT EXISTS mobappsettings (
+CREATE TABLE mobappsettings (
     msc_appname text PRIMARY KEY,
     msc_hostipaddress text,
     msc_chatbotsendurl text
@@ -1006,7 +1006,7 @@ CREATE TABLE IF NOT EXISTS mobappsettings (
 -- PDC_REPTYPE the kind of report (I, N, X plain results; H, J, K histopathology; M, C, L, P
 -- microbiology; G glucose tolerance; D differential count; F free form; R formatted form;
 -- S stool; E semen; U urine microscopy; T cytology).
-CREATE TABLE IF NOT EXISTS labresult (
+CREATE TABLE labresult (
     pt_no text NOT NULL,
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
@@ -1043,7 +1043,7 @@ CREATE TABLE IF NOT EXISTS labresult (
     PRIMARY KEY (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub)
 );
 
-CREATE TABLE IF NOT EXISTS labnormalvalue (
+CREATE TABLE labnormalvalue (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     tsc_pdcodesub text NOT NULL,
@@ -1056,7 +1056,7 @@ CREATE TABLE IF NOT EXISTS labnormalvalue (
     PRIMARY KEY (bmc_slno, bmc_cnt, tsc_pdcodesub, nvn_line)
 );
 
-CREATE TABLE IF NOT EXISTS labhistopathology (
+CREATE TABLE labhistopathology (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     pd_code text NOT NULL,
@@ -1081,7 +1081,7 @@ CREATE TABLE IF NOT EXISTS labhistopathology (
 );
 
 -- One row per antibiotic; the sample's own fields repeat on each.
-CREATE TABLE IF NOT EXISTS labmicrobiology (
+CREATE TABLE labmicrobiology (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     mrn_line int NOT NULL,
@@ -1103,7 +1103,7 @@ CREATE TABLE IF NOT EXISTS labmicrobiology (
     PRIMARY KEY (bmc_slno, bmc_cnt, mrn_line)
 );
 
-CREATE TABLE IF NOT EXISTS labglucosetolerance (
+CREATE TABLE labglucosetolerance (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     gtn_line int NOT NULL,
@@ -1117,7 +1117,7 @@ CREATE TABLE IF NOT EXISTS labglucosetolerance (
     PRIMARY KEY (bmc_slno, bmc_cnt, gtn_line)
 );
 
-CREATE TABLE IF NOT EXISTS labdifferentialcount (
+CREATE TABLE labdifferentialcount (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     dcc_neutro text, dcc_lymph text, dcc_eosin text, dcc_mono text, dcc_baso text,
@@ -1125,7 +1125,7 @@ CREATE TABLE IF NOT EXISTS labdifferentialcount (
     PRIMARY KEY (bmc_slno, bmc_cnt)
 );
 
-CREATE TABLE IF NOT EXISTS labfreeform (
+CREATE TABLE labfreeform (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     freeformresult text,
@@ -1134,7 +1134,7 @@ CREATE TABLE IF NOT EXISTS labfreeform (
 
 -- Formatted (word-processor) results: the text in SCANDATA, or in a file when TSC_RESULTINFILE is Y;
 -- HTML when INHTMLDATA is Y, RTF otherwise.
-CREATE TABLE IF NOT EXISTS labformattedresult (
+CREATE TABLE labformattedresult (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     pd_code text NOT NULL,
@@ -1149,14 +1149,14 @@ CREATE TABLE IF NOT EXISTS labformattedresult (
     PRIMARY KEY (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub)
 );
 
-CREATE TABLE IF NOT EXISTS labstool (
+CREATE TABLE labstool (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     src_pus text, src_rbc text, src_ova text, src_cyst text, src_trupo text, src_others text, src_occult text,
     PRIMARY KEY (bmc_slno, bmc_cnt)
 );
 
-CREATE TABLE IF NOT EXISTS labsemen (
+CREATE TABLE labsemen (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     colour text, volume text, reaction text, odour text, liquification text, viscosity text,
@@ -1172,14 +1172,14 @@ CREATE TABLE IF NOT EXISTS labsemen (
     PRIMARY KEY (bmc_slno, bmc_cnt)
 );
 
-CREATE TABLE IF NOT EXISTS laburinemicro (
+CREATE TABLE laburinemicro (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     urc_pus text, urc_rbc text, urc_epith text, urc_crystal text, urc_cast text, urc_parasite text, remarks text,
     PRIMARY KEY (bmc_slno, bmc_cnt)
 );
 
-CREATE TABLE IF NOT EXISTS labcytology (
+CREATE TABLE labcytology (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     pd_code text NOT NULL,
@@ -1188,7 +1188,7 @@ CREATE TABLE IF NOT EXISTS labcytology (
     PRIMARY KEY (bmc_slno, bmc_cnt, pd_code)
 );
 
-CREATE TABLE IF NOT EXISTS labaddendum (
+CREATE TABLE labaddendum (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     pd_code text NOT NULL,
@@ -1198,7 +1198,7 @@ CREATE TABLE IF NOT EXISTS labaddendum (
     PRIMARY KEY (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub, aen_line)
 );
 
-CREATE TABLE IF NOT EXISTS labinterpretation (
+CREATE TABLE labinterpretation (
     bmc_slno text NOT NULL,
     bmc_cnt int NOT NULL,
     pd_code text NOT NULL,
@@ -1207,7 +1207,7 @@ CREATE TABLE IF NOT EXISTS labinterpretation (
 );
 
 -- Radiology results: SCANDATA and IMPRESSION are HTML when RESULTFORMATINHTML is Y, RTF otherwise.
-CREATE TABLE IF NOT EXISTS scanresult (
+CREATE TABLE scanresult (
     bill_no text NOT NULL,
     serial text NOT NULL,
     pt_no text NOT NULL,
@@ -1225,7 +1225,7 @@ CREATE TABLE IF NOT EXISTS scanresult (
 );
 
 -- Radiology orders placed on the body chart of a visit.
-CREATE TABLE IF NOT EXISTS graphicalradiology (
+CREATE TABLE graphicalradiology (
     pt_no text NOT NULL,
     visit_no text NOT NULL,
     do_code text NOT NULL,
