@@ -7,7 +7,7 @@ Partial Class EMR_PrintPreview
         objGen.RunScript(Me, Script, AddScriptTags)
     End Sub
 
-    ''' <summary>The visit's eye examination, as HTML, for the eye examination summary.</summary>
+    ''' <summary>The visit's eye examination, its services and medicines, as HTML, for the eye examination summary.</summary>
     Private Function EyeExamSummary(ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String, ByVal Type As String) As String
         Dim objBLL As New SpectacleBLL
         Dim dtEye As DataTable
@@ -19,7 +19,7 @@ Partial Class EMR_PrintPreview
         Else
             dtEye = objBLL.GetSpectaclePrescriptionforprint(PtNo, VisitNo, DoCode, 0)
         End If
-        If dtEye.Rows.Count = 0 Then Return ""
+        If dtEye.Rows.Count = 0 Then Return VisitServicesAndMedicines(PtNo, DoCode, VisitNo)
         With dtEye.Rows(0)
             sb.AppendLine("<div class='PrintSubTitle'>Eye Examination</div>")
             sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'>Eye</td><td class='TableHead'>Sph</td><td class='TableHead'>Cyl</td><td class='TableHead'>Axis</td><td class='TableHead'>Near (Add)</td><td class='TableHead'>Remarks</td></tr>")
@@ -30,10 +30,10 @@ Partial Class EMR_PrintPreview
             sb.AppendLine("</table>")
             sb.AppendLine("<div>Advice: " & HttpUtility.HtmlEncode("" & .Item("eec_Advice")) & "</div>")
         End With
-        Return sb.ToString()
+        Return sb.Append(VisitServicesAndMedicines(PtNo, DoCode, VisitNo)).ToString()
     End Function
 
-    ''' <summary>The visit's eye examination, as HTML, for the eye examination summary (second layout).</summary>
+    ''' <summary>The visit's eye examination, its services and medicines, as HTML, for the eye examination summary (second layout).</summary>
     Private Function EyeExaminSummary(ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String) As String
         Dim objBLL As New SpectacleBLL
         Dim dtEye As DataTable
@@ -41,7 +41,7 @@ Partial Class EMR_PrintPreview
         Dim Lens = Function(Value As Object) If(IsDBNull(Value), "", If(Convert.ToDecimal(Value) > 0, "+", "") & Convert.ToDecimal(Value).ToString("0.00"))
         Dim Plain = Function(Value As Object) HttpUtility.HtmlEncode("" & Value)
         dtEye = objBLL.GetSpectaclePrescriptionforprint(PtNo, VisitNo, DoCode, 0)
-        If dtEye.Rows.Count = 0 Then Return ""
+        If dtEye.Rows.Count = 0 Then Return VisitServicesAndMedicines(PtNo, DoCode, VisitNo)
         With dtEye.Rows(0)
             sb.AppendLine("<div class='PrintSubTitle'>Eye Examination</div>")
             sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'></td><td class='TableHead'>Sph</td><td class='TableHead'>Cyl</td><td class='TableHead'>Axis</td><td class='TableHead'>Vision</td></tr>")
@@ -53,6 +53,34 @@ Partial Class EMR_PrintPreview
             sb.AppendLine("<div>IPD: " & Plain(.Item("eec_ipd")) & " Bifocals: " & Plain(.Item("eec_Bifocals")) & " Tint: " & Plain(.Item("eec_Tint")) & "</div>")
             sb.AppendLine("<div>Advice: " & Plain(.Item("eec_Advice")) & "</div>")
         End With
+        Return sb.Append(VisitServicesAndMedicines(PtNo, DoCode, VisitNo)).ToString()
+    End Function
+
+    ''' <summary>The additional services (investigations and procedures) and the medicines ordered at the visit's consultation,
+    ''' as HTML tables in the style of the eye examination's; a visit with none prints neither table.</summary>
+    Private Function VisitServicesAndMedicines(ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String) As String
+        Dim objConsult As OpConsultDto = New OpConsultBLL().GetOpConsultation(VisitNo, PtNo, DoCode)
+        Dim dtServices As DataTable = New InvestigationBLL().LoadInvestigations(objConsult.OpnKey, InvestigationDto.InvestigationType.All, DoCode)
+        Dim dtMedicines As DataTable = New PrescriptionBLL().LoadPrescription(objConsult.OpnKey, "")
+        Dim sb As New System.Text.StringBuilder
+        Dim Plain = Function(Value As Object) HttpUtility.HtmlEncode("" & Value)
+        If dtServices.Rows.Count > 0 Then
+            sb.AppendLine("<div class='PrintSubTitle'>Additional Services</div>")
+            sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'>Service</td><td class='TableHead'>CPT Code</td><td class='TableHead'>Quantity</td><td class='TableHead'>Remarks</td></tr>")
+            For Each dr As DataRow In dtServices.Rows
+                sb.AppendLine("<tr><td>" & Plain(dr("Description")) & "</td><td>" & Plain(dr("CPT")) & "</td><td>" & Plain(dr("Qty")) & "</td><td>" & Plain(dr("Remarks")) & "</td></tr>")
+            Next
+            sb.AppendLine("</table>")
+        End If
+        If dtMedicines.Rows.Count > 0 Then
+            sb.AppendLine("<div class='PrintSubTitle'>Medicines</div>")
+            sb.AppendLine("<table class='TableData' style='width:100%;'><tr><td class='TableHead'>Medicine</td><td class='TableHead'>Dosage</td><td class='TableHead'>Frequency</td><td class='TableHead'>Route</td><td class='TableHead'>Period</td><td class='TableHead'>Remarks</td></tr>")
+            For Each dr As DataRow In dtMedicines.Rows
+                sb.AppendLine("<tr><td>" & Plain(dr("MedicineName")) & "</td><td>" & Plain(dr("Dosage") & " " & dr("UOM")) & "</td><td>" & Plain(dr("Frequency")) & "</td><td>" & Plain(dr("Route")) &
+                              "</td><td>" & Plain(dr("Period") & " " & dr("PeriodTypeDesc")) & "</td><td>" & Plain(dr("Remarks")) & "</td></tr>")
+            Next
+            sb.AppendLine("</table>")
+        End If
         Return sb.ToString()
     End Function
 

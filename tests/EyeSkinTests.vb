@@ -20,6 +20,15 @@ Public Class EyeSkinTests
             code, k(0), k(2), k(1), advice)
     End Sub
 
+    ''' <summary>The visit's consultation with two services and two medicines.</summary>
+    Private Shared Sub ServicesAndMedicines(ByVal k As String())
+        Dim opnKey As Integer = NewNumber()
+        Sql("INSERT INTO opconsult (opnkey, visitslno, patientno, doctorcode) VALUES (@p0, @p1, @p2, @p3)", opnKey, k(2), k(0), k(1))
+        Sql("INSERT INTO investigation (opnkey, type, invgroup, description, cpt, qty, remarks) VALUES (@p0, 1, 'Eye', 'OCT scan', '92134', 1, 'Both eyes'), (@p0, 2, 'Eye', 'Tonometry', '92100', 2, NULL)", opnKey)
+        Sql("INSERT INTO opprescription (opnkey, itemslno, medicinename, dosage, uom, frequency, route, period, periodtypedesc) VALUES " &
+            "(@p0, 1, 'Timolol drops', 1, 'drop', 'BD', 'Eye', 30, 'Days'), (@p0, 2, 'Lubricant gel', 2, 'drop', 'TDS', 'Eye', 2, 'Weeks')", opnKey)
+    End Sub
+
     <Fact>
     Public Sub SpectaclePrescriptionPrintsTheVisitsRefraction()
         Dim k As String() = PatientAndDoctor("EVE OPTIC")
@@ -59,24 +68,29 @@ Public Class EyeSkinTests
     Public Sub EyeExamSummaryPrintsThePatientAndTheOldLayoutExaminationUnderTheDefaultDoctorLabel()
         Dim k As String() = PatientAndDoctor("EVE SUMMARY")
         EyeExam(k, NewNumber(), "Summary advice")
+        ServicesAndMedicines(k)
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMSUMMARY&er=1&Type=OP&VisitDate=01/02/2024&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Emergency Record Patient ID " & k(0) & " Name Eve Summary", text)
         Assert.Contains("Visit date 01/02/2024", text)
         Assert.Contains("Doctor Dr. Iris Seer MS Ophth", text)
         Assert.Contains("Right +1.25 -0.50 90 1.50 Clear cornea Left ", text)
-        Assert.Contains("Advice: Summary advice", text)
+        Assert.Contains("Advice: Summary advice Additional Services Service CPT Code Quantity Remarks OCT scan 92134 1 Both eyes Tonometry 92100 2 ", text)
+        Assert.Contains("Medicines Medicine Dosage Frequency Route Period Remarks Timolol drops 1 drop BD Eye 30 Days Lubricant gel 2 drop TDS Eye 2 Weeks", text)
     End Sub
 
     <Fact>
     Public Sub EyeExaminSummaryPrintsTheExaminationUnderTheDoctorsOwnLabel()
         Dim k As String() = PatientAndDoctor("EVE EXAMIN")
         EyeExam(k, NewNumber(), "Examin advice")
+        ServicesAndMedicines(k)
         Sql("INSERT INTO doctorsettings (do_code, defaultdoclabel) VALUES (@p0, 'Optometrist')", k(1))
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMINSUMMARY&VisitDate=01/02/2024&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Patient Treatment Summary Patient ID " & k(0), text)
         Assert.Contains("Optometrist Dr. Iris Seer", text)
         Assert.Contains("Right distance +1.25 -0.50 90 6/6 Right near +2.00 Left distance -0.75 6/9 Left near +2.50 IPD: 62", text)
-        Assert.Contains("Advice: Examin advice", text)
+        Assert.Contains("Advice: Examin advice Additional Services", text)
+        Assert.Contains("OCT scan 92134 1 Both eyes Tonometry 92100 2 Medicines", text)
+        Assert.Contains("Timolol drops 1 drop BD Eye 30 Days Lubricant gel 2 drop TDS Eye 2 Weeks", text)
     End Sub
 
     <Fact>
@@ -85,6 +99,8 @@ Public Class EyeSkinTests
         Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMINSUMMARY&VisitDate=&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1))
         Assert.Contains("Eve Noexam", html)
         Assert.DoesNotContain("Eye Examination", html)
+        Assert.DoesNotContain("Additional Services", html)
+        Assert.DoesNotContain("Medicines", html)
     End Sub
 
     ''' <summary>A laser hair removal record of the visit, with three medicines asked about and two treatment sessions.</summary>
