@@ -71,8 +71,10 @@ Public Class PhysiotherapyTests
     <Fact>
     Public Sub RequestPrintsTheDetailsAndTheScheduleForOutAndInPatients()
         Dim p As String() = NewPhysiotherapy()
+        Sql("UPDATE patient SET ptd_dob = @p1 WHERE pt_no = @p0", p(0), Date.Today.AddYears(-44).AddMonths(-7).AddDays(-1))
         Dim url As String = "/EMR/PrintPreview.aspx?Page=PHYSIOTHERAPYREQPREVIEW&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&VisitNo=V1&OPIP="
         Dim op As String = PlainText(GetPage(url & "OP"))
+        Assert.Contains("44Years 7Months", op)
         Assert.Contains("Requested by Meera Nair Physiotherapist Anu Therapist Start date 02/03/2024 Duration 10 days", op)
         Assert.Contains("Ref Doctor :&nbsp; Outside Ref", op)
         Assert.Contains("Lumbar spondylosis &nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;chronic", op)

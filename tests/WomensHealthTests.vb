@@ -19,6 +19,7 @@ Public Class WomensHealthTests
     <Fact>
     Public Sub InfertilityPrintsTheVisitWithItsObstetricHistoryAndSemenAnalyses()
         Dim ptNo As String = NewPatient(), doCode As String = NewDoctor(), key As Long = NewNumber()
+        Sql("UPDATE patient SET ptd_dob = @p1 WHERE pt_no = @p0", ptNo, Date.Today.AddYears(-36).AddMonths(-2).AddDays(-1))
         Sql("INSERT INTO infertility (pt_no, vsc_slno, opn_key, do_code, vsd_date, infertility, in_husname, in_husocc, in_press, in_pressdata, ifc_chiefcomplaint, ifn_weight, ifn_height, ifc_advice) " &
             "VALUES (@p0, 'V1', @p1, @p2, '2024-03-01', 'P', 'John Husband', 'Farmer', 'Y', '140/90', 'No conception', 60, 160, 'Folic acid')", ptNo, key, doCode)
         Sql("INSERT INTO infertilityobst (pt_no, vsc_slno, opn_key, do_code, obst_slno, obst_spontanious, obst_lbirth) VALUES (@p0, 'V1', @p1, @p2, 1, 'Yes', 'Girl'), (@p0, 'V1', @p1, @p2, 2, 'No', 'Boy')", ptNo, key, doCode)
@@ -26,6 +27,7 @@ Public Class WomensHealthTests
 
         Dim text As String = Print("Page=INFERTILITY&PT_NO=" & ptNo & "&VisitNo=V1&opnkey=" & key & "&DoCode=" & doCode & "&VisitDate=01/03/2024")
         Assert.Contains("Mary Woman", text)
+        Assert.Contains("36Years 2Months", text)
         Assert.Contains("Gina Gyn", text)
         Assert.Contains("Mr.John Husband, Farmer", text)
         Assert.Contains("Infertility Primary", text)
