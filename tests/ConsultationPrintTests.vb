@@ -107,6 +107,7 @@ Public Class ConsultationPrintTests
         Assert.Contains("Reg No: REG-" & v.Doc, html)
         Assert.Contains("Dora Patient", html)
         Assert.Contains("base64," & Png, html)
+        Assert.Contains("<p>Fit to resume work from 20/03/2024.</p>", GetPage(v.Query("CERTIFICATEPRINT").Replace("&DoCode=" & v.Doc, "&DoCode=")))
     End Sub
 
     <Fact>
@@ -224,11 +225,13 @@ Public Class ConsultationPrintTests
     <Fact>
     Public Sub MailSendsEachPrintoutWithItsPdfToEveryAddressAndRefusesABadAddress()
         Dim v As Visit = NewVisit()
-        Dim mails As List(Of String) = ReceiveMails(4, Sub()
+        Dim mails As List(Of String) = ReceiveMails(5, Sub()
                                                            Assert.StartsWith("PRESCEMAILSENT", GetPage(v.Query("PRESCRIPTIONDET") & "&Email=Y&PatMailID=dora@example.com&PharmacyMailID=shop@example.com"))
                                                            Assert.StartsWith("INVGSTEMAILSENT", GetPage(v.Query("INVESTIGATIONDET") & "&Type=All&IncludeDiag=false&IncludePresc=false&Email=Y&LabMailID=lab@example.com"))
                                                            Assert.StartsWith("CERTEMAILSENT", GetPage(v.Query("CERTIFICATEPRINT") & "&Email=Y&PatMailID=dora@example.com"))
+                                                           Assert.StartsWith("INVGSTEMAILSENT", GetPage(v.Query("INVESTIGATIONDET") & "&Callfrom=IP&IPNo=" & v.Ip & "&Type=All&IncludeDiag=false&IncludePresc=false&Email=Y&LabMailID=ward@example.com"))
                                                        End Sub)
+        Assert.Matches("Subject: Investigation_Patient ID  : " & v.Pt & "_\r?\n", mails.Single(Function(m) m.Contains("RCPT TO:<ward@example.com>")))
         For Each expected As String() In New String()() {New String() {"dora@example.com", "Prescription_"}, New String() {"shop@example.com", "Prescription_"}, New String() {"lab@example.com", "Investigation_"}, New String() {"dora@example.com", "Certificate_"}}
             Dim mail As String = mails.First(Function(m) m.Contains("RCPT TO:<" & expected(0) & ">") AndAlso m.Contains("Subject: " & expected(1) & "Patient ID  : " & v.Pt))
             Assert.Contains("filename=" & expected(1) & v.Pt & ".pdf", mail)

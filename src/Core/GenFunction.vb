@@ -25,9 +25,10 @@ Namespace Cylaza.Sysatro.CAS.Core
             End If
         End Sub
 
-        ''' <summary>Formats a date value; an empty value gives "".</summary>
+        ''' <summary>Formats a date value; an empty value or date (Date.MinValue) gives "".</summary>
         Public Function GetDateString(ByVal Value As Object, ByVal Format As String) As String
             If Value Is Nothing OrElse IsDBNull(Value) OrElse Value.ToString() = "" Then Return ""
+            If TypeOf Value Is Date AndAlso CDate(Value) = Date.MinValue Then Return ""
             Return CDate(Value).ToString(Format, CultureInfo.InvariantCulture)
         End Function
 
