@@ -460,7 +460,8 @@ CREATE TABLE nurseassessment (
     section text,
     question text,
     answer text,
-    sortorder integer
+    sortorder integer,
+    do_code text
 );
 
 CREATE TABLE dynpagecontrol (
@@ -475,6 +476,7 @@ CREATE TABLE dynpagedata (
     icn_slno text NOT NULL,
     edn_slno integer NOT NULL,
     icc_data text,
+    opnkey text,
     PRIMARY KEY (icn_slno, edn_slno)
 );
 

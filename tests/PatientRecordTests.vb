@@ -23,16 +23,22 @@ Public Class PatientRecordTests
     End Sub
 
     <Fact>
-    Public Sub NurseAssessmentSummaryPrintsEachSectionWithItsAnswers()
+    Public Sub NurseAssessmentSummaryPrintsEachSectionWithItsAnswersForTheDoctorOnly()
         Dim ptNo As String = NewPatient("EVE ASSESSED")
         Sql("INSERT INTO doctor (do_code, docname) VALUES ('TESTDOC', 'Test Doctor') ON CONFLICT DO NOTHING")
-        Dim visitNo As String = NewKey("V")
-        Sql("INSERT INTO nurseassessment VALUES (@p0, @p1, 'Pain', 'Pain score', '4 of 10', 1), (@p0, @p1, 'Pain', 'Site', 'Left knee', 2), " &
-            "(@p0, @p1, 'Falls', 'Fall risk', 'Low', 3)", ptNo, visitNo)
-        Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=NURSEASSESSMENTSUMMARY&AssDoCode=TESTDOC&VisitDate=05/06/2024&PT_NO=" & ptNo & "&VisitNo=" & visitNo))
+        Dim visitNo As String = NewKey("V"), otherDoctor As String = NewKey("D")
+        Sql("INSERT INTO doctor (do_code, docname) VALUES (@p0, 'Other Doctor')", otherDoctor)
+        Sql("INSERT INTO nurseassessment VALUES (@p0, @p1, 'Pain', 'Pain score', '4 of 10', 1, 'TESTDOC'), (@p0, @p1, 'Pain', 'Site', 'Left knee', 2, 'TESTDOC'), " &
+            "(@p0, @p1, 'Falls', 'Fall risk', 'Low', 3, 'TESTDOC'), (@p0, @p1, 'Skin', 'Pressure sore', 'Sacrum', 1, @p2)", ptNo, visitNo, otherDoctor)
+        Dim page As String = "/EMR/PrintPreview.aspx?Page=NURSEASSESSMENTSUMMARY&VisitDate=05/06/2024&PT_NO=" & ptNo & "&VisitNo=" & visitNo
+        Dim text As String = PlainText(GetPage(page & "&AssDoCode=TESTDOC"))
         Assert.Contains("Eve Assessed", text)
         Assert.Contains("Doctor Test Doctor", text)
         Assert.Contains("Pain Pain score 4 of 10 Site Left knee Falls Fall risk Low", text)
+        Assert.DoesNotContain("Sacrum", text)
+        text = PlainText(GetPage(page & "&AssDoCode=&docode=" & otherDoctor))
+        Assert.Contains("Skin Pressure sore Sacrum", text)
+        Assert.DoesNotContain("Left knee", text)
     End Sub
 
     <Fact>
@@ -48,6 +54,15 @@ Public Class PatientRecordTests
         Assert.Contains("Fay Dynamic", text)
         Assert.Contains("Social history Smoker Ten a day Alcohol Never", text)
         Assert.Contains("01/01/2024 &nbsp By nurse", text)
+        Dim consultation As String = NewKey("OPN"), prior As String = NewKey("OPN")
+        Sql("INSERT INTO dynpagedata VALUES (@p0, @p1 + 1, 'Five a day', @p2), (@p3, @p1 + 1, 'Twenty a day', @p4)", NewKey("IC"), first, consultation, NewKey("IC"), prior)
+        Dim byConsultation As String = "/EMR/PrintPreview.aspx?Page=EMR_DYNAMICPAGEPRINT&PAGENAME=History&PT_NO=" & ptNo & "&PAGETYPE=" & pageType & "&OPNKEY=" & consultation
+        Dim html As String = GetPage(byConsultation)
+        Assert.Contains("Smoker Five a day", PlainText(html))
+        Assert.Contains("<tr style=""display:none""><td>Patient ID", html)
+        text = PlainText(GetPage(byConsultation & "&PriorOpnKey=" & prior))
+        Assert.Contains("Smoker Twenty a day", text)
+        Assert.DoesNotContain("Five a day", text)
         Dim ipNo As String = NewKey("IP")
         Sql("INSERT INTO ipadmission (ip_no, pt_no, ipd_date, nsc_desc, bdc_no) VALUES (@p0, @p1, '2024-02-03 10:00', 'Ward Nine', 'B-7')", ipNo, ptNo)
         text = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=EMR_DYNAMICPAGEPRINT&PageFor=IP&PAGENAME=History&PT_NO=" & ptNo & "&IPNO=" & ipNo & "&PAGETYPE=" & pageType & "&ICNSLNO=" & entry))

@@ -1,8 +1,8 @@
 Namespace Cylaza.Sysatro.CAS.Domain
     Public Class CareDeskBLL
-        ''' <summary>The nurses' assessment of the visit, as HTML: one table a section, a row a question and its answer.</summary>
+        ''' <summary>The doctor's nurses' assessment of the visit, as HTML: one table a section, a row a question and its answer.</summary>
         Public Function EMR_NursesAssessment(ByVal ptNo As String, ByVal doCode As String, ByVal opnKey As String, ByVal mhCode As String, ByVal cModule As String, ByVal visitNo As String, ByVal visitDate As String, ByVal entryFrom As String, ByVal fromPrint As String) As String
-            Dim dt As DataTable = GetTable("SELECT section, question, answer FROM nurseassessment WHERE pt_no = @p0 AND visitno = @p1 ORDER BY sortorder", ptNo, visitNo)
+            Dim dt As DataTable = GetTable("SELECT section, question, answer FROM nurseassessment WHERE pt_no = @p0 AND visitno = @p1 AND do_code = @p2 ORDER BY sortorder", ptNo, visitNo, doCode)
             Dim html As New System.Text.StringBuilder
             Dim section As String = Nothing
             For Each row As DataRow In dt.Rows
