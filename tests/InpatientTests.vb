@@ -218,8 +218,11 @@ Public Class InpatientTests
     <Fact>
     Public Sub ErDischargeSummaryWithoutASummaryLeavesNoFieldOrPlaceholder()
         Dim s As Stay = ErVisit(False)
-        Dim text As String = Print("EMR_ERDISCHARGESUMMARY", "&PT_NO=" & s.PtNo & "&DoCode=" & s.DoCode & "&visitno=VER")
+        Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=EMR_ERDISCHARGESUMMARY&PT_NO=" & s.PtNo & "&DoCode=" & s.DoCode & "&visitno=VER")
+        Dim text As String = PlainText(html)
         Assert.Contains("Attending doctor Ward Walker", text)
+        Assert.Contains("<td style=""display:none;"">Discharged</td><td style=""display:none;""></td>", html)
+        Assert.Equal(4, System.Text.RegularExpressions.Regex.Matches(html, "<tr style=""display:none;""><td>(Follow-up|Instructions|Home care)").Count)
         Assert.DoesNotContain("Pain in left forearm", text)
         Assert.DoesNotContain("Hypertension", text)
         Assert.DoesNotMatch("\[\w+\]", text)

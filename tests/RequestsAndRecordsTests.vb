@@ -62,6 +62,7 @@ Public Class RequestsAndRecordsTests
         Sql("INSERT INTO electroneuro (en_code, pt_no, visit_no, do_code, pat_type, medication, diagnosis, nerve2, nerve7, poten1, eeg) " &
             "VALUES (@p0, @p1, @p2, @p3, 'I', 'Pregabalin 75mg', 'Peripheral neuropathy', 'Y', 'Y', 'N', 'Y')", enCode, ptNo, ipNo, doctors(0))
         Dim text As String = Print("Page=ELECTRONEURO&PT_NO=" & ptNo & "&DoCode=" & doctors(0) & "&IPNo=" & ipNo & "&encode=" & enCode)
+        Assert.Matches("Date \d\d/\d\d/\d{4} \d\d:\d\d:\d\d [AP]M Consultation", text)
         Assert.Contains("Ward / Bed Ward Seven / B-12", text)
         Assert.Contains("Patient type IP Requested by Asker (" & doctors(0) & ")", text)
         Assert.Contains("Medication Pregabalin 75mg", text)
@@ -98,8 +99,9 @@ Public Class RequestsAndRecordsTests
         Dim slNo As Long = MicroRequest(ptNo, Nothing, "V1", "Fever spikes")
         Sql("INSERT INTO microspecimen (pr_slno, specimentype, description, pmc_remarks) VALUES (@p0, 'Blood', 'BLOOD CULTURE', 'Two sets'), (@p0, 'Blood', 'BLOOD SMEAR', NULL), (@p0, 'Urine', 'URINE CULTURE', 'Midstream')", slNo)
         Sql("INSERT INTO microspecimen (pr_slno, specialtype, specialdesc, pmc_remarks) VALUES (@p0, 'Fungal', 'FUNGAL STAIN', 'KOH')", slNo)
+        Sql("INSERT INTO doctorsettings (do_code, drconsulttype, directopdnumber) VALUES (@p0, 'Walk-in', 'OPD-7')", doctors(0))
         Dim text As String = Print("Page=EMRMICROBIOLOGY&PT_NO=" & ptNo & "&DoCode=" & doctors(0) & "&VisitNo=V1&prslno=" & slNo)
-        Assert.Contains("Visit Date 04/03/2024 10:00:00 AM Request type Emergency Requested 05/03/2024 08:20 AM", text)
+        Assert.Contains("Visit Date 04/03/2024 10:00:00 AM Consultation Walk-in OPD-7 Request type Emergency Requested 05/03/2024 08:20 AM", text)
         Assert.Contains("Clinical notes Fever spikes Antibiotics Ceftriaxone", text)
         Assert.Contains("Blood 1 Blood Culture Two sets 2 Blood Smear Urine 3 Urine Culture Midstream", text)
         Assert.Contains("Fungal 4 Fungal Stain KOH", text)
