@@ -2,8 +2,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
     ''' <summary>EMR pages built from a stored layout of controls (EDN_SLNO, EDN_PARENTSLNO, EDC_CONTROLTYPE) and the data saved in them (ICC_DATA).</summary>
     Public Class EMRIPDynamicPageGenerationBLL
         ''' <summary>The page of this type filled with the data saved under the entry (IcnSlno, or PriorIcnSlno when the
-        ''' data is not loaded from the current entry; without one, the entry saved at the consultation OpnKey, or PriorOpnKey), as HTML: a NEWDIV control opens a titled section, every other
-        ''' control prints its label and saved value.</summary>
+        ''' data is not loaded from the current entry; without one, the entry saved at the consultation OpnKey, or
+        ''' PriorOpnKey), as HTML: a NEWDIV control opens a titled section, every other control prints its label and saved value.</summary>
         Public Function LoadHTMLForDynamicPagePrint(ByVal pageDto As EMRIPDynamicPageGenerationDto, ByVal savedData As DataTable, ByVal loadData As Boolean, ByVal callFrom As String) As String
             Dim dt As DataTable = GetTable("SELECT c.edn_slno, c.edn_label, c.edc_controltype, d.icc_data FROM dynpagecontrol c " &
                                            "LEFT JOIN dynpagedata d ON d.edn_slno = c.edn_slno AND (d.icn_slno = @p1 OR (COALESCE(@p1, '') = '' AND d.opnkey = @p2)) WHERE c.edn_type = @p0 ORDER BY c.edn_slno",
