@@ -46,7 +46,7 @@ Partial Public Class EMR_PrintPreview
             ptdata = patientbll.GetPatientById(Request("Pt_No"), "", "", "", "")
             Dim opconsultBLL As New OpConsultBLL
             Dim opconsultdto As New OpConsultDto
-            doctorList = doctorbll.GetDatatable("A.DO_CODE = '" & Request("DoCode") & "'", "", "", "")
+            doctorList = doctorbll.GetDatatable("A.DO_CODE = '" & ("" & Request("DoCode")).Replace("'", "''") & "'", "", "", "")
 
             If ptdata.Rows.Count > 0 Then
 
@@ -77,8 +77,8 @@ Partial Public Class EMR_PrintPreview
                 Else
                     strHTMLString = strHTMLString.Replace("[DOB]", CDate(ptdata.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 End If
-                If Request("VisitDate").Trim().Length > 0 Then
-                    strHTMLString = strHTMLString.Replace("[DoVisit]", Request("VisitDate"))
+                If ("" & Request("VisitDate")).Trim().Length > 0 Then
+                    strHTMLString = strHTMLString.Replace("[DoVisit]", Server.HtmlEncode(Request("VisitDate")))
                 Else
                     strHTMLString = strHTMLString.Replace("[DoVisit]", "")
                 End If
@@ -86,19 +86,21 @@ Partial Public Class EMR_PrintPreview
                 strHTMLString = strHTMLString.Replace("[Work]", ptdata.Rows(0)("PT_NO"))
                 strHTMLString = strHTMLString.Replace("[Email]", ptdata.Rows(0)("PTC_EMAIL").ToString)
                 strHTMLString = strHTMLString.Replace("[Mobile]", ptdata.Rows(0)("PTC_MOBILE").ToString)
-                strHTMLString = strHTMLString.Replace("[DoctorName]", doctorList.Rows(0)("SalutAlias").ToString & " " & doctorList.Rows(0)("DocName").ToString)
+                If doctorList.Rows.Count > 0 Then
+                    strHTMLString = strHTMLString.Replace("[DoctorName]", doctorList.Rows(0)("SalutAlias").ToString & " " & doctorList.Rows(0)("DocName").ToString)
 
 
-                strHTMLString = strHTMLString.Replace("[DSALU]", doctorList.Rows(0)("SalutAlias").ToString)
-                strHTMLString = strHTMLString.Replace("[MEDICALOFFICER]", doctorList.Rows(0)("DocName").ToString)
-                strHTMLString = strHTMLString.Replace("[DEPARTMENT]", doctorList.Rows(0)("DocSpeciality").ToString)
-                Dim strDefaultDocLabel As String = patientbll1.GetDoctorSettings(doctorList.Rows(0)("DoCode")).DefaultDocLabel
-                If strDefaultDocLabel.Length <= 0 Then
-                    strDefaultDocLabel = "Doctor"
+                    strHTMLString = strHTMLString.Replace("[DSALU]", doctorList.Rows(0)("SalutAlias").ToString)
+                    strHTMLString = strHTMLString.Replace("[MEDICALOFFICER]", doctorList.Rows(0)("DocName").ToString)
+                    strHTMLString = strHTMLString.Replace("[DEPARTMENT]", doctorList.Rows(0)("DocSpeciality").ToString)
+                    Dim strDefaultDocLabel As String = patientbll1.GetDoctorSettings(doctorList.Rows(0)("DoCode")).DefaultDocLabel
+                    If strDefaultDocLabel.Length <= 0 Then
+                        strDefaultDocLabel = "Doctor"
+                    End If
+                    strHTMLString = strHTMLString.Replace("[Doctor Label]", strDefaultDocLabel)
+                    strHTMLString = strHTMLString.Replace("[DocQualification]", doctorList.Rows(0)("DocQualification").ToString)
+                    strHTMLString = strHTMLString.Replace("[Speciality]", doctorList.Rows(0)("DocSpeciality").ToString)
                 End If
-                strHTMLString = strHTMLString.Replace("[Doctor Label]", strDefaultDocLabel)
-                strHTMLString = strHTMLString.Replace("[DocQualification]", doctorList.Rows(0)("DocQualification").ToString)
-                strHTMLString = strHTMLString.Replace("[Speciality]", doctorList.Rows(0)("DocSpeciality").ToString)
 
 
                 strHTMLString = strHTMLString.Replace("[SourceOfInromation]", ptdata.Rows(0)("SOURCEOFINFORMATION").ToString)

@@ -101,6 +101,8 @@ Public Class EyeSkinTests
         Assert.DoesNotContain("Eye Examination", html)
         Assert.DoesNotContain("Additional Services", html)
         Assert.DoesNotContain("Medicines", html)
+        Assert.Contains("Eve Noexam", GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMINSUMMARY&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
+        Assert.Contains("Eve Noexam", GetPage("/EMR/PrintPreview.aspx?Page=EYEEXAMSUMMARY&Pt_No=" & k(0) & "&VisitNo=" & k(2)))
     End Sub
 
     ''' <summary>A laser hair removal record of the visit, with three medicines asked about and two treatment sessions.</summary>
