@@ -115,11 +115,11 @@ Partial Public Class EMR_PrintPreview
             End If
 
 
-            If dt.Rows.Count > 0 Then
+            If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 strdiag.AppendLine(" <table class='TableData' style='width:100%;border-top: 1px solid black;    margin-left: -3px;'>")
                 strdiag.AppendLine("<tr><td  colspan='2' style='color: #0063C6 ; height: 25px; margin-bottom: 5px;font-weight: bold;'>Diagnosis</td></tr>")
             End If
-            For Each rowitem As DataRow In dt.Select("", "SDN_PRIMARY")
+            For Each rowitem As DataRow In If(dt Is Nothing, New DataRow() {}, dt.Select("", "SDN_PRIMARY"))
 
                 strdiag.AppendLine("    <tr>")
                 If rowitem.Item("SDN_PRIMARY") = 2 And Not Isdiasecondary Then
@@ -142,7 +142,7 @@ Partial Public Class EMR_PrintPreview
 
                 strdiag.AppendLine("<b>" & rowitem.Item("IC_CODE") & "</b>" & " - " & rowitem.Item("ICC_DESC") & "</td></tr>")
             Next
-            If dt.Rows.Count > 0 Then
+            If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 strdiag.AppendLine("</table>")
             End If
             Html = Html.Replace("[Diagnosis]", strdiag.ToString())
@@ -297,7 +297,7 @@ Partial Public Class EMR_PrintPreview
                     Surgery &= "</tr>"
                     Surgery &= "<tr>"
                     Surgery &= "<td>"
-                    Surgery &= dtSurgery.Rows(0).Item("SRC_REMARKS")
+                    Surgery &= HttpUtility.HtmlEncode(dtSurgery.Rows(0).Item("SRC_REMARKS").ToString())
                     Surgery &= "</td>"
                     Surgery &= "</tr>"
                     Surgery &= "</table>"
@@ -395,6 +395,7 @@ Partial Public Class EMR_PrintPreview
             Dim CtFilters As New Criteria
             CtFilters.Add("DoCode", "=", Request.QueryString("DoCode"))
             objDto = objDocBLl.Retrieve(CtFilters).ElementAtOrDefault(0)
+            If objDto Is Nothing Then objDto = New DoctorDto
             Html = Html.Replace("[DoctorName]", objDto.DocName.ToString())
             Html = Html.Replace("[DocQualification]", objDto.DocQualification.ToString())
             Html = Html.Replace("[Speciality]", objDto.Speciality.ToString())
