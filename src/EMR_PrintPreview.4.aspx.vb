@@ -243,7 +243,7 @@ Partial Class EMR_PrintPreview
                         Else
                             stringBuilder.AppendLine("<td class='TableData' style='border-bottom-color:white;width:25%;'></td>")
                         End If
-                        curdate = dr("PHY_DATE")
+                        If Not IsDBNull(dr("PHY_DATE")) Then curdate = dr("PHY_DATE")
 
                     Next
                     stringBuilder.AppendLine("</tr>")
@@ -319,7 +319,7 @@ Partial Class EMR_PrintPreview
                             stringBuilder.AppendLine("<td class='TableData' style='border-bottom-color:white;'></td>")
 
                         End If
-                        curdate = dr("PHY_DATE")
+                        If Not IsDBNull(dr("PHY_DATE")) Then curdate = dr("PHY_DATE")
 
                     Next
                     stringBuilder.AppendLine("</tr>")
@@ -355,7 +355,7 @@ Partial Class EMR_PrintPreview
 
                     End If
 
-                    If Not IsDBNull("&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & dr("PDC_REMARKS")) Then
+                    If Not IsDBNull(dr("PDC_REMARKS")) Then
                         stringBuilder.AppendLine("&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & HttpUtility.HtmlEncode(dr("PDC_REMARKS").ToString()))
                     End If
                     stringBuilder.AppendLine("</p>")
