@@ -61,7 +61,12 @@ Partial Public Class EMR_PrintPreview
             If Request("pdcode") <> "" Then
                 vpdcode = Request("pdcode").Replace(",", "','")
                 vbmcslno = Request("Bmcslno").Replace(",", "','")
-                LabResult = LabResult.Select("pd_code in ('" & vpdcode & "') and bmc_slno in ('" & vbmcslno & "')", "").CopyToDataTable
+                Dim SelectedRows() As DataRow = LabResult.Select("pd_code in ('" & vpdcode & "') and bmc_slno in ('" & vbmcslno & "')", "")
+                If SelectedRows.Length > 0 Then
+                    LabResult = SelectedRows.CopyToDataTable
+                Else
+                    LabResult = LabResult.Clone()
+                End If
             End If
             'sort data based on select radio buuton value
             If Request("ViewType") = "G" Then
@@ -302,6 +307,7 @@ Partial Public Class EMR_PrintPreview
                                                 ansik = ansik + "<td class='TableData'  >"
 
                                                 Selectdr1 = vNormtable.Select("BMC_CNT=" & FilteredLabResult(Counter).Item("BMC_CNT").ToString & " and TSC_PDCODESUB='" & FilteredLabResult(Counter).Item("TSC_PDCODESUB").ToString & "'", "", DataViewRowState.CurrentRows)
+                                                NormCounter = 1
                                                 For Counter1 As Integer = 0 To Selectdr1.Length - 1
                                                     If Selectdr1(Counter1).Item("PDC_REPTYPE").ToString = "I" Then
                                                         If Trim(Selectdr1(Counter1).Item("IMM_NORMVAL_DESC").ToString) <> "" Then
@@ -388,6 +394,8 @@ Partial Public Class EMR_PrintPreview
 
                                     If r.Count > 0 Then
                                         HplcTable = r.CopyToDataTable
+                                    Else
+                                        HplcTable = New DataTable
                                     End If
 
                                     ansik = ansik & "<div  id='DivTests' class='Tests'>Test : " & FilteredLabResult(Counter).Item("pdc_desc").ToString & "</div>"
@@ -420,19 +428,19 @@ Partial Public Class EMR_PrintPreview
                                         End If
                                         scm.Append("</tr>")
 
-                                        Dim pattern As String = " @<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
+                                        Dim pattern As String = "<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
                                         Dim options As System.Text.RegularExpressions.RegexOptions = System.Text.RegularExpressions.RegexOptions.IgnoreCase
 
                                         Dim strReplace As String = ""
                                         Dim Specimenbool As Boolean = True
-                                        Dim strspecimen = HplcTable.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strspecimen = HplcTable.Rows(Counter1)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         Dim mspecimenHTML As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strspecimen, pattern, options)
                                         For Each mHtml As System.Text.RegularExpressions.Match In mspecimenHTML
                                             strReplace = mHtml.Value
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strspecimen = HplcTable.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strspecimen = HplcTable.Rows(Counter1)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
 
@@ -447,7 +455,7 @@ Partial Public Class EMR_PrintPreview
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Type of Specimen:</div><br />")
 
 
-                                        Dim strsitetaken = HplcTable.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strsitetaken = HplcTable.Rows(Counter1)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Dim mspecimenHTML3 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strsitetaken, pattern, options)
                                         For Each mHtml3 As System.Text.RegularExpressions.Match In mspecimenHTML3
@@ -455,7 +463,7 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strsitetaken = HplcTable.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strsitetaken = HplcTable.Rows(Counter1)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div><article>" + strsitetaken + "</article></div>")
@@ -465,7 +473,7 @@ Partial Public Class EMR_PrintPreview
 
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Clinical Details:</div><br />")
 
-                                        Dim strclinical = "" & HplcTable.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strclinical = "" & HplcTable.Rows(Counter1)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML1 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strclinical, pattern, options)
@@ -474,7 +482,7 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strclinical = HplcTable.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strclinical = HplcTable.Rows(Counter1)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
 
@@ -483,7 +491,7 @@ Partial Public Class EMR_PrintPreview
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Provisional Clinical Diagnosis:</div><br />")
 
 
-                                        Dim strHistory = "" & HplcTable.Rows(0)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strHistory = "" & HplcTable.Rows(Counter1)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML4 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strHistory, pattern, options)
@@ -492,14 +500,14 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strHistory = HplcTable.Rows(0)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strHistory = HplcTable.Rows(Counter1)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
 
                                         scm.Append("<div><article>" + strHistory + "</article></div>")
 
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Gross Description:</div><br />")
-                                        Dim strMacroscopic = "" & HplcTable.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strMacroscopic = "" & HplcTable.Rows(Counter1)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML5 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strMacroscopic, pattern, options)
@@ -508,13 +516,13 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strMacroscopic = HplcTable.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strMacroscopic = HplcTable.Rows(Counter1)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div ><article>" + strMacroscopic + "</article></div>")
 
                                         scm.Append("<div class='ReportHeader' style='font-size:15px;'>Microscopic Description:</div><br />")
-                                        Dim strMicroscopic = "" & HplcTable.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strMicroscopic = "" & HplcTable.Rows(Counter1)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML6 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strMicroscopic, pattern, options)
@@ -523,13 +531,13 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strMicroscopic = HplcTable.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strMicroscopic = HplcTable.Rows(Counter1)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div ><article>" + strMicroscopic + "</article></div>")
 
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Diagnosis:</div><br />")
-                                        Dim strDiagnosis = "" & HplcTable.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strDiagnosis = "" & HplcTable.Rows(Counter1)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML8 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strDiagnosis, pattern, options)
@@ -538,13 +546,13 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strDiagnosis = HplcTable.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strDiagnosis = HplcTable.Rows(Counter1)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div><article>" + strDiagnosis + "</article></div>")
                                         scm.Append("<div class='ReportHeader'style='font-size:15px;'>Comment:</div><br />")
 
-                                        Dim strCommentDetl = "" & HplcTable.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strCommentDetl = "" & HplcTable.Rows(Counter1)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML9 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strCommentDetl, pattern, options)
@@ -553,13 +561,13 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strCommentDetl = HplcTable.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strCommentDetl = HplcTable.Rows(Counter1)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div ><article>" + strCommentDetl + "</article></div>")
 
                                         scm.Append("<div class='ReportHeader' style='font-size:15px;'>Addendum:</div><br />")
-                                        Dim strAddendum = "" & HplcTable.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim strAddendum = "" & HplcTable.Rows(Counter1)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
                                         Dim mspecimenHTML7 As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(strAddendum, pattern, options)
@@ -568,7 +576,7 @@ Partial Public Class EMR_PrintPreview
                                         Next
                                         If strReplace = "" Then
                                             Specimenbool = False
-                                            strAddendum = HplcTable.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            strAddendum = HplcTable.Rows(Counter1)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
                                         scm.Append("<div ><article>" + strAddendum + "</article></div>")
@@ -853,6 +861,7 @@ Partial Public Class EMR_PrintPreview
 
                                         scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
                                         For Counter1 As Integer = 0 To FreeFormTable.Rows.Count - 1
+                                            vScandata = String.Empty
                                             If FreeFormTable.Rows(Counter1).Item("tsc_resultinfile") = "Y" Then
                                                 If Not IsDBNull(FreeFormTable.Rows(Counter1).Item("tsc_resultfilename")) Then
                                                     resPath = FreeFormTable.Rows(Counter1).Item("tsc_resultfilePATH") & "\" & FreeFormTable.Rows(Counter1).Item("tsc_resultfilename")
@@ -937,8 +946,8 @@ Partial Public Class EMR_PrintPreview
                                                 Next
                                             End If
 
+                                            scm.Append(vScandata)
                                         Next
-                                        scm.Append(vScandata)
                                     End If
                                     ansik = ansik & scm.ToString
                                 Case "S"

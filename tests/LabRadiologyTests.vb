@@ -28,7 +28,8 @@ Public Class LabRadiologyTests
         Sql("INSERT INTO labnormalvalue VALUES (@p0, 1, 'IMM', 1, 'I', 'Negative', 'NR', 0, 0), (@p0, 1, 'IMM', 2, 'I', 'Borderline', NULL, 1, 5)", s)
         Sql("INSERT INTO labhistopathology (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub, tsc_main_pdcodesub, hpd_collect, lab_no, hpc_specimen, hpc_sitetaken, hpc_clinical, hpc_history, " &
             "hpc_macroscopic, hpc_microscopic, hpc_diagnosis, hdc_commentdetl, hpc_addendum, tsc_addendumentered) VALUES (@p0, 2, 'HIS', 'HIS', 'HIS', '2024-03-05', 'LAB-42', " &
-            "'Skin piece', 'Left arm', 'Lump', 'Lipoma?', '2 cm grey', 'Fat cells', 'Benign lipoma', 'No malignancy', 'Rechecked', 'Y')", s)
+            "'Skin piece', 'Left arm', 'Lump', 'Lipoma?', '2 cm grey', 'Fat cells', 'Benign lipoma', 'No malignancy', 'Rechecked', 'Y'), " &
+            "(@p0, 2, 'HIS', 'HIS2', 'HIS', '2024-03-05', 'LAB-43', 'Second piece', 'Right arm', NULL, NULL, NULL, NULL, 'Second lipoma', NULL, NULL, 'N')", s)
         Sql("INSERT INTO labinterpretation VALUES (@p0, 2, 'HIS', 'Histo footer note'), (@p0, 7, 'FMT', 'Formatted footer note')", s)
         Sql("INSERT INTO labaddendum VALUES (@p0, 2, 'HIS', 'HIS', 1, 'Histo addendum'), (@p0, 7, 'FMT', 'FMT', 1, 'Formatted addendum')", s)
         Sql("INSERT INTO labmicrobiology (bmc_slno, bmc_cnt, mrn_line, mic_desc, bmd_coll, smc_desc, mrc_fluidtype, orc_desc1, grc_desc1, anc_desc, mrc_sen1, anc_minimum) VALUES " &
@@ -52,7 +53,7 @@ Public Class LabRadiologyTests
         Assert.Contains("Ravi Path MD", text)
         Assert.Contains("Member ID POL-9", text)
         Assert.Contains("IMM test Positive Negative (NR) Borderline 1 - 5 verified IMM", text)
-        For Each part As String In {"Specimen#: Skin piece", "LAB-42", "Left arm", "Lump", "Lipoma?", "2 cm grey", "Fat cells", "Benign lipoma", "No malignancy",
+        For Each part As String In {"Specimen#: Skin piece", "LAB-42", "Specimen#: Second piece", "Right arm", "Second lipoma", "Left arm", "Lump", "Lipoma?", "2 cm grey", "Fat cells", "Benign lipoma", "No malignancy",
                                     "Footer Note: Histo footer note Addendum: Histo addendum",
                                     "Investigation: Culture", "1.E. coli 1.10^5", "Amikacin S 17", "Ampicillin R 14",
                                     "Fasting 92 mg/dL 70-110 Nil g One hour 160 mg/dL 140-180 Trace g",
