@@ -62,6 +62,7 @@ Partial Public Class EMR_PrintPreview
                 dt = bsDoctor.GetLaserTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
                 If dt.Rows.Count = 0 Then
                     dtt1.Clear()
+                    dt.Rows.Add(dt.NewRow())
                 Else
                     If dt.Columns.Contains("OPN_KEY") AndAlso IsDBNull(dt.Rows(0)("OPN_KEY")) Then
                         dtt1.Clear()
@@ -115,7 +116,7 @@ Partial Public Class EMR_PrintPreview
                     strIVE = "No"
                 End If
                 If strIVE <> String.Empty Then
-                    strSymptoms = strSymptoms + "</tr><td>Pregnancy:</td><td><b>" + strIVE + "</b></td></tr>"
+                    strSymptoms = strSymptoms + "<tr><td>Pregnancy:</td><td><b>" + strIVE + "</b></td></tr>"
                 End If
                 strIVE = String.Empty
                 ' Same rule as pregnancy: only "Y" prints Yes.
@@ -246,6 +247,7 @@ Partial Public Class EMR_PrintPreview
                 dt = bsDoctor.GetLaserTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
                 If dt.Rows.Count = 0 Then
                     dtt1.Clear()
+                    dt.Rows.Add(dt.NewRow())
                 Else
                     If dt.Columns.Contains("OPN_KEY") AndAlso IsDBNull(dt.Rows(0)("OPN_KEY")) Then
                         dtt1.Clear()
@@ -294,7 +296,7 @@ Partial Public Class EMR_PrintPreview
                     strIVE = "No"
                 End If
                 If strIVE <> String.Empty Then
-                    strSymptoms = strSymptoms + "</tr><td>Pregnancy:</td><td><b>" + strIVE + "</b></td></tr>"
+                    strSymptoms = strSymptoms + "<tr><td>Pregnancy:</td><td><b>" + strIVE + "</b></td></tr>"
                 End If
                 strIVE = String.Empty
                 If Not IsDBNull(dt.Rows(0)("ABNORMAL_BLEEDING")) Then

@@ -127,7 +127,7 @@ Public Class EyeSkinTests
     End Sub
 
     <Fact>
-    Public Sub LaserHairRemovalWithAnOpnKeyPrintsThatConsultationAndAVisitWithNoRecordPrintsNothing()
+    Public Sub LaserHairRemovalWithAnOpnKeyPrintsThatConsultationAndAVisitWithNoRecordPrintsTheFormWithoutOne()
         Dim k As String() = PatientAndDoctor("LIA TWICE")
         Dim first As Long = NewNumber()
         LaserRecord(k, first, "Record one")
@@ -136,7 +136,8 @@ Public Class EyeSkinTests
         Assert.Contains("Record two", text)
         Assert.DoesNotContain("Record one", text)
         Dim none As String = GetPage("/EMR/PrintPreview.aspx?Page=LASERHAIRREMOVAL&opnkey=&PT_NO=" & k(0) & "&visitno=" & NewKey("V") & "&DoCode=" & k(1))
-        Assert.DoesNotContain("Lia Twice", none)
+        Assert.Contains("Lia Twice", none)
+        Assert.DoesNotContain("Earlier Session Taken", none)
     End Sub
 
     <Fact>
