@@ -101,6 +101,7 @@ Partial Class EMR_PrintPreview
 
             oCriteria.Add("DoCode", "=", Request("DoCode"), "")
             oDoctorDto = oDoctorBLL.Retrieve(oCriteria).ElementAtOrDefault(0)
+            If oDoctorDto Is Nothing Then oDoctorDto = New DoctorDto
             sHtml = sHtml.Replace("[DoctorName]", oDoctorDto.DocName.ToString)
             sHtml = sHtml.Replace("[DocQualification]", oDoctorDto.DocQualification.ToString)
             sHtml = sHtml.Replace("[Speciality]", oDoctorDto.Speciality.ToString)
@@ -265,6 +266,7 @@ Partial Class EMR_PrintPreview
 
             oCriteria.Add("DoCode", "=", Request("DoCode"), "")
             oDoctorDto = oDoctorBLL.Retrieve(oCriteria).ElementAtOrDefault(0)
+            If oDoctorDto Is Nothing Then oDoctorDto = New DoctorDto
             sHtml = sHtml.Replace("[DoctorName]", oDoctorDto.DocName.ToString)
             sHtml = sHtml.Replace("[DocQualification]", oDoctorDto.DocQualification.ToString)
             sHtml = sHtml.Replace("[Speciality]", oDoctorDto.Speciality.ToString)
@@ -330,12 +332,12 @@ Partial Class EMR_PrintPreview
                 sHtml = sHtml.Replace("[URGENT]", IIf((oDT.Rows(0).Item("VRC_REQTYPE") & "") = "U", "<b style='margin-right: 3px;'>&#10004;</b>", ""))
                 sHtml = sHtml.Replace("[EMERGENCY]", IIf((oDT.Rows(0).Item("VRC_REQTYPE") & "") = "E", "<b style='margin-right: 3px;'>&#10004;</b>", ""))
 
-                sHtml = sHtml.Replace("[REMARKS]", oDT.Rows(0).Item("VISITREMARKS").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
+                sHtml = sHtml.Replace("[REMARKS]", Server.HtmlEncode(oDT.Rows(0).Item("VISITREMARKS").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
 
                 sHtml = sHtml.Replace("[ReqDate]", vGetFunction.GetDateString(oDT.Rows(0).Item("VRD_VISITDATE"), "dd/MM/yyyy"))
                 sHtml = sHtml.Replace("[ReqTime]", oDT.Rows(0).Item("VREQTODATE"))
                 sHtml = sHtml.Replace("[ReqDr]", oDT.Rows(0).Item("DOCTORTONAME"))
-                sHtml = sHtml.Replace("[NOTES]", oDT.Rows(0).Item("ReplyRemark").ToString.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
+                sHtml = sHtml.Replace("[NOTES]", Server.HtmlEncode(oDT.Rows(0).Item("ReplyRemark").ToString).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />"))
 
                 sMergeCel.Clear()
                 sHtml = sHtml.Replace("[ReqToDate]", vGetFunction.GetDateString(oDT.Rows(0).Item("VRD_VISITDATE"), "dd/MM/yyyy"))
