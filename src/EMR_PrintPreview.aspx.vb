@@ -211,6 +211,7 @@ Partial Class EMR_PrintPreview
             ' With no doctor for this code, ElementAtOrDefault gives Nothing and the next line
             ' throws. The catch below then logs it, and the slip is not shown.
             objCoreD = objBLLD.Retrieve(objCriteria).ElementAtOrDefault(0)
+            If objCoreD Is Nothing Then objCoreD = New DoctorDto
             strHtml = strHtml.Replace("[DoctorName]", Server.HtmlEncode(objCoreD.DocName.ToString()))
 
             strHtml = strHtml.Replace("[DocQualification]", Server.HtmlEncode(objCoreD.DocQualification.ToString()))
@@ -452,8 +453,8 @@ JUMP0:
                                         sb.AppendLine("</tr>")
                                     Else
                                         If prevProcName = "" Then
-                                            If Not IsDBNull(dtinvg.DefaultView.ToTable("", True, "PROCNAME").Rows(0).Item("PROCNAME")) Then
-                                                prevProcName = dtinvg.DefaultView.ToTable("", True, "PROCNAME").Rows(0).Item("PROCNAME")
+                                            If Not IsDBNull(rowGrouped("PROCNAME")) Then
+                                                prevProcName = rowGrouped("PROCNAME")
                                             Else
                                                 prevProcName = "OTHERS"
                                             End If
@@ -500,7 +501,7 @@ JUMP0:
 
             'load prescriptions
 
-            If Request("Type") = "All" Or Request("Type").Contains("5") Then
+            If Request("Type") = "All" OrElse (Request("Type") IsNot Nothing AndAlso Request("Type").Split(","c).Any(Function(p) p.Trim() = "5")) Then
                 Dim sbAdvices As StringBuilder
                 Dim objIPPrescr = LoadIPPrescriptions(hidFdte.Value, hidTdte.Value)
                 sbAdvices = New StringBuilder()
