@@ -915,7 +915,7 @@ Partial Class EMR_PrintPreview
                                     End If
                                 End If
                                 If Not IsDBNull(DtTable.Rows(0)("DT_CIRCUMREM")) Then
-                                    If DtTable.Rows(0)("DT_CIRCUMREM") = "Y" Then
+                                    If DtTable.Rows(0)("DT_CIRCUMREM").ToString() <> "" Then
                                         IsPhysical = True
                                     End If
                                 End If
@@ -1110,7 +1110,7 @@ Partial Class EMR_PrintPreview
                                         End If
                                     End If
                                     If Not IsDBNull(DtTable.Rows(0)("DT_CIRCUMREM")) Then
-                                        If DtTable.Rows(0)("DT_CIRCUMREM") = "Y" Then
+                                        If DtTable.Rows(0)("DT_CIRCUMREM").ToString() <> "" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Circumcision</td>")
                                             sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("DT_CIRCUMREM") & "</td>")

@@ -78,6 +78,8 @@ Partial Class EMR_PrintPreview
                             sb.AppendLine("<td class='TableData'>Female</td>")
                         ElseIf dr("PP_GENDER") = "M" Then
                             sb.AppendLine("<td class='TableData'>Male</td>")
+                        Else
+                            sb.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(dr("PP_GENDER").ToString()) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td class='TableData'></td>")
@@ -89,7 +91,7 @@ Partial Class EMR_PrintPreview
                     sb.AppendLine("<td class='TableData'>" & dr("PP_BIRTHPLACE") & "</td>")
                     sb.AppendLine("<td class='TableData'>" & dr("PP_DURATION") & "</td>")
                     sb.AppendLine("<td class='TableData'>" & dr("PPC_CURRSTATUS") & "</td>")
-                    sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("PP_COMMENTS") & "</td>")
+                    sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(dr("PP_COMMENTS").ToString()) & "</td>")
                     sb.AppendLine("</tr>")
                     slNo = slNo + 1
                 Next
@@ -798,7 +800,7 @@ Partial Class EMR_PrintPreview
                 If Not IsDBNull(dr("DT_EARLYDISCHARGE")) AndAlso dr("DT_EARLYDISCHARGE") = "Y" Then
                     blnflagforantenatalnotes = True
                 End If
-                If Not IsDBNull(dr("DT_CIRCUMREM")) AndAlso dr("DT_CIRCUMREM") = "Y" Then
+                If Not IsDBNull(dr("DT_CIRCUMREM")) AndAlso dr("DT_CIRCUMREM").ToString() <> "" Then
                     blnflagforantenatalnotes = True
                 End If
                 If Not IsDBNull(dr("DT_ROOM")) AndAlso dr("DT_ROOM") = "Y" Then
@@ -954,7 +956,7 @@ Partial Class EMR_PrintPreview
                         sb.AppendLine("<td colspan='3'>: " & dr("DT_EARLYDISCHARGEREM") & "</td>")
                         sb.AppendLine("</tr>")
                     End If
-                    If Not IsDBNull(dr("DT_CIRCUMREM")) AndAlso dr("DT_CIRCUMREM") = "Y" Then
+                    If Not IsDBNull(dr("DT_CIRCUMREM")) AndAlso dr("DT_CIRCUMREM").ToString() <> "" Then
                         sb.AppendLine("<tr>")
                         sb.AppendLine("<td>Circumcision</td>")
                         sb.AppendLine("<td colspan='3'>:" & dr("DT_CIRCUMREM") & "</td>")
