@@ -64,7 +64,8 @@ Partial Class EMR_PrintPreview
                         templbmc_Slno = Request("pdcode").Replace("'", "''").Replace(",", "','")
                         ReferenceNoteDefaultValue = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
 
-                        dtResult = dtResult.Select("pd_code in ('" & templbmc_Slno & "') and bmc_slno in ('" & ReferenceNoteDefaultValue & "')", "").CopyToDataTable
+                        Dim drPick() As DataRow = dtResult.Select("pd_code in ('" & templbmc_Slno & "') and bmc_slno in ('" & ReferenceNoteDefaultValue & "')", "")
+                        dtResult = If(drPick.Length > 0, drPick.CopyToDataTable, dtResult.Clone())
                     End If
                     If Request("ViewType") = "G" Then
                         DRTest = dtResult.Select("", "PGN_ORDER, PGC_DESC, PDN_ORDER, PD_CODE, TGN_NO, PDC_DESC", DataViewRowState.CurrentRows)
@@ -231,7 +232,7 @@ Partial Class EMR_PrintPreview
                     End If
                     If VdtNorNull = True Then
                         If Request("Type") = "Other" AndAlso
-                            (DRTest(j).Item("PDC_REPTYPE") = "I" Or DRTest(j).Item("PDC_REPTYPE") <> "N" Or DRTest(j).Item("PDC_REPTYPE") <> "X") Then
+                            (DRTest(j).Item("PDC_REPTYPE") = "I" Or DRTest(j).Item("PDC_REPTYPE") = "N" Or DRTest(j).Item("PDC_REPTYPE") = "X") Then
 
                         Else
                             If PrevSlNo <> CGN AndAlso DRTest(j).Item("PD_CODE") <> DRTest(j).Item("tsc_pdcodesub") Then
@@ -332,6 +333,7 @@ Partial Class EMR_PrintPreview
                                 If DRTest(j).Item("PDC_REPTYPE") = "I" Then
                                     dtNorm = BLL.GetNormalValue(DRTest(j).Item("BMC_SLNO"), "")
                                     groupbycontent = groupbycontent & "<td class='TableData'  >"
+                                    NewP = 1
                                     DRNor = dtNorm.Select("BMC_CNT=" & DRTest(j).Item("BMC_CNT").ToString & " and TSC_PDCODESUB='" & DRTest(j).Item("TSC_PDCODESUB").ToString & "'", "", DataViewRowState.CurrentRows)
                                     For k As Integer = 0 To DRNor.Length - 1
                                         If DRNor(k).Item("PDC_REPTYPE").ToString = "I" Then
@@ -438,6 +440,8 @@ Partial Class EMR_PrintPreview
                         drHist = BLL.GetHistopathology(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT")).Select("TSC_MAIN_PDCODESUB='" & DRTest(j).Item("PD_CODE") & "'")
                         If drHist.Count > 0 Then
                             dtHistopathology = drHist.CopyToDataTable
+                        Else
+                            dtHistopathology = New DataTable
                         End If
                         groupbycontent = groupbycontent & "<div  id='DivTests' class='Tests'>Test : " & DRTest(j).Item("pdc_desc").ToString & "</div>"
 
@@ -466,7 +470,7 @@ Partial Class EMR_PrintPreview
                             gralsesttind.Append("</tr>")
 
 
-                            Dim Pattern As String = " @<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
+                            Dim Pattern As String = "<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
                             Dim options As RegexOptions = RegexOptions.IgnoreCase
 
                             Dim Matched As String
@@ -474,13 +478,13 @@ Partial Class EMR_PrintPreview
 
                             Matched = ""
                             isanHtml = True ' Assume it's a HTML field
-                            Dim sourceString As String = dtHistopathology.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            Dim sourceString As String = dtHistopathology.Rows(history)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             For Each m As Match In Regex.Matches(sourceString, Pattern, options)
                                 Matched = m.Value
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceString = dtHistopathology.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceString = dtHistopathology.Rows(history)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & sourceString & _
                                                 "</td></tr>")
@@ -492,21 +496,21 @@ Partial Class EMR_PrintPreview
                             'To maintain tab format save
 
 
-                            Dim sourceType As String = dtHistopathology.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            Dim sourceType As String = dtHistopathology.Rows(history)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             For Each m As Match In Regex.Matches(sourceType, Pattern, options)
                                 Matched = m.Value
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceType = dtHistopathology.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceType = dtHistopathology.Rows(history)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div><article>" & sourceType & "</article></div>")
                             gralsesttind.Append("<div class='ReportHeader'>Clinical Details:</div><br />")
                             'To maintain tab format save
                             Dim sourceClin As String
 
-                            sourceClin = "" & dtHistopathology.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceClin = "" & dtHistopathology.Rows(history)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceClin, Pattern, options)
@@ -514,7 +518,7 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceClin = dtHistopathology.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceClin = dtHistopathology.Rows(history)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div ><article>" & sourceClin & "</article></div>")
 
@@ -522,7 +526,7 @@ Partial Class EMR_PrintPreview
                             'To maintain tab format save
                             Dim sourceHist As String
 
-                            sourceHist = "" & dtHistopathology.Rows(0)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceHist = "" & dtHistopathology.Rows(history)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceHist, Pattern, options)
@@ -530,7 +534,7 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceHist = dtHistopathology.Rows(0)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceHist = dtHistopathology.Rows(history)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div><article>" & sourceHist & "</article></div>")
 
@@ -538,7 +542,7 @@ Partial Class EMR_PrintPreview
                             'To maintain tab format save
                             Dim sourceMACRO As String
 
-                            sourceMACRO = "" & dtHistopathology.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceMACRO = "" & dtHistopathology.Rows(history)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceMACRO, Pattern, options)
@@ -546,14 +550,14 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceMACRO = dtHistopathology.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceMACRO = dtHistopathology.Rows(history)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div ><article>" & sourceMACRO & "</article></div>")
                             gralsesttind.Append("<div class='ReportHeader'>Microscopic Description:</div><br />")
                             'To maintain tab format save
                             Dim CsourceMICROSCO As String
 
-                            CsourceMICROSCO = "" & dtHistopathology.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            CsourceMICROSCO = "" & dtHistopathology.Rows(history)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(CsourceMICROSCO, Pattern, options)
@@ -561,14 +565,14 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                CsourceMICROSCO = dtHistopathology.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                CsourceMICROSCO = dtHistopathology.Rows(history)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div ><article>" & CsourceMICROSCO & "</article></div>")
                             gralsesttind.Append("<div class='ReportHeader'>Diagnosis:</div><br />")
                             'To maintain tab format save
                             Dim sourceDxony As String
 
-                            sourceDxony = "" & dtHistopathology.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceDxony = "" & dtHistopathology.Rows(history)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceDxony, Pattern, options)
@@ -576,14 +580,14 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceDxony = dtHistopathology.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceDxony = dtHistopathology.Rows(history)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div><article>" & sourceDxony & "</article></div>")
 
                             gralsesttind.Append("<div class='ReportHeader'>Comment:</div><br />")
                             Dim sourceCommnt As String
 
-                            sourceCommnt = "" & dtHistopathology.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceCommnt = "" & dtHistopathology.Rows(history)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceCommnt, Pattern, options)
@@ -591,7 +595,7 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceCommnt = dtHistopathology.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceCommnt = dtHistopathology.Rows(history)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div ><article>" & sourceCommnt & "</article></div>")
 
@@ -599,7 +603,7 @@ Partial Class EMR_PrintPreview
                             'To maintain tab format save
                             Dim sourceAddendum As String
 
-                            sourceAddendum = "" & dtHistopathology.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                            sourceAddendum = "" & dtHistopathology.Rows(history)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                             Matched = ""
                             isanHtml = True
                             For Each m As Match In Regex.Matches(sourceAddendum, Pattern, options)
@@ -607,7 +611,7 @@ Partial Class EMR_PrintPreview
                             Next
                             If Matched = "" Then
                                 isanHtml = False
-                                sourceAddendum = dtHistopathology.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                sourceAddendum = dtHistopathology.Rows(history)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
                             gralsesttind.Append("<div ><article>" & sourceAddendum & "</article></div>")
 
@@ -924,6 +928,7 @@ Partial Class EMR_PrintPreview
                             gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
 
                             For Formated As Integer = 0 To dtMultiResult.Rows.Count - 1
+                                html = String.Empty
                                 If dtMultiResult.Rows(Formated).Item("tsc_resultinfile") = "Y" Then
                                     If Not IsDBNull(dtMultiResult.Rows(Formated).Item("tsc_resultfilename")) Then
                                         Dim sFilePath As String
@@ -1029,8 +1034,8 @@ Partial Class EMR_PrintPreview
                                     Next
 
                                 End If
+                                gralsesttind.Append(html)
                             Next
-                            gralsesttind.Append(html)
                         End If
                         groupbycontent = groupbycontent & gralsesttind.ToString
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "S" Then
