@@ -82,7 +82,7 @@ Partial Class EMR_PrintPreview
                     NaSlno = dtERInfo.Rows(0)("NA_SLNO")
                 End If
             End If
-            If Not IsDBNull(Docdetlst) Then
+            If Docdetlst IsNot Nothing AndAlso Docdetlst.Count > 0 Then
                 myStrsample = myStrsample.Replace("[AttendingDr]", Docdetlst(0).Salutation & " " & Docdetlst(0).DocName)
             Else
                 myStrsample = myStrsample.Replace("[AttendingDr]", "")
@@ -119,7 +119,7 @@ Partial Class EMR_PrintPreview
                     myStrsample = myStrsample.Replace("[Discahrgedate]", "")
                 End If
                 If Not IsDBNull(dtntrst.Rows(0)("ODC_ADMISSIONREASON")) Then
-                    myStrsample = myStrsample.Replace("[ReasonOfAdmission]", dtntrst.Rows(0)("ODC_ADMISSIONREASON"))
+                    myStrsample = myStrsample.Replace("[ReasonOfAdmission]", HttpUtility.HtmlEncode(dtntrst.Rows(0)("ODC_ADMISSIONREASON").ToString()))
                 Else
                     myStrsample = myStrsample.Replace("[ReasonOfAdmission]", "")
                     myStrsample = myStrsample.Replace("[tradmname]", "display:none;")
@@ -127,28 +127,28 @@ Partial Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(dtntrst.Rows(0)("ODC_COMORBID")) Then
-                    myStrsample = myStrsample.Replace("[CoMorbid]", dtntrst.Rows(0)("ODC_COMORBID"))
+                    myStrsample = myStrsample.Replace("[CoMorbid]", HttpUtility.HtmlEncode(dtntrst.Rows(0)("ODC_COMORBID").ToString()))
                 Else
                     myStrsample = myStrsample.Replace("[CoMorbid]", "")
                     myStrsample = myStrsample.Replace("[trcomorbid]", "display:none;")
                     myStrsample = myStrsample.Replace("[trcomorbiddata]", "display:none;")
                 End If
                 If Not IsDBNull(dtntrst.Rows(0)("ODC_FINDINGS")) Then
-                    myStrsample = myStrsample.Replace("[SignificantFindings]", dtntrst.Rows(0)("ODC_FINDINGS"))
+                    myStrsample = myStrsample.Replace("[SignificantFindings]", HttpUtility.HtmlEncode(dtntrst.Rows(0)("ODC_FINDINGS").ToString()))
                 Else
                     myStrsample = myStrsample.Replace("[SignificantFindings]", "")
                     myStrsample = myStrsample.Replace("[trsignificant]", "display:none;")
                     myStrsample = myStrsample.Replace("[trsignificantname]", "display:none;")
                 End If
                 If Not IsDBNull(dtntrst.Rows(0)("ODC_DISCHARGECONDITION")) Then
-                    myStrsample = myStrsample.Replace("[ConditiononDischarge]", dtntrst.Rows(0)("ODC_DISCHARGECONDITION"))
+                    myStrsample = myStrsample.Replace("[ConditiononDischarge]", HttpUtility.HtmlEncode(dtntrst.Rows(0)("ODC_DISCHARGECONDITION").ToString()))
                 Else
                     myStrsample = myStrsample.Replace("[ConditiononDischarge]", "")
                     myStrsample = myStrsample.Replace("[trcondition]", "display:none;")
                     myStrsample = myStrsample.Replace("[trconditionname]", "display:none;")
                 End If
                 If (Not IsDBNull(dtntrst.Rows(0)("ODC_OTHERINSTRUCTION"))) Then
-                    myStrsample = myStrsample.Replace("[otherInstructions]", dtntrst.Rows(0)("ODC_OTHERINSTRUCTION"))
+                    myStrsample = myStrsample.Replace("[otherInstructions]", HttpUtility.HtmlEncode(dtntrst.Rows(0)("ODC_OTHERINSTRUCTION").ToString()))
                 Else
                     myStrsample = myStrsample.Replace("[otherInstructions]", "")
                     myStrsample = myStrsample.Replace("[trotherInstructions]", "display:none;")

@@ -226,5 +226,7 @@ Public Class InpatientTests
         Assert.DoesNotContain("Pain in left forearm", text)
         Assert.DoesNotContain("Hypertension", text)
         Assert.DoesNotMatch("\[\w+\]", text)
+        Sql("UPDATE opconsult SET doctorcode = 'NODOCTOR' WHERE opnkey = @p0", s.OpnKey)
+        Assert.Contains("Attending doctor Arrived", Print("EMR_ERDISCHARGESUMMARY", "&PT_NO=" & s.PtNo & "&DoCode=" & s.DoCode & "&visitno=VER"))
     End Sub
 End Class
