@@ -99,9 +99,9 @@ Partial Class EMR_PrintPreview
                         If Itemimage("PFILEID") = Val(Item1) Then
                             sbl.AppendLine(" <div id='imgFile' style='float:left;page-break-inside:avoid;margin-left:10px;width:" + maxwidth + ";text-align:center;border: none;' >")
                             sbl.AppendLine(" <input  style='margin-left:10px;max-width:595px;max-height:542px;' type='image' src='" + HtmlText(objHospitalSetDto.WebImagePath + "/" + FolderPath + "/" & Itemimage("FTPFILENAME")) & "' id='' />")
-                            sbl.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & HtmlText(Itemimage("DESCRIPTION")) & " <b />")
+                            sbl.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & HtmlText(Itemimage("DESCRIPTION")) & " </b>")
                             If Not IsDBNull(Itemimage("DOCDATE")) Then
-                                sbl.AppendLine("<br /><b>Document Date:" + objgen.GetDateString(CDate(Itemimage("DOCDATE")), "dd/MM/yyyy") + "<b />")
+                                sbl.AppendLine("<br /><b>Document Date:" + objgen.GetDateString(CDate(Itemimage("DOCDATE")), "dd/MM/yyyy") + "</b>")
                             End If
                             sbl.AppendLine("</div></div>")
 
@@ -127,10 +127,10 @@ Partial Class EMR_PrintPreview
             For Each drow As DataRow In DtConsultation.Rows
                 If Not IsDBNull(drow("DESCRIPTION")) Then
                     If drow("DESCRIPTION").ToString.ToUpper.Trim = "Treatment Plan".ToUpper.Trim Then
-                        StrTreatlemt = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Treatment Plan </div><br /><div style='color:#090808'>" & drow("REMARKS") & "</div></div>"
+                        StrTreatlemt = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Treatment Plan </div><br /><div style='color:#090808'>" & HtmlText(drow("REMARKS")) & "</div></div>"
                     End If
                     If drow("DESCRIPTION").ToString.ToUpper.Trim = "Doctor Recommendation".ToUpper.Trim Then
-                        StrRecommend = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Doctor Recommendation </div>" & drow("REMARKS") & "</div>"
+                        StrRecommend = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Doctor Recommendation </div>" & HtmlText(drow("REMARKS")) & "</div>"
                     End If
                 End If
             Next
