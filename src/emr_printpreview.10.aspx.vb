@@ -101,9 +101,9 @@ Partial Class EMR_PrintPreview
             dt_InvData = bll_Inv.LoadElectroNeurophysiology(Request("PT_NO"), visno, Request("DOCODE"), Request("encode"))
             If Not dt_InvData Is Nothing Then
                 If dt_InvData.Rows.Count > 0 Then
-                    sfilename = sfilename.Replace("[Medication]", dt_InvData.Rows(0)("medication").ToString().Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "")
-                    sfilename = sfilename.Replace("[Diagnosis]", dt_InvData.Rows(0)("diagnosis").ToString().Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "")
-                    sfilename = sfilename.Replace("[Consultant]", dt_InvData.Rows(0)("doc_name") & "")
+                    sfilename = sfilename.Replace("[Medication]", Server.HtmlEncode(dt_InvData.Rows(0)("medication").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "")
+                    sfilename = sfilename.Replace("[Diagnosis]", Server.HtmlEncode(dt_InvData.Rows(0)("diagnosis").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "")
+                    sfilename = sfilename.Replace("[Consultant]", Server.HtmlEncode(dt_InvData.Rows(0)("doc_name") & ""))
                     sfilename = sfilename.Replace("[nerve1]", IIf((dt_InvData.Rows(0)("NERVE1") & "") = "Y", "&#10004;", "&nbsp;&nbsp;&nbsp;"))
                     sfilename = sfilename.Replace("[nerve2]", IIf((dt_InvData.Rows(0)("NERVE2") & "") = "Y", "&#10004;", "&nbsp;&nbsp;&nbsp;"))
                     sfilename = sfilename.Replace("[nerve3]", IIf((dt_InvData.Rows(0)("NERVE3") & "") = "Y", "&#10004;", "&nbsp;&nbsp;&nbsp;"))
@@ -239,10 +239,10 @@ Partial Class EMR_PrintPreview
             DtSurgery = SurgeryRequestBllObj.GetSurgeryDeclarationDetails(Request("PT_NO"), ActDate, Request("docode"), Request("TbSlno"))
             If DtSurgery.Rows.Count > 0 Then
                 content = content.Replace("[Department]", DtSurgery.Rows(0)("DPC_DESC") & "")
-                content = content.Replace("[Diagnosis]", DtSurgery.Rows(0)("DIAGNOSIS") & "")
+                content = content.Replace("[Diagnosis]", Server.HtmlEncode(DtSurgery.Rows(0)("DIAGNOSIS") & ""))
                 content = content.Replace("[Doctor]", DtSurgery.Rows(0)("DOC_NAME") & "")
                 content = content.Replace("[Mstatus]", DtSurgery.Rows(0)("MSC_DESC") & "")
-                content = content.Replace("[Complications]", DtSurgery.Rows(0)("MAJOR_COMPLICTN") & "")
+                content = content.Replace("[Complications]", Server.HtmlEncode(DtSurgery.Rows(0)("MAJOR_COMPLICTN") & ""))
 
                 If (Not IsDBNull(DtSurgery.Rows(0)("BKD_DATE"))) Then
                     SurgeryDate = objGen.GetDateString(DtSurgery.Rows(0)("BKD_DATE"), "dd/MM/yyyy")
@@ -310,7 +310,8 @@ Partial Class EMR_PrintPreview
         Dim objGenFun As New GenFunction
         Try
             Using ms = New MemoryStream(bytes)
-                System.Drawing.Image.FromStream(ms)
+                Using img = System.Drawing.Image.FromStream(ms)
+                End Using
             End Using
         Catch ex As ArgumentException
             objGenFun.AddToLogFile("Method Name : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception Name: " & ex.Message & " Exception Source : " & ex.Source, Nothing, "", "")
