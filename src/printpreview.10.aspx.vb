@@ -205,6 +205,7 @@ Partial Class EMR_PrintPreview
                                 End If
                             Else
                                 PresCriptionslist.AppendLine("<td class='TableData'>" & dos & "</td>")
+                                PresCriptionslist.AppendLine("<td class='TableData'>" & Server.HtmlEncode(StrConv(Convert.ToString(Row("UOM")), vbProperCase)) & "</td>")
 
                             End If
 
