@@ -73,9 +73,15 @@ Partial Public Class EMR_PrintPreview
                     strhtmlcontent = strhtmlcontent.Replace("[DoVisit]", "")
                 End If
                 strhtmlcontent = strhtmlcontent.Replace("[Mobile]", HttpUtility.HtmlEncode(dtPatient.Rows(0)("PTC_MOBILE").ToString()))
-                strhtmlcontent = strhtmlcontent.Replace("[DoctorName]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocName").ToString()))
-                strhtmlcontent = strhtmlcontent.Replace("[DocQualification]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocQualification").ToString()))
-                strhtmlcontent = strhtmlcontent.Replace("[Speciality]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocSpeciality").ToString()))
+                If dtDoc.Rows.Count > 0 Then
+                    strhtmlcontent = strhtmlcontent.Replace("[DoctorName]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocName").ToString()))
+                    strhtmlcontent = strhtmlcontent.Replace("[DocQualification]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocQualification").ToString()))
+                    strhtmlcontent = strhtmlcontent.Replace("[Speciality]", HttpUtility.HtmlEncode(dtDoc.Rows(0)("DocSpeciality").ToString()))
+                Else
+                    strhtmlcontent = strhtmlcontent.Replace("[DoctorName]", "")
+                    strhtmlcontent = strhtmlcontent.Replace("[DocQualification]", "")
+                    strhtmlcontent = strhtmlcontent.Replace("[Speciality]", "")
+                End If
                 strhtmlcontent = strhtmlcontent.Replace("[Nationality]", HttpUtility.HtmlEncode(dtPatient.Rows(0)("PTC_NATIONALITY").ToString()))
                 ' A 12-hour clock with an AM/PM marker is used. For example, 14:05:09 on 5 March
                 ' 2024 prints as "05/03/2024 02:05:09 PM".
