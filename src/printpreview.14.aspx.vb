@@ -288,7 +288,7 @@ Partial Class EMR_PrintPreview
                     strContents = strContents.Replace("[TINT]", "")
                 End If
                 If IsDBNull(dtDB.Rows(0)("eec_Advice")) = False Then
-                    strContents = strContents.Replace("[ADVICE]", (dtDB.Rows(0)("eec_Advice")))
+                    strContents = strContents.Replace("[ADVICE]", Server.HtmlEncode(dtDB.Rows(0)("eec_Advice").ToString()))
                 Else
                     strContents = strContents.Replace("[ADVICE]", "")
 
@@ -389,7 +389,7 @@ Partial Class EMR_PrintPreview
                     strContents = strContents.Replace("[DOB]", CDate(dtDB.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
                 End If
 
-                If Request("VisitDate").Trim.Length > 0 Then
+                If ("" & Request("VisitDate")).Trim.Length > 0 Then
                     strContents = strContents.Replace("[DoVisit]", Server.HtmlEncode(Request("VisitDate")))
                 Else
                     strContents = strContents.Replace("[DoVisit]", "")
