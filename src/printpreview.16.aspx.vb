@@ -132,7 +132,7 @@ Partial Public Class EMR_PrintPreview
                 For i As Integer = 0 To infertiledt.Rows.Count - 1
 
                     If Request("EntryFrom") = "DSEARCH" Or Request("EntryFrom") = "VIEWALL" Then
-                        strgdetail.AppendLine("<br/><br/><div class='SubText'> " & IIf(IsDBNull(infertiledt.Rows(i).Item("VSD_DATE")), "", CDate(infertiledt.Rows(i).Item("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />")
+                        strgdetail.AppendLine("<br/><br/><div class='SubText'> " & If(IsDBNull(infertiledt.Rows(i).Item("VSD_DATE")), "", CDate(infertiledt.Rows(i).Item("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />")
                         visitno = infertiledt.Rows(i).Item("VSC_SLNO")
                         opnkey = infertiledt.Rows(i).Item("OPN_KEY")
                     End If
@@ -184,6 +184,7 @@ Partial Public Class EMR_PrintPreview
                     '--end of Obst Data--
 
                     If Not IsDBNull(infertiledt.Rows(i).Item("IN_PAIN")) Then
+                        preg = ""
                         If (infertiledt.Rows(i).Item("IN_PAIN").ToString() = "L") Then
                             preg = "+"
                         ElseIf (infertiledt.Rows(i).Item("IN_PAIN").ToString() = "N") Then
@@ -222,7 +223,7 @@ Partial Public Class EMR_PrintPreview
                         If Not IsDBNull(infertiledt.Rows(i).Item("IN_LMPDATE")) Then
                             strgdetail.AppendLine("<tr><td>L M P </td><td>:</td><td>" & IIf(IsDBNull(infertiledt.Rows(i).Item("IN_LMPDATE")), "", CDate(infertiledt.Rows(i).Item("IN_LMPDATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</td></tr>")
                         End If
-                        If infertiledt.Rows(i).Item("IN_PRESS").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_DM").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_DB").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_THYROID").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_ILLNESS") = "Y" Then
+                        If infertiledt.Rows(i).Item("IN_PRESS").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_DM").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_DB").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_THYROID").ToString() = "Y" Or infertiledt.Rows(i).Item("IN_ILLNESS").ToString() = "Y" Then
                             strgdetail.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Medical History</div></td></tr>")
                         End If
                         If infertiledt.Rows(i).Item("IN_PRESS").ToString() = "Y" Then
@@ -334,7 +335,7 @@ Partial Public Class EMR_PrintPreview
                         For Each row As DataRow In semeandt.Rows
                             strgdetail.AppendLine("<tr style='height:25px;'>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_SLNO")), "", row.Item("ISN_SLNO")) & " </td>")
-                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISD_DATE")), "", CDate(row.Item("ISD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & " </td>")
+                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & If(IsDBNull(row.Item("ISD_DATE")), "", CDate(row.Item("ISD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & " </td>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISC_VOLUME")), "", row.Item("ISC_VOLUME")) & " </td>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISC_VISCOSITY")), "", row.Item("ISC_VISCOSITY")) & " </td>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISC_TOTSPERMCNT")), "", row.Item("ISC_TOTSPERMCNT")) & " </td>")
@@ -343,8 +344,8 @@ Partial Public Class EMR_PrintPreview
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_DEAD")), "", row.Item("ISN_DEAD")) & " </td>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISC_PUS")), "", row.Item("ISC_PUS")) & " </td>")
                             strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISC_RBC")), "", row.Item("ISC_RBC")) & " </td>")
-                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_NORMAL").ToString()), "", Val(row.Item("ISN_NORMAL").ToString())) & " </td>")
-                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_ABNORMAL").ToString()), "", Val(row.Item("ISN_ABNORMAL").ToString())) & " </td>")
+                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_NORMAL")), "", Val(row.Item("ISN_NORMAL").ToString())) & " </td>")
+                            strgdetail.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row.Item("ISN_ABNORMAL")), "", Val(row.Item("ISN_ABNORMAL").ToString())) & " </td>")
                             strgdetail.AppendLine("</tr>")
                         Next
                         strgdetail.AppendLine("</table>")
@@ -390,7 +391,7 @@ Partial Public Class EMR_PrintPreview
                     tableData += "                               <td style='width: 20%;'>"
                     tableData += "                                   Chief Complaints"
                     tableData += "                               </td>"
-                    tableData += "                               <td style='width: 80%;'>" & infertiledt.Rows(i).Item("IFC_CHIEFCOMPLAINT").ToString() & "</td>"
+                    tableData += "                               <td style='width: 80%;'>" & HttpUtility.HtmlEncode(infertiledt.Rows(i).Item("IFC_CHIEFCOMPLAINT").ToString()) & "</td>"
                     tableData += "                           </tr>"
                     tableData += "                           <tr>"
                     tableData += "                               <td>"
@@ -577,6 +578,7 @@ Partial Public Class EMR_PrintPreview
                     tableData += "                                   Height "
                     tableData += "                                   " & infertiledt.Rows(i).Item("IFN_HEIGHT").ToString() & " cm"
                     tableData += "                               </td>"
+                    vitptBMI = 0
                     If Val(infertiledt.Rows(i).Item("IFN_WEIGHT").ToString()) > 0 And Val(infertiledt.Rows(i).Item("IFN_HEIGHT").ToString()) > 0 Then
                         Dim htcal As Double
                         htcal = Val(infertiledt.Rows(i).Item("IFN_HEIGHT").ToString()) / 100 * (Val(infertiledt.Rows(i).Item("IFN_HEIGHT").ToString()) / 100)
