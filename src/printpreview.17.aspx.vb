@@ -30,7 +30,7 @@ Partial Public Class EMR_PrintPreview
         Dim DoctorBLL As New DoctorBLL
         Dim AppointmentBLL As New AppointmentBLL
         Dim TemplatePath As String = ""
-        Dim doctorname As String
+        Dim doctorname As String = docode
         Dim speciality As String
         Dim qualification As String
         Dim department As String
@@ -108,20 +108,20 @@ Partial Public Class EMR_PrintPreview
             If Len(Request("DoCode")) > 0 Then
                 Criteria.Add("DoCode", "=", Request("DoCode"), "")
                 DoctorDto = DoctorBLL.Retrieve(Criteria)(0)
-                TemplatePath = TemplatePath.Replace("[DoctorName]", DoctorDto.DocName.ToString())
-                TemplatePath = TemplatePath.Replace("[DocQualification]", DoctorDto.DocQualification.ToString())
-                TemplatePath = TemplatePath.Replace("[Speciality]", DoctorDto.Speciality.ToString())
-                TemplatePath = TemplatePath.Replace("[Department]", "Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase))
+                TemplatePath = TemplatePath.Replace("[DoctorName]", HttpUtility.HtmlEncode(DoctorDto.DocName.ToString()))
+                TemplatePath = TemplatePath.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
+                TemplatePath = TemplatePath.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
+                TemplatePath = TemplatePath.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
 
             ElseIf Len(doctorname) > 0 Then
                 Criteria.Add("DoCode", "=", doctorname, "")
                 DoctorDto = DoctorBLL.Retrieve(Criteria)(0)
                 ' Only this branch puts "Dr." in front of the name. The request-code branch prints
                 ' the stored name as it is.
-                TemplatePath = TemplatePath.Replace("[DoctorName]", "Dr." & DoctorDto.DocName.ToString())
-                TemplatePath = TemplatePath.Replace("[DocQualification]", DoctorDto.DocQualification.ToString())
-                TemplatePath = TemplatePath.Replace("[Speciality]", DoctorDto.Speciality.ToString())
-                TemplatePath = TemplatePath.Replace("[Department]", "Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase))
+                TemplatePath = TemplatePath.Replace("[DoctorName]", HttpUtility.HtmlEncode("Dr." & DoctorDto.DocName.ToString()))
+                TemplatePath = TemplatePath.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
+                TemplatePath = TemplatePath.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
+                TemplatePath = TemplatePath.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
             Else
                 ' With no doctor, the doctor label is hidden on the client and the four doctor
                 ' placeholders are emptied, so no brackets are left in the printout.
@@ -167,7 +167,7 @@ Partial Public Class EMR_PrintPreview
                     ' single visit already has its date in [DoVisit]. A null VSD_DATE gives an
                     ' empty heading.
                     If Request("EntryFrom") = "DSEARCH" Or Request("EntryFrom") = "VIEWALL" Then
-                        sb.AppendLine("<br/><br/><div class='SubText'>" & IIf(IsDBNull(dt.Rows(i)("VSD_DATE")), "", CDate(dt.Rows(i)("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />")
+                        sb.AppendLine("<br/><br/><div class='SubText'>" & If(IsDBNull(dt.Rows(i)("VSD_DATE")), "", CDate(dt.Rows(i)("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div><br />")
                     End If
                     ' Each row gets its own table. Fields that are DBNull are skipped, so a row
                     ' that has only a complaint prints as a one-line table.
