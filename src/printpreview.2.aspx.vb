@@ -296,6 +296,7 @@ Partial Public Class EMR_PrintPreview
             Me.PrintAreaDiv.InnerHtml = strHtml
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.RunScript(Me, "ShowError('Error','Failed To Load Data ')", True)
         End Try
     End Sub
 
