@@ -222,6 +222,8 @@ Partial Public Class EMR_PrintPreview
         objoutput.Append("")
         Try
             dtMriStudies = New DataTable
+            dtMriStudies.Columns.Add("MRI_TYPE", GetType(String))
+            dtMriStudies.Columns.Add("MRI_DESC", GetType(String))
             Dim Strdefoult As String = Server.MapPath("~") & "\html\"
             Dim file As New System.IO.FileInfo((Strdefoult & "MRIRequestForm.htm"))
             Dim stream As StreamReader = file.OpenText()
@@ -304,7 +306,7 @@ Partial Public Class EMR_PrintPreview
                 objRoutineOutput.AppendLine("<td  style='white-space: pre-wrap;vertical-align: top;'>" & StrConv(CStr(dr("MRI_DESC")), VbStrConv.ProperCase) & " </td>")
                 objRoutineOutput.AppendLine("</tr>")
             Next
-            If Not IsDBNull(drMri.Rows(0)("OTHERS")) Then
+            If drMri IsNot Nothing AndAlso drMri.Rows.Count > 0 AndAlso Not IsDBNull(drMri.Rows(0)("OTHERS")) Then
                 objRoutineOutput.AppendLine("<tr>")
                 objRoutineOutput.AppendLine("<td class='TableData' style='white-space: pre-wrap;vertical-align: top;'>" & Server.HtmlEncode(drMri.Rows(0)("OTHERS").ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & " </td>")
                 objRoutineOutput.AppendLine("</tr>")
