@@ -66,6 +66,7 @@ Partial Public Class EMR_PrintPreview
             DocSet = SetBLL.GetDoctorSettings(Request("DoCode"))
             RetrieveDoctor.Add("DoCode", "=", Request("DoCode"), "")
             DocObj = DocBll.Retrieve(RetrieveDoctor).ElementAtOrDefault(0)
+            If DocObj Is Nothing Then DocObj = New DoctorDto
             CheckHTML = CheckHTML.Replace("[DoctorName]", HttpUtility.HtmlEncode(DocObj.DocName.ToString()))
             CheckHTML = CheckHTML.Replace("[DocQualification]", HttpUtility.HtmlEncode(DocObj.DocQualification.ToString()))
             CheckHTML = CheckHTML.Replace("[Speciality]", HttpUtility.HtmlEncode(DocObj.Speciality.ToString()))
@@ -309,6 +310,7 @@ Partial Public Class EMR_PrintPreview
                         sb.AppendLine("<td  class='TableData'>" & HttpUtility.HtmlEncode(dr1("Ai_SIZE") & "") & "</td>")
                         sb.AppendLine("</tr>")
                     Next
+                    sb.AppendLine("</table>")
                     CheckHTML = CheckHTML.Replace("[Airway]", sb.ToString)
                 Else
                     CheckHTML = CheckHTML.Replace("[Airway]", "")
@@ -336,6 +338,7 @@ Partial Public Class EMR_PrintPreview
                     sb.AppendLine("<th class='TableHead' align='left' style='width:2%;' >Sl#</th>")
                     sb.AppendLine("<th class='TableHead' align='left' style='width:43%;' >IV ACCESS & FLUIDS</th>")
                     sb.AppendLine("</tr>")
+                    ivno = 0
                     For Each dr1 As DataRow In dt.Rows
                         ivno = ivno + 1
                         sb.AppendLine("<tr>")
@@ -343,6 +346,7 @@ Partial Public Class EMR_PrintPreview
                         sb.AppendLine("<td class='TableData' style='white-space: pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(dr1("IV_DESC") & "") & " </td>")
                         sb.AppendLine("</tr>")
                     Next
+                    sb.AppendLine("</table>")
                     CheckHTML = CheckHTML.Replace("[IVAccess]", sb.ToString)
                 Else
                     CheckHTML = CheckHTML.Replace("[IVAccess]", "")
@@ -357,6 +361,7 @@ Partial Public Class EMR_PrintPreview
                     sb.AppendLine("<th class='TableHead' align='left' style='width:43%;' >TECHNIQUE</th>")
                     sb.AppendLine("<th class='TableHead' align='left' style='width:40%;' >MEDICATION</th>")
                     sb.AppendLine("</tr>")
+                    ivno = 0
                     For Each dr1 As DataRow In dt.Rows
                         ivno = ivno + 1
                         sb.AppendLine("<tr>")
@@ -365,6 +370,7 @@ Partial Public Class EMR_PrintPreview
                         sb.AppendLine("<td class='TableData' style='white-space: pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(dr1("RE_DESCMED") & "") & " </td>")
                         sb.AppendLine("</tr>")
                     Next
+                    sb.AppendLine("</table>")
                     CheckHTML = CheckHTML.Replace("[Regional]", sb.ToString)
                 Else
                     CheckHTML = CheckHTML.Replace("[Regional]", "")
@@ -561,7 +567,7 @@ Partial Public Class EMR_PrintPreview
 
                     VitalSB.AppendLine("<tr>")
                     VitalSB.AppendLine("<td class='TableData' style='vertical-align: top;'>CVP (mm H<sub>2</sub>O)</td>")
-                    For Each dr1 As DataRow In dtVitals.Rows
+                    For Each dr1 As DataRow In dtVitals.Select("", "VTD_DATE")
                         VitalSB.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr1("CVP") & "") = 0, "", dr1("CVP")) & "</td>")
                     Next
                     VitalSB.AppendLine("</tr>")

@@ -138,6 +138,7 @@ Public Class RequestsAndRecordsTests
         Dim ipNo As String = Nothing, doctors As String() = Nothing
         Dim ptNo As String = Patient(ipNo, doctors)
         Dim anCode As Long = AnaesthesiaRecord(ptNo, ipNo, doctors)
+        Sql("INSERT INTO anaesthesiadetail (an_code, det_type, iv_desc) VALUES (@p0, 'IV', 'Cannula 18G')", anCode)
         Sql("INSERT INTO opvitals VALUES (@p0, 'V1', '2024-03-07 08:20', 37.5, 'F', 92, 18, 118, 76, 94, 97, 2), (@p0, 'V1', '2024-03-07 08:05', 37, 'F', 88, 16, 124, 82, 90, 98, 3)", ptNo)
         Dim text As String = Print("Page=ANASTHESIARECORD&PT_NO=" & ptNo & "&DoCode=" & doctors(0) & "&AnCode=" & anCode & "&VisitNo=V1&OPIP=OP")
         Assert.Contains("Date 07/03/2024 07:45:00 AM Theatre OT-3", text)
@@ -145,6 +146,7 @@ Public Class RequestsAndRecordsTests
         Assert.Contains("Blood loss 200 ml", text)
         Assert.Contains("Medicines Propofol &lt;120mg&gt;", text)
         Assert.Contains("1 ET tube 7.5", text)
+        Assert.Contains("IV ACCESS & FLUIDS 1 Cannula 18G", text)
         Assert.Contains("08:00:00 AM to 08:15:00 AM Medication Fentanyl 100mcg", text)
         Assert.Contains("08:00:00 AM to 08:15:00 AM 08:15:00 AM to 08:30:00 AM INCISION", text)
         Assert.Contains("Position Supine Lithotomy", text)
