@@ -168,6 +168,7 @@ Partial Public Class EMR_PrintPreview
                                 End If
                             Else
                                 PrintBody.AppendLine("<td class='TableData'>" & dose & "</td>")
+                                PrintBody.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(StrConv(Convert.ToString(row("UOM")), vbProperCase)) & "</td>")
                             End If
                             ' In the multi-dosage path, the per-line text fills the Frequency
                             ' column in place of the row's Frequency value.

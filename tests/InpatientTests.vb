@@ -162,7 +162,10 @@ Public Class InpatientTests
     <Fact>
     Public Sub PostOpOrdersListOnlyThePostOpPrescriptionsOrSayNoneWereFound()
         Dim s As Stay = AdmitWithOrders()
+        Sql("INSERT INTO ipprescription VALUES (@p0, @p1, @p2, @p3, @p4, '2024-03-03 09:30', 'IT3', 'Heparin', '1', 'VIAL', NULL, 2, 'Days', 2, 5, 'true', 'Post-Op')", NewKey("PR"), s.OpnKey, s.IpNo, s.PtNo, s.DoCode)
+        Sql("INSERT INTO ipprescriptiondose VALUES (@p0, @p1, 'IT3', '0', @p2, 'Vials', NULL, '06:00 AM')", NewKey("MC"), s.IpNo, s.OpnKey)
         Dim text As String = Print("POSTOPORDERS", s.Query)
+        Assert.Contains("2 Heparin 1 Vial 06:00 AM 0 Vials 2 Days 2 Stat", text)
         Assert.Contains("03/03/2024 09:00:00 AM 1 Insulin Regular 6 4 Unit 08:00 AM 6 Units 08:00 PM 4 Units 3 Days 1 Stat", text)
         Assert.DoesNotContain("Paracetamol", text)
         Assert.Contains("Post Op Orders not found", Print("POSTOPORDERS", Admit(Nothing).Query))
