@@ -147,7 +147,8 @@ Partial Class EMR_PrintPreview
                         dtbg = ObjBloodBankBll.GetBloodGroups("", CStr(objRow("BG_CODE")))
                         If dtbg.Rows.Count > 0 Then
                             sb.AppendLine("<td style='width:14%;font-size: 13px;'>" & ": " & HtmlText(If(Not IsDBNull(dtbg.Rows(0)("BGC_Alias").ToString), dtbg.Rows(0)("BGC_Alias").ToString, "")) & "</td>")
-
+                        Else
+                            sb.AppendLine("<td style='width:14%;'>:</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:14%;'>:</td>")
