@@ -360,27 +360,27 @@ Partial Public Class EMR_PrintPreview
                             strdiscmedicine = ""
                         End If
                         prescription.AppendLine("<tr>")
-                        prescription.AppendLine("<td class='TableData EMRPrescSlno'>" & Count & IIf(row("ExternalMedicine") = "Y", "<span style='color:red;text-align:right;font-weight:bold;'> E </span>", "") & "</td>") 'Highlighting external medicine
+                        prescription.AppendLine("<td class='TableData EMRPrescSlno'>" & Count & IIf(row("ExternalMedicine").ToString() = "Y", "<span style='color:red;text-align:right;font-weight:bold;'> E </span>", "") & "</td>") 'Highlighting external medicine
                         If Request("BrandOnlyinPrint") = "Y" Then
                             If IsUpper Then
-                                prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label>" & strdiscmedicine & "</td>")
+                                prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.Uppercase)) & "</label>" & strdiscmedicine & "</td>")
                             Else
-                                prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label>" & strdiscmedicine & "</td>")
+                                prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.ProperCase)) & "</label>" & strdiscmedicine & "</td>")
                             End If
                         ElseIf objHSDto.chkGenericnameonly = True Then
                             prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label>" & strdiscmedicine & "</td>")
                         Else
                             If objHSDto.CheckMedGen Then
                                 If IsUpper Then
-                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & ")</label>" & strdiscmedicine & "</td>")
+                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescBrand'> (" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.Uppercase)) & ")</label>" & strdiscmedicine & "</td>")
                                 Else
-                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & ")</label>" & strdiscmedicine & "</td>")
+                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescBrand'> (" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.ProperCase)) & ")</label>" & strdiscmedicine & "</td>")
                                 End If
                             Else
                                 If IsUpper Then
-                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.Uppercase) & ")</label>" + strdiscmedicine & "</td>")
+                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.Uppercase)) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.Uppercase) & ")</label>" + strdiscmedicine & "</td>")
                                 Else
-                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.ProperCase) & ")</label>" & strdiscmedicine & "</td>")
+                                    prescription.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & Web.HttpUtility.HtmlEncode(StrConv(row("MedicineName"), VbStrConv.ProperCase)) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.ProperCase) & ")</label>" & strdiscmedicine & "</td>")
                                 End If
                             End If
                         End If
@@ -520,6 +520,8 @@ Partial Public Class EMR_PrintPreview
                             Else
                                 sReviewDate = ""
                             End If
+                        Else
+                            sReviewDate = ""
                         End If
                         prescription.AppendLine("<td class='TableData EMRPrescPeriod'>" & sReviewDate & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
                         If Not IsDBNull(row("Remarks")) Then
@@ -533,6 +535,8 @@ Partial Public Class EMR_PrintPreview
                             Else
                                 Date_To_Review = ""
                             End If
+                        Else
+                            Date_To_Review = ""
                         End If
                         prescription.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & Date_To_Review & "</td>")
                         prescription.AppendLine("</tr>")
@@ -663,7 +667,7 @@ Partial Public Class EMR_PrintPreview
 
             strTemplate = strTemplate.Replace("[Allergies]", prescription.ToString)
             If oOpConsultDto.SignAuthorized = "Y" Then  'condition to display the doctor's signature if the user is signAuthorized 
-                strTemplate = strTemplate.Replace("[SignDoCode]", Request("DoCode"))
+                strTemplate = strTemplate.Replace("[SignDoCode]", Web.HttpUtility.HtmlEncode(Request("DoCode")))
 
                 Dim doctorBll As New Sysatro.CAS.Domain.DoctorBLL
                 Dim dtsignature As New DataTable
@@ -676,7 +680,7 @@ Partial Public Class EMR_PrintPreview
                         If IsValidImage(byteArr) Then
                             Dim ms As New MemoryStream(byteArr)
                             Dim imgSign As New System.Web.UI.HtmlControls.HtmlImage
-                            Dim imageUrl As String = "data:image//png;base64," + Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                            Dim imageUrl As String = "data:image/png;base64," + Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
                             imgSign.Src = imageUrl
                             sigtext.AppendLine("<img src='" + imageUrl.ToString() + "'  alt='' />")
 
@@ -733,7 +737,7 @@ Partial Public Class EMR_PrintPreview
                     Dim pdfstream2 As New MemoryStream(pdfNew)
 
                     If genFunctions.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " + Request("pt_no") & "_" & sVisitDate, strTemplate.ToString, "", "", True, pdfstream2, strFileName) = True Then
-                        RetVal = "PRESCEMAILSENT"
+                        If RetVal <> "PRESCEMAILERROR" Then RetVal = "PRESCEMAILSENT"
                     Else
                         RetVal = "PRESCEMAILERROR"
                     End If

@@ -57,7 +57,7 @@ Public Class ConsultationPrintTests
         Assert.Matches("Principal Diagnosis \W*A09 - Gastroenteritis Secondary Diagnosis E86 - Dehydration .*Other Diagnosis Mild dehydration", text)
         Assert.Matches("1\. (Penidure \(Penicillin|Penicillin \(Penidure)\)", text)
         Assert.Contains("1. Food (Peanuts)", text)
-        Assert.Contains("<img src='data:image//png;base64," & Png, html)
+        Assert.Contains("<img src='data:image/png;base64," & Png, html)
     End Sub
 
     <Fact>
