@@ -131,7 +131,7 @@ Partial Class EMR_PrintPreview
                 If IsValidImage(bytes1) Then
                     Dim ms As New System.IO.MemoryStream(bytes1)
                     DrSignImage = New System.Web.UI.HtmlControls.HtmlImage()
-                    Dim strPath As String = "data:image//png;base64," & Convert.ToBase64String(ms.ToArray(), _
+                    Dim strPath As String = "data:image/png;base64," & Convert.ToBase64String(ms.ToArray(), _
                                                  0, ms.ToArray().Length)
 
                     sbSignature.AppendLine("<img src='" + strPath + "'/>")
@@ -445,6 +445,7 @@ Partial Class EMR_PrintPreview
                         End If
 
                         sb.AppendLine("<td class='TableData EMRPrescRoute'>" & HtmlText(IIf(IsDBNull(dr("Route")), "", dr("Route"))) & "</td>")
+                        sPeriod = ""
                         If Not IsDBNull(dr("Period")) Then
                             If Val(dr("Period")) > 0 Then
                                 sPeriod = dr("Period")
@@ -460,6 +461,7 @@ Partial Class EMR_PrintPreview
                             sb.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'></td>")
                         End If
 
+                        sTotalQty = ""
                         If Not IsDBNull(dr("Total_Qty")) Then
 
                             If Val(dr("Total_Qty")) > 0 Then

@@ -76,14 +76,15 @@ Public Class ConsultationPrintTests
     <Fact>
     Public Sub InvestigationPrintsTheGroupedInvestigationsDiagnosesAndPrescription()
         Dim v As Visit = NewVisit()
+        Sql("INSERT INTO opprescription (opnkey, itemslno, itemcode, medicinename, genericname, strength, dosage, uom, frequency, route, multiplefreq) VALUES " &
+            "(@p0, 3, @p1, 'ORS', 'Oral salts', '21g', 1, 'Sachet', 'OD', 'Oral', 'false')", CLng(v.Opn), v.Pt & "3")
         Dim text As String = PlainText(GetPage(v.Query("INVESTIGATIONDET") & "&Type=All&IncludeDiag=true&IncludePresc=true"))
         Assert.Contains("Laboratory 1 Complete Blood Count CPT85025 1 fasting Radiology 2 Chest X-Ray CPT71046 1 ", text)
         Assert.Contains("Repeat CBC in a week", text)
         Assert.Contains("Acme Health", text)
         Assert.Contains("A09 - Gastroenteritis", text)
         Assert.Contains("Amoxicillin", text)
-        Assert.Contains("BD 3 D (loading) OD 4 D", text)
-        Assert.Contains("Drink plenty of water", text)
+        Assert.Contains("BD 3 D (loading) OD 4 D Oral 7 Days 21 3 Ors (Oral Salts) 21g 1 Sachet OD Oral Drink plenty of water", text)
     End Sub
 
     <Fact>
