@@ -43,8 +43,8 @@ Partial Public Class EMR_PrintPreview
             sbPrint.AppendLine("   </tr>")
         End If
         For Each dtRow In dtEMR.Rows
-            sbPrint.AppendLine("<tr><td>" & dtRow("DESCRIPTION") & " " & IIf(Val(dtRow("Period")) > 0, "(" & dtRow("Period") & " " & GetPeriodType(dtRow("PERIODTYPE")) & ")", "") & "</td>")
-            sbPrint.AppendLine("<td>" & dtRow("REMARKS") & "</td></tr>")
+            sbPrint.AppendLine("<tr><td>" & Server.HtmlEncode(dtRow("DESCRIPTION").ToString()) & " " & IIf(Val(dtRow("Period")) > 0, "(" & Server.HtmlEncode(dtRow("Period").ToString()) & " " & GetPeriodType(dtRow("PERIODTYPE")) & ")", "") & "</td>")
+            sbPrint.AppendLine("<td>" & Server.HtmlEncode(dtRow("REMARKS").ToString()) & "</td></tr>")
         Next
 
         dtEMR = ClsEMR.LoadCompExam(Val(sOpnKey), "2",
@@ -56,14 +56,15 @@ Partial Public Class EMR_PrintPreview
 
         If dtEMR.Rows.Count > 0 Then
             For Each dtRow In dtEMR.Rows
-                sbPrint.AppendLine("<tr><td  align='left'>" & dtRow("DESCRIPTION") & "</td>")
-                sbPrint.AppendLine("<td align='left' >" & dtRow("REMARKS") & "</td></tr>")
+                sbPrint.AppendLine("<tr><td  align='left'>" & Server.HtmlEncode(dtRow("DESCRIPTION").ToString()) & "</td>")
+                sbPrint.AppendLine("<td align='left' >" & Server.HtmlEncode(dtRow("REMARKS").ToString()) & "</td></tr>")
             Next
         Else
             If roECh.HistoryOfComplaints.Length > 0 Then
                 sbPrint.AppendLine("<tr><td colspan='2' align='left' >" & roECh.HistoryOfComplaints & "</td></tr>")
             End If
         End If
+        sbPrint.AppendLine("</table>")
         LoadComplaints = sbPrint.ToString()
 
 
@@ -189,7 +190,7 @@ Partial Public Class EMR_PrintPreview
                                 If IsValidImage(ibyte) Then
                                     Dim ms As New MemoryStream(ibyte)
                                     Dim img As New System.Web.UI.HtmlControls.HtmlImage
-                                    Dim strBase64 As String = "data:image//png;base64," + Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                                    Dim strBase64 As String = "data:image/png;base64," + Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
                                     img.Src = strBase64
                                     bf.AppendLine("<img src='" & strBase64 & "'  alt='' />")
                                 End If
@@ -493,6 +494,8 @@ Partial Public Class EMR_PrintPreview
                     Response.ContentEncoding = System.Text.Encoding.UTF8
                     Response.BinaryWrite(bPDFGen)
                     Response.HeaderEncoding = System.Text.Encoding.UTF8
+                    Response.Flush()
+                    Response.SuppressContent = True
                     Me.ApplicationInstance.CompleteRequest()
                 End If
             End If

@@ -79,6 +79,10 @@ Public Class LabRadiologyTests
         Assert.Contains("<span style='color:red'>9.5  </span></td><td class='TableData'>12-16</td>", html)
         Assert.Contains("HIV test</td><td  class='TableData FB' title='Restricted Result'>", html)
         Assert.DoesNotContain("777", html)
+        Using response As Net.HttpWebResponse = Send("/EMR/PrintPreview.aspx?Page=LAB&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit & "&Pdfprint=Y"),
+              reader As New IO.StreamReader(response.GetResponseStream(), Text.Encoding.GetEncoding(1252))
+            Assert.EndsWith("%%EOF", reader.ReadToEnd())
+        End Using
         Assert.DoesNotContain("GLU test", GetPage("/EMR/PrintPreview.aspx?Page=LAB&PT_NO=" & ptNo & "&DoCode=" & doCode & "&VisitDate=05/03/2024&ViewType=G&Fdate=06/03/2024&Tdate=07/03/2024"))
     End Sub
 
