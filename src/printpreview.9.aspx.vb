@@ -46,7 +46,12 @@ Partial Public Class EMR_PrintPreview
             If Request("pdcode") <> "" Then
                 sqlpdcode = Request("pdcode").Replace(",", "','")
                 sqlBmcSlno = Request("Bmcslno").Replace(",", "','")
-                dtLabTests = dtLabTests.Select("pd_code in ('" & sqlpdcode & "') and bmc_slno in ('" & sqlBmcSlno & "')", "").CopyToDataTable
+                Dim selRows() As DataRow = dtLabTests.Select("pd_code in ('" & sqlpdcode & "') and bmc_slno in ('" & sqlBmcSlno & "')", "")
+                If selRows.Length > 0 Then
+                    dtLabTests = selRows.CopyToDataTable
+                Else
+                    dtLabTests = dtLabTests.Clone()
+                End If
             End If
 
             If Request("ViewType") = "G" Then
@@ -132,6 +137,7 @@ Partial Public Class EMR_PrintPreview
                         If rows(i)("PDC_REPTYPE") = "I" Then
                             dtNormvalues = objLabResultBLL.GetNormalValue(rows(i)("BMC_SLNO"), "")
                             fields = fields + "<td class='TableData'>"
+                            iNormCount = 1
                             NormRows = dtNormvalues.Select("BMC_CNT=" & rows(i)("BMC_CNT").ToString & " and TSC_PDCODESUB='" & rows(i)("TSC_PDCODESUB").ToString & "'", "", DataViewRowState.CurrentRows)
                             For j = 0 To NormRows.Length - 1
                                 If NormRows(j)("PDC_REPTYPE").ToString = "I" Then
@@ -193,19 +199,19 @@ Partial Public Class EMR_PrintPreview
                             sbFields.Append("<td class='TableData'>Received Date:" & dtOtherTests.Rows(j)("HPD_RECVD") & "</td>")
                             sbFields.Append("<td class='TableData'>Reported Date:" & dtOtherTests.Rows(j)("HPD_REPORTON") & "</td></tr></tbody></table>")
                             sbFields.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
-                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_SITETAKEN") & "</article><div>")
+                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_SITETAKEN") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Clinical Details:</div><br />")
-                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HPC_CLINICAL") & "</article><div>")
+                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HPC_CLINICAL") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Provisional Clinical Diagnosis:</div><br />")
-                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_DIAGNOSIS") & "</article><div>")
+                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_DIAGNOSIS") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Gross Description:</div><br />")
                             sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_MACROSCOPIC") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Microscopic Description:</div><br />")
-                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HPC_MICROSCOPIC") & "</article><div>")
+                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HPC_MICROSCOPIC") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Diagnosis:</div><br />")
-                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_DIAGNOSIS") & "</article><div>")
+                            sbFields.Append("<div><article>" & dtOtherTests.Rows(j)("HPC_DIAGNOSIS") & "</article></div>")
                             sbFields.Append("<div class='ReportHeader'>Comment:</div><br />")
-                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HDC_COMMENT") & "</article><div>")
+                            sbFields.Append("<div ><article>" & dtOtherTests.Rows(j)("HDC_COMMENT") & "</article></div>")
                         Next
 
 
@@ -453,6 +459,8 @@ Partial Public Class EMR_PrintPreview
                                     End If
                                 End If
 
+                                sbFields.Append(strFormResult)
+                                strFormResult = ""
                             Next
 
                             sbFields.Append(strFormResult)
@@ -640,7 +648,7 @@ Partial Public Class EMR_PrintPreview
                         fields = fields + sbFields.ToString
                     Case "U"
                 End Select
-                sqlPgCode = rows(i)("PG_CODE")
+                sqlOldPGGroup = rows(i)("PG_CODE")
             Next
             fields = fields + NIXString(ColspanVariant, "")
         End If
