@@ -137,8 +137,11 @@ Partial Class EMR_PrintPreview
 
                         If objFX.SendRequest(sSendWhatsapp, "", "GET", sMessage) = True Then
                             If sMessage = "Message Sent Successfully" Then
+                            Else
+                                ClientScript.RegisterStartupScript(Me.GetType(), "WhatsappSendFailed", "alert('The prescription could not be sent via WhatsApp.');", True)
                             End If
-
+                        Else
+                            ClientScript.RegisterStartupScript(Me.GetType(), "WhatsappSendFailed", "alert('The prescription could not be sent via WhatsApp.');", True)
                         End If
 
                     End If
