@@ -77,6 +77,7 @@ Partial Class EMR_PrintPreview
             crDoctor.Add("DoCode", "=", Request("DoCode"), "")
             hidOpnKey.Value = CStr(consultDto.OpnKey)
             doctor = objDoctorBLL.Retrieve(crDoctor).ElementAtOrDefault(0)
+            If doctor Is Nothing Then doctor = New DoctorDto
 
             htmlText = htmlText.Replace("[DoctorName]", Server.HtmlEncode(doctor.DocName.ToString()))
             htmlText = htmlText.Replace("[DocQualification]", Server.HtmlEncode(doctor.DocQualification.ToString()))

@@ -73,6 +73,7 @@ Partial Class EMR_PrintPreview
             Crt.Add("DoCode", "=", Request.Item("DoCode"), "")
             hidOpnKey.Value = ipConsultDtls.OpnKey
             objD = objB.Retrieve(Crt).ElementAtOrDefault(0)
+            If objD Is Nothing Then objD = New DoctorDto
             _Details = _Details.Replace("[DoctorName]", objD.DocName.ToString())
             _Details = _Details.Replace("[DocQualification]", objD.DocQualification.ToString())
             _Details = _Details.Replace("[Speciality]", objD.Speciality.ToString())
