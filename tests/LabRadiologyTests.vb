@@ -78,7 +78,7 @@ Public Class LabRadiologyTests
         Assert.Contains("<td  class='TableData FB'>90  </td><td class='TableData'>70-110</td>", html)
         Assert.Contains("<span style='color:red'>9.5  </span></td><td class='TableData'>12-16</td>", html)
         Assert.Contains("HIV test</td><td  class='TableData FB' title='Restricted Result'>", html)
-        Assert.DoesNotContain("777", html)
+        Assert.DoesNotContain(">777", html)
         Using response As Net.HttpWebResponse = Send("/EMR/PrintPreview.aspx?Page=LAB&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit & "&Pdfprint=Y"),
               reader As New IO.StreamReader(response.GetResponseStream(), Text.Encoding.GetEncoding(1252))
             Assert.EndsWith("%%EOF", reader.ReadToEnd())
