@@ -18,14 +18,14 @@ Partial Public Class EMR_PrintPreview
         Dim coagulationtable As New DataTable
 
         Dim objGen As New GenFunction
-        Dim scm As New System.Text.StringBuilder
+        Dim testContent As New System.Text.StringBuilder
         Dim haavahh As New DataTable
         Dim Hopital As New DataTable
         Dim objHosp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL()
         Dim resPath As String = ""
         Dim vpdcode As String = ""
         Dim vbmcslno As String = ""
-        Dim ansik As String = ""
+        Dim groupbycontent As String = ""
         Dim Flag As Integer = 0
         Dim NormCounter As Integer = 1
         Dim Provisional As String = ""
@@ -148,7 +148,7 @@ Partial Public Class EMR_PrintPreview
                             'logic to display data from group-wise                            
 
                             If vPrevColl <> vCurColl Then
-                                ansik = ansik + NIXString(Flag, vTestitemCode)
+                                groupbycontent = groupbycontent + NIXString(Flag, vTestitemCode)
 
 
                                 If LabResult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Request("docode") & "' and PDC_REPTYPE='N' and PGC_DESC='" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "'", "", DataViewRowState.CurrentRows).Length > 0 And Request("Module") = "WE" Then
@@ -168,12 +168,12 @@ Partial Public Class EMR_PrintPreview
                                     Else
                                         If Request("ViewType") = "G" Then
                                             'group wise
-                                            ansik = ansik + "<div id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
+                                            groupbycontent = groupbycontent + "<div id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
                                         ElseIf Request("ViewType") = "P" Then
-                                            ansik = ansik + "<div  id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
+                                            groupbycontent = groupbycontent + "<div  id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
                                         ElseIf Request("ViewType") = "D" Then
                                             'date wise
-                                            ansik = ansik + "<div  id='DivGroup' class='SubText'>" & objGen.GetDateString(FilteredLabResult(Counter).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br/>"
+                                            groupbycontent = groupbycontent + "<div  id='DivGroup' class='SubText'>" & objGen.GetDateString(FilteredLabResult(Counter).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br/>"
                                         End If
 
                                     End If
@@ -182,7 +182,7 @@ Partial Public Class EMR_PrintPreview
                             ElseIf vPrevColl = vCurColl Then
                                 If (Request("Type") = "Other") _
                                     AndAlso ((vPrevRepType = "I" Or vPrevRepType = "N" Or vPrevRepType = "X") And vTestitemCode <> vPrevRepType) Then
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
 
 
                                     If LabResult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Request("docode") & "' and PDC_REPTYPE='N' and PGC_DESC='" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "'", "", DataViewRowState.CurrentRows).Length > 0 And Request("Module") = "WE" Then
@@ -202,12 +202,12 @@ Partial Public Class EMR_PrintPreview
                                         Else
                                             If Request("ViewType") = "G" Then
 
-                                                ansik = ansik + "<div id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
+                                                groupbycontent = groupbycontent + "<div id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
                                             ElseIf Request("ViewType") = "P" Then
-                                                ansik = ansik + "<div  id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
+                                                groupbycontent = groupbycontent + "<div  id='DivGroup' class='SubText' >" & FilteredLabResult(Counter).Item("PGC_DESC").ToString & "</div><br/>"
                                             ElseIf Request("ViewType") = "D" Then
                                                 'date wise
-                                                ansik = ansik + "<div  id='DivGroup' class='SubText'>" & objGen.GetDateString(FilteredLabResult(Counter).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br/>"
+                                                groupbycontent = groupbycontent + "<div  id='DivGroup' class='SubText'>" & objGen.GetDateString(FilteredLabResult(Counter).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br/>"
                                             End If
                                         End If
                                     End If
@@ -219,14 +219,14 @@ Partial Public Class EMR_PrintPreview
                                 If Not (Request("Type") = "Other" AndAlso (FilteredLabResult(Counter).Item("PDC_REPTYPE") = "I" Or FilteredLabResult(Counter).Item("PDC_REPTYPE") = "N" Or FilteredLabResult(Counter).Item("PDC_REPTYPE") = "X")) Then
                                     If vItemnameLink <> vInvestigation Then
                                         If FilteredLabResult(Counter).Item("PD_CODE") <> FilteredLabResult(Counter).Item("tsc_pdcodesub") Then
-                                            ansik = ansik + NIXString(Flag, "")
-                                            ansik = ansik + "<div  id='DivItem' class='Items'>" & FilteredLabResult(Counter).Item("TESTGROUPDESC").ToString & "</div>"
+                                            groupbycontent = groupbycontent + NIXString(Flag, "")
+                                            groupbycontent = groupbycontent + "<div  id='DivItem' class='Items'>" & FilteredLabResult(Counter).Item("TESTGROUPDESC").ToString & "</div>"
                                         End If
                                     End If
                                 End If
                             End If
 
-                            ansik = ansik + "<div class='Clear'></div>"
+                            groupbycontent = groupbycontent + "<div class='Clear'></div>"
 
                             Select Case FilteredLabResult(Counter).Item("PDC_REPTYPE")
                                 Case "I", "N", "X"
@@ -234,27 +234,27 @@ Partial Public Class EMR_PrintPreview
                                     If Request("Type") <> "Other" Then
 
                                         If Not vItemnameLink = vInvestigation Or Flag = 0 Then
-                                            If vPrevColl = vCurColl And Counter > 0 Then ansik = ansik + NIXString(Flag, vTestitemCode)
+                                            If vPrevColl = vCurColl And Counter > 0 Then groupbycontent = groupbycontent + NIXString(Flag, vTestitemCode)
                                             If DoctorSettings.EnableTextSelection Then
-                                                ansik = ansik + "<div id='LabTable' class='InnTable selectdashBoard'>"
+                                                groupbycontent = groupbycontent + "<div id='LabTable' class='InnTable selectdashBoard'>"
                                             Else
-                                                ansik = ansik + "<div id='LabTable' class='InnTable'>"
+                                                groupbycontent = groupbycontent + "<div id='LabTable' class='InnTable'>"
                                             End If
-                                            ansik = ansik + "<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>"
-                                            ansik = ansik + "<tbody>"
+                                            groupbycontent = groupbycontent + "<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>"
+                                            groupbycontent = groupbycontent + "<tbody>"
 
                                             If ShowRestrict = True Then
                                                 'Changes as per jira MED-347
                                                 If Request("ViewType") = "G" Then
-                                                    ansik = ansik + "<tr> <td class='TableHead' width='10%'>Date</td><td class='TableHead'width='20%'>Test Name</td>"
+                                                    groupbycontent = groupbycontent + "<tr> <td class='TableHead' width='10%'>Date</td><td class='TableHead'width='20%'>Test Name</td>"
                                                 ElseIf Request("ViewType") = "D" Then
-                                                    ansik = ansik + "<tr><td class='TableHead' width='30%'>Test Name</td>"
+                                                    groupbycontent = groupbycontent + "<tr><td class='TableHead' width='30%'>Test Name</td>"
                                                 ElseIf Request("ViewType") = "P" Then
-                                                    ansik = ansik + "<tr> <td class='TableHead' width='10%'>Date</td>"
-                                                    ansik = ansik + "<td class='TableHead' width='20%'>Test Name</td>"
+                                                    groupbycontent = groupbycontent + "<tr> <td class='TableHead' width='10%'>Date</td>"
+                                                    groupbycontent = groupbycontent + "<td class='TableHead' width='20%'>Test Name</td>"
                                                 End If
 
-                                                ansik = ansik + "<td width='10%' class='TableHead'>Result</td><td width='10%' class='TableHead'>Normal Value</td><td width='5%' class='TableHead'>Unit</td><td width='10%' class='TableHead'>Result Verified</td><td width='15%' class='TableHead'>Remarks</td><td width='10%' class='TableHead'>Advice</td></tr>"
+                                                groupbycontent = groupbycontent + "<td width='10%' class='TableHead'>Result</td><td width='10%' class='TableHead'>Normal Value</td><td width='5%' class='TableHead'>Unit</td><td width='10%' class='TableHead'>Result Verified</td><td width='15%' class='TableHead'>Remarks</td><td width='10%' class='TableHead'>Advice</td></tr>"
                                             End If
                                         End If
                                         If Request("Module") = "WE" And FilteredLabResult(Counter).Item("TSC_RESULTHIDE") = "Y" And FilteredLabResult(Counter).Item("DO_CODE") <> Request("docode") Then
@@ -264,39 +264,39 @@ Partial Public Class EMR_PrintPreview
                                             If Request("ViewType") = "G" Then
                                                 Dim vdate As Date = FilteredLabResult(Counter)("BMD_COLL")
                                                 Dim dateStr As String = vdate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                                                ansik = ansik & "<tr " & ProvisionalColor & " ><td class='TableData' nowrap=''>" & dateStr & "</td><td class='TableData'>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</td>"
+                                                groupbycontent = groupbycontent & "<tr " & ProvisionalColor & " ><td class='TableData' nowrap=''>" & dateStr & "</td><td class='TableData'>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</td>"
                                             ElseIf Request("ViewType") = "D" Then
-                                                ansik = ansik & "<tr " & ProvisionalColor & "><td class='TableData' >" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</td>"
+                                                groupbycontent = groupbycontent & "<tr " & ProvisionalColor & "><td class='TableData' >" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</td>"
                                             ElseIf Request("ViewType") = "P" Then
 
                                                 Dim vdate As Date = FilteredLabResult(Counter)("BMD_COLL")
-                                                ansik = ansik & "<tr " & ProvisionalColor & "><td class='TableData' >" & objGen.GetDateString(vdate, "dd/MM/yyyy hh:mm:ss tt") & "</td>"
+                                                groupbycontent = groupbycontent & "<tr " & ProvisionalColor & "><td class='TableData' >" & objGen.GetDateString(vdate, "dd/MM/yyyy hh:mm:ss tt") & "</td>"
 
-                                                ansik = ansik & "<td class='TableData' nowrap=''>" & FilteredLabResult(Counter).Item("PDC_PRINT") & "</td>"
+                                                groupbycontent = groupbycontent & "<td class='TableData' nowrap=''>" & FilteredLabResult(Counter).Item("PDC_PRINT") & "</td>"
                                             End If
 
                                             If FilteredLabResult(Counter).Item("TSC_RESULTHIDE") = "N" Or Request("Module") = "WE" Then
 
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("TSC_RESULT")) And Not FilteredLabResult(Counter).Item("TSC_RESULT").ToString.Trim = "" Then
-                                                    ansik = ansik & "<td  class='TableData FB'>" & Provisional & "" & FilteredLabResult(Counter).Item("TSC_RESULT") & " " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
+                                                    groupbycontent = groupbycontent & "<td  class='TableData FB'>" & Provisional & "" & FilteredLabResult(Counter).Item("TSC_RESULT") & " " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
                                                 ElseIf Not (IsDBNull(FilteredLabResult(Counter).Item("TSN_RESULT"))) And Not FilteredLabResult(Counter).Item("TSN_RESULT").ToString.Trim = "" Then
                                                     If IsNumeric(FilteredLabResult(Counter).Item("TSN_FROM_NORM")) And IsNumeric(FilteredLabResult(Counter).Item("TSN_TO_NORM")) Then
 
                                                         'scenario to display low/High values
                                                         If FilteredLabResult(Counter).Item("TSN_RESULT") < FilteredLabResult(Counter).Item("TSN_FROM_NORM") _
                                                             Or FilteredLabResult(Counter).Item("TSN_RESULT") > FilteredLabResult(Counter).Item("TSN_TO_NORM") Then
-                                                            ansik = ansik & "<td  class='TableData FB'>" & Provisional & "<span style='color:red'>" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</span></td>"
+                                                            groupbycontent = groupbycontent & "<td  class='TableData FB'>" & Provisional & "<span style='color:red'>" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</span></td>"
                                                         Else
-                                                            ansik = ansik & "<td  class='TableData FB'>" & Provisional & "" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
+                                                            groupbycontent = groupbycontent & "<td  class='TableData FB'>" & Provisional & "" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
                                                         End If
                                                     Else
-                                                        ansik = ansik & "<td  class='TableData FB'>" & Provisional & "" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
+                                                        groupbycontent = groupbycontent & "<td  class='TableData FB'>" & Provisional & "" & Val(FilteredLabResult(Counter).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(FilteredLabResult(Counter).Item("tsc_resultsymbol")), "", FilteredLabResult(Counter).Item("tsc_resultsymbol")) & "</td>"
                                                     End If
                                                 Else
-                                                    ansik = ansik + "<td  class='TableData FB'></td>"
+                                                    groupbycontent = groupbycontent + "<td  class='TableData FB'></td>"
                                                 End If
                                             Else
-                                                ansik = ansik + "<td  class='TableData FB' title='Restricted Result'><img src=../img/hidden.png></td>"
+                                                groupbycontent = groupbycontent + "<td  class='TableData FB' title='Restricted Result'><img src=../img/hidden.png></td>"
                                             End If
                                             If FilteredLabResult(Counter).Item("PDC_REPTYPE") = "I" Then
 
@@ -304,89 +304,89 @@ Partial Public Class EMR_PrintPreview
                                                 vNormtable = objCLabresult.GetNormalValue(FilteredLabResult(Counter).Item("BMC_SLNO"), "")
 
                                                 Dim Selectdr1() As DataRow
-                                                ansik = ansik + "<td class='TableData'  >"
+                                                groupbycontent = groupbycontent + "<td class='TableData'  >"
 
                                                 Selectdr1 = vNormtable.Select("BMC_CNT=" & FilteredLabResult(Counter).Item("BMC_CNT").ToString & " and TSC_PDCODESUB='" & FilteredLabResult(Counter).Item("TSC_PDCODESUB").ToString & "'", "", DataViewRowState.CurrentRows)
                                                 NormCounter = 1
                                                 For Counter1 As Integer = 0 To Selectdr1.Length - 1
                                                     If Selectdr1(Counter1).Item("PDC_REPTYPE").ToString = "I" Then
                                                         If Trim(Selectdr1(Counter1).Item("IMM_NORMVAL_DESC").ToString) <> "" Then
-                                                            If NormCounter >= 2 Then ansik = ansik & " <br/> "
-                                                            ansik = ansik & IIf(IsDBNull(Selectdr1(Counter1).Item("IMM_NORMVAL_DESC")), "", Selectdr1(Counter1).Item("IMM_NORMVAL_DESC") & " ")
+                                                            If NormCounter >= 2 Then groupbycontent = groupbycontent & " <br/> "
+                                                            groupbycontent = groupbycontent & IIf(IsDBNull(Selectdr1(Counter1).Item("IMM_NORMVAL_DESC")), "", Selectdr1(Counter1).Item("IMM_NORMVAL_DESC") & " ")
                                                         End If
                                                         If Trim(Selectdr1(Counter1).Item("NrcVal").ToString) <> "" Then
-                                                            ansik = ansik & IIf(IsDBNull(Selectdr1(Counter1).Item("NrcVal")), "", "(" & Selectdr1(Counter1).Item("NrcVal") & ") ")
+                                                            groupbycontent = groupbycontent & IIf(IsDBNull(Selectdr1(Counter1).Item("NrcVal")), "", "(" & Selectdr1(Counter1).Item("NrcVal") & ") ")
                                                         End If
                                                         If (Selectdr1(Counter1).Item("IMM_NORMVAL_from") > 0 And Selectdr1(Counter1).Item("IMM_NORMVAL_to") > 0) Then
-                                                            ansik = ansik & Selectdr1(Counter1).Item("IMM_NORMVAL_from")
-                                                            ansik = ansik & " - "
-                                                            ansik = ansik & Selectdr1(Counter1).Item("IMM_NORMVAL_to")
+                                                            groupbycontent = groupbycontent & Selectdr1(Counter1).Item("IMM_NORMVAL_from")
+                                                            groupbycontent = groupbycontent & " - "
+                                                            groupbycontent = groupbycontent & Selectdr1(Counter1).Item("IMM_NORMVAL_to")
                                                         ElseIf (Selectdr1(Counter1).Item("IMM_NORMVAL_from") > 0 And Selectdr1(Counter1).Item("IMM_NORMVAL_to") = 0) Then
-                                                            ansik = ansik & Selectdr1(Counter1).Item("IMM_NORMVAL_from")
+                                                            groupbycontent = groupbycontent & Selectdr1(Counter1).Item("IMM_NORMVAL_from")
                                                         ElseIf (Selectdr1(Counter1).Item("IMM_NORMVAL_from") = 0 And Selectdr1(Counter1).Item("IMM_NORMVAL_to") > 0) Then
-                                                            ansik = ansik & Selectdr1(Counter1).Item("IMM_NORMVAL_to")
+                                                            groupbycontent = groupbycontent & Selectdr1(Counter1).Item("IMM_NORMVAL_to")
                                                         End If
                                                         NormCounter = NormCounter + 1
                                                     End If
                                                 Next Counter1
 
-                                                ansik = ansik + "</td>"
+                                                groupbycontent = groupbycontent + "</td>"
                                             Else
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("TSC_RESULT")) And Not FilteredLabResult(Counter).Item("TSC_RESULT").ToString.Trim = "" Then
-                                                    ansik = ansik & "<td class='TableData'>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("TSC_NORMAL")), "", FilteredLabResult(Counter).Item("TSC_NORMAL")) & "</td>"
+                                                    groupbycontent = groupbycontent & "<td class='TableData'>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("TSC_NORMAL")), "", FilteredLabResult(Counter).Item("TSC_NORMAL")) & "</td>"
                                                 ElseIf Not IsDBNull(FilteredLabResult(Counter).Item("TSN_RESULT")) And Not FilteredLabResult(Counter).Item("TSN_RESULT").ToString.Trim = "" Then
                                                     If IsNumeric(FilteredLabResult(Counter).Item("TSN_FROM_NORM")) And IsNumeric(FilteredLabResult(Counter).Item("TSN_TO_NORM")) Then
 
                                                         If FilteredLabResult(Counter).Item("TSN_TO_NORM") >= 0 Then
                                                             If FilteredLabResult(Counter).Item("TSN_FROM_NORM") = 0 Then
-                                                                ansik = ansik + "<td class='TableData'>" & "0"
+                                                                groupbycontent = groupbycontent + "<td class='TableData'>" & "0"
                                                             Else
-                                                                ansik = ansik + "<td class='TableData'>" & Format(FilteredLabResult(Counter).Item("TSN_FROM_NORM"), "###0.##")
+                                                                groupbycontent = groupbycontent + "<td class='TableData'>" & Format(FilteredLabResult(Counter).Item("TSN_FROM_NORM"), "###0.##")
                                                             End If
-                                                            ansik = ansik + "-" & Format(FilteredLabResult(Counter).Item("TSN_TO_NORM"), "###0.##") & "</td>"
+                                                            groupbycontent = groupbycontent + "-" & Format(FilteredLabResult(Counter).Item("TSN_TO_NORM"), "###0.##") & "</td>"
                                                         Else
-                                                            ansik = ansik + "<td class='TableData'>" & Format(FilteredLabResult(Counter).Item("TSN_TO_NORM"), "###0.##") & "</td>"
+                                                            groupbycontent = groupbycontent + "<td class='TableData'>" & Format(FilteredLabResult(Counter).Item("TSN_TO_NORM"), "###0.##") & "</td>"
                                                         End If
 
                                                     Else
-                                                        ansik = ansik & "<td class='TableData'>" & "" & "</td>"
+                                                        groupbycontent = groupbycontent & "<td class='TableData'>" & "" & "</td>"
                                                     End If
                                                 Else
-                                                    ansik = ansik & "<td class='TableData'>" & "" & "</td>"
+                                                    groupbycontent = groupbycontent & "<td class='TableData'>" & "" & "</td>"
                                                 End If
                                             End If
-                                            ansik = ansik & "<td class='TableData'>" & FilteredLabResult(Counter).Item("TSC_UNITS") & "      </td>" _
+                                            groupbycontent = groupbycontent & "<td class='TableData'>" & FilteredLabResult(Counter).Item("TSC_UNITS") & "      </td>" _
                                             & "<td class='TableData '>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "</td>" _
                                             & "<td class='TableData TValue '>" & FilteredLabResult(Counter).Item("TESTREMARKS") & "</td>" _
                                             & "<td class='TableData TValue '>" & FilteredLabResult(Counter).Item("tsc_advice") & "</td></tr>"
                                             If Not IsDBNull(FilteredLabResult(Counter).Item("DoctorViewRemarks")) Or Not IsDBNull(FilteredLabResult(Counter).Item("PatientInformRemarks")) Then
-                                                ansik = ansik + "<tr>"
+                                                groupbycontent = groupbycontent + "<tr>"
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("PatientInformRemarks")) Then
-                                                    ansik = ansik + "<td colspan='3' style='white-space: normal;word-break: break-word;'>"
+                                                    groupbycontent = groupbycontent + "<td colspan='3' style='white-space: normal;word-break: break-word;'>"
                                                 Else
-                                                    ansik = ansik + "<td colspan='7'>"
+                                                    groupbycontent = groupbycontent + "<td colspan='7'>"
                                                 End If
 
-                                                ansik = ansik + "<div>"
-                                                ansik = ansik + "    <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Investigation status remarks : </span>"
+                                                groupbycontent = groupbycontent + "<div>"
+                                                groupbycontent = groupbycontent + "    <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Investigation status remarks : </span>"
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("DoctorViewRemarks")) Then
-                                                    ansik = ansik + "    <span>" & Trim(FilteredLabResult(Counter).Item("DoctorViewRemarks")) & "</span> "
+                                                    groupbycontent = groupbycontent + "    <span>" & Trim(FilteredLabResult(Counter).Item("DoctorViewRemarks")) & "</span> "
                                                 End If
-                                                ansik = ansik + "</div></td>"
+                                                groupbycontent = groupbycontent + "</div></td>"
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("PatientInformRemarks")) Then
-                                                    ansik = ansik + "   <td colspan='4' style='white-space: normal;word-break: break-word;'><div> <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Patient Informed remarks : </span>"
-                                                    ansik = ansik + "    <span>" & Trim(FilteredLabResult(Counter).Item("PatientInformRemarks")) & "</span> </div></td>"
+                                                    groupbycontent = groupbycontent + "   <td colspan='4' style='white-space: normal;word-break: break-word;'><div> <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Patient Informed remarks : </span>"
+                                                    groupbycontent = groupbycontent + "    <span>" & Trim(FilteredLabResult(Counter).Item("PatientInformRemarks")) & "</span> </div></td>"
                                                 End If
-                                                ansik = ansik + "</tr>"
-                                                ansik = ansik + "<div class='Clear'></div>"
+                                                groupbycontent = groupbycontent + "</tr>"
+                                                groupbycontent = groupbycontent + "<div class='Clear'></div>"
                                             End If
                                         End If
                                         Flag = (Flag + 1)
                                     End If
                                 Case "H", "J", "K"
-                                    ansik = ansik + NIXString(Flag, "")
-                                    scm.Clear()
-                                    scm.Append("")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     Dim HospitalSettings As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
                                     HospitalSettings = objSettBLL.GetHospitalSettings()
@@ -398,35 +398,35 @@ Partial Public Class EMR_PrintPreview
                                         HplcTable = New DataTable
                                     End If
 
-                                    ansik = ansik & "<div  id='DivTests' class='Tests'>Test : " & FilteredLabResult(Counter).Item("pdc_desc").ToString & "</div>"
+                                    groupbycontent = groupbycontent & "<div  id='DivTests' class='Tests'>Test : " & FilteredLabResult(Counter).Item("pdc_desc").ToString & "</div>"
 
                                     For Counter1 As Integer = 0 To HplcTable.Rows.Count - 1
 
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
 
-                                        scm.Append("<tr>")
+                                        testContent.Append("<tr>")
 
                                         If Not IsDBNull(HplcTable.Rows(Counter1).Item("HPD_COLLECT")) Then
-                                            scm.Append("<td class='TableData'>" & "Collected Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_COLLECT"), "dd/MM/yyyy") & "</td>")
+                                            testContent.Append("<td class='TableData'>" & "Collected Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_COLLECT"), "dd/MM/yyyy") & "</td>")
                                         Else
-                                            scm.Append("<td></td>")
+                                            testContent.Append("<td></td>")
                                         End If
 
                                         If Not IsDBNull(HplcTable.Rows(Counter1).Item("HPD_RECVD")) Then
-                                            scm.Append("<td class='TableData'>" & "Received Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
+                                            testContent.Append("<td class='TableData'>" & "Received Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
                                         Else
-                                            scm.Append("<td></td>")
+                                            testContent.Append("<td></td>")
                                         End If
 
                                         If Not IsDBNull(HplcTable.Rows(Counter1).Item("HPD_REPORTON")) Then
-                                            scm.Append("<td class='TableData'>" & "Reported Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_REPORTON"), "dd/MM/yyyy") & "</td>")
+                                            testContent.Append("<td class='TableData'>" & "Reported Date:" & objGen.GetDateString(HplcTable.Rows(Counter1).Item("HPD_REPORTON"), "dd/MM/yyyy") & "</td>")
                                         Else
-                                            scm.Append("<td></td>")
+                                            testContent.Append("<td></td>")
                                         End If
-                                        scm.Append("</tr>")
+                                        testContent.Append("</tr>")
 
                                         Dim pattern As String = "<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
                                         Dim options As System.Text.RegularExpressions.RegexOptions = System.Text.RegularExpressions.RegexOptions.IgnoreCase
@@ -444,15 +444,15 @@ Partial Public Class EMR_PrintPreview
                                         End If
 
 
-                                        scm.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & strspecimen & "</td></tr>")
-                                        scm.Append("</tbody></table>")
+                                        testContent.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & strspecimen & "</td></tr>")
+                                        testContent.Append("</tbody></table>")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>" & IIf(HospitalSettings.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
-                                        scm.Append("<div><article>" + HplcTable.Rows(Counter1).Item("LAB_NO").ToString + "</article></div>") 'Biopsy Number
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>" & IIf(HospitalSettings.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
+                                        testContent.Append("<div><article>" + HplcTable.Rows(Counter1).Item("LAB_NO").ToString + "</article></div>") 'Biopsy Number
 
 
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Type of Specimen:</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Type of Specimen:</div><br />")
 
 
                                         Dim strsitetaken = HplcTable.Rows(Counter1)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
@@ -466,12 +466,12 @@ Partial Public Class EMR_PrintPreview
                                             strsitetaken = HplcTable.Rows(Counter1)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div><article>" + strsitetaken + "</article></div>")
+                                        testContent.Append("<div><article>" + strsitetaken + "</article></div>")
 
 
 
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Clinical Details:</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Clinical Details:</div><br />")
 
                                         Dim strclinical = "" & HplcTable.Rows(Counter1)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
@@ -486,9 +486,9 @@ Partial Public Class EMR_PrintPreview
                                         End If
 
 
-                                        scm.Append("<div ><article>" + strclinical + "</article></div>")
+                                        testContent.Append("<div ><article>" + strclinical + "</article></div>")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Provisional Clinical Diagnosis:</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Provisional Clinical Diagnosis:</div><br />")
 
 
                                         Dim strHistory = "" & HplcTable.Rows(Counter1)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
@@ -504,9 +504,9 @@ Partial Public Class EMR_PrintPreview
                                         End If
 
 
-                                        scm.Append("<div><article>" + strHistory + "</article></div>")
+                                        testContent.Append("<div><article>" + strHistory + "</article></div>")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Gross Description:</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Gross Description:</div><br />")
                                         Dim strMacroscopic = "" & HplcTable.Rows(Counter1)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
@@ -519,9 +519,9 @@ Partial Public Class EMR_PrintPreview
                                             strMacroscopic = HplcTable.Rows(Counter1)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div ><article>" + strMacroscopic + "</article></div>")
+                                        testContent.Append("<div ><article>" + strMacroscopic + "</article></div>")
 
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Microscopic Description:</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Microscopic Description:</div><br />")
                                         Dim strMicroscopic = "" & HplcTable.Rows(Counter1)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
@@ -534,9 +534,9 @@ Partial Public Class EMR_PrintPreview
                                             strMicroscopic = HplcTable.Rows(Counter1)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div ><article>" + strMicroscopic + "</article></div>")
+                                        testContent.Append("<div ><article>" + strMicroscopic + "</article></div>")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Diagnosis:</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Diagnosis:</div><br />")
                                         Dim strDiagnosis = "" & HplcTable.Rows(Counter1)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
@@ -549,8 +549,8 @@ Partial Public Class EMR_PrintPreview
                                             strDiagnosis = HplcTable.Rows(Counter1)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div><article>" + strDiagnosis + "</article></div>")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Comment:</div><br />")
+                                        testContent.Append("<div><article>" + strDiagnosis + "</article></div>")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Comment:</div><br />")
 
                                         Dim strCommentDetl = "" & HplcTable.Rows(Counter1)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
@@ -564,9 +564,9 @@ Partial Public Class EMR_PrintPreview
                                             strCommentDetl = HplcTable.Rows(Counter1)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div ><article>" + strCommentDetl + "</article></div>")
+                                        testContent.Append("<div ><article>" + strCommentDetl + "</article></div>")
 
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Addendum:</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Addendum:</div><br />")
                                         Dim strAddendum = "" & HplcTable.Rows(Counter1)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
                                         strReplace = ""
                                         Specimenbool = True
@@ -579,287 +579,287 @@ Partial Public Class EMR_PrintPreview
                                             strAddendum = HplcTable.Rows(Counter1)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                                         End If
 
-                                        scm.Append("<div ><article>" + strAddendum + "</article></div>")
+                                        testContent.Append("<div ><article>" + strAddendum + "</article></div>")
 
                                         Dim objCLabresult1 As New Cylaza.Sysatro.CAS.Domain.LabResultBLL()
                                         Dim dInterPretation1 As DataTable
                                         dInterPretation1 = objCLabresult1.GetInterPretation(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT"), FilteredLabResult(Counter).Item("PD_CODE"), FilteredLabResult(Counter).Item("PD_CODE"), "N", "Y", "P")
                                         If Not dInterPretation1 Is Nothing AndAlso dInterPretation1.Rows.Count > 0 AndAlso Not IsDBNull(dInterPretation1.Rows(0)("interepretation")) Then
-                                            scm.Append("<div class='ReportHeader'style='font-size:15px;'>Footer Note:</div><br />")
-                                            scm.Append("<div style='white-space: pre-wrap;'><article>" & dInterPretation1.Rows(0)("interepretation") & "</article></div>")
+                                            testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Footer Note:</div><br />")
+                                            testContent.Append("<div style='white-space: pre-wrap;'><article>" & dInterPretation1.Rows(0)("interepretation") & "</article></div>")
                                         End If
 
 
                                         If HplcTable.Rows(Counter1).Item("Tsc_Addendumentered") <> "N" Then
-                                            scm.Append("<div class='ReportHeader'style='font-size:15px;'>Addendum:</div>")
+                                            testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Addendum:</div>")
                                             Dim dtblAddendum As DataTable = objCLabresult.GetAddendumResultEntry(HplcTable.Rows(Counter1).Item("bmc_slno"), HplcTable.Rows(Counter1).Item("bmc_cnt"), HplcTable.Rows(Counter1).Item("pd_code"), HplcTable.Rows(Counter1).Item("tsc_pdcodesub"), "EMR")
                                             For cnt As Integer = 0 To dtblAddendum.Rows.Count - 1
-                                                scm.Append("<div ><article>" & dtblAddendum.Rows(cnt).Item("Aec_Data") & "</article></div><br/>")
+                                                testContent.Append("<div ><article>" & dtblAddendum.Rows(cnt).Item("Aec_Data") & "</article></div><br/>")
                                             Next
                                         End If
                                     Next
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "M", "C"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     MicroTable = objCLabresult.GetMicrobiology(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString, "", "")
-                                    ansik = ansik + "<br/>"
-                                    ansik = ansik + "<table class='SubText' style='height: 25px;width:100%;'><tr>"
-                                    ansik = ansik & "<td>Test : <b>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</b></td>"
-                                    ansik = ansik & "<td></td>"
-                                    ansik = ansik & "</tr></table><br/>"
-                                    scm.Clear()
-                                    scm.Append("")
+                                    groupbycontent = groupbycontent + "<br/>"
+                                    groupbycontent = groupbycontent + "<table class='SubText' style='height: 25px;width:100%;'><tr>"
+                                    groupbycontent = groupbycontent & "<td>Test : <b>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</b></td>"
+                                    groupbycontent = groupbycontent & "<td></td>"
+                                    groupbycontent = groupbycontent & "</tr></table><br/>"
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If MicroTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Date:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("BMD_COLL") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen Type:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_FLUIDTYPE") & "</div><br />")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Date:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("BMD_COLL") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen Type:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_FLUIDTYPE") & "</div><br />")
                                         If Not IsDBNull(MicroTable.Rows(0).Item("MRC_SMEAR")) Then
-                                            scm.Append("<div class='ReportHeader' style='font-size:15px;'>Smear/Deposit:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_SMEAR") & "</div><br />")
+                                            testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Smear/Deposit:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_SMEAR") & "</div><br />")
                                         End If
                                         If Not (IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate"))) Then
-                                            scm.Append("<div class='ReportHeader' style='font-size:15px;'>Result Verified:</div><div style='font-size:13px;padding: 3px;'>" & FilteredLabResult(Counter).Item("ResultVerifiedDate") & "</div><br />")
+                                            testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Result Verified:</div><div style='font-size:13px;padding: 3px;'>" & FilteredLabResult(Counter).Item("ResultVerifiedDate") & "</div><br />")
                                         End If
                                         If Not IsDBNull(MicroTable.Rows(0).Item("MRC_CULTUREREPORT")) Then
-                                            scm.Append("<div class='ReportHeader' style='font-size:15px;'>Culture Report:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_CULTUREREPORT") & "</div><br />")
+                                            testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Culture Report:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_CULTUREREPORT") & "</div><br />")
                                         End If
 
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                                        scm.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
+                                        testContent.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
 
 
                                         If Not IsDBNull(MicroTable.Rows(0).Item("ORC_DESC1")) Or Not IsDBNull(MicroTable.Rows(0).Item("GRC_DESC1")) Then
-                                            scm.Append("<tr><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("ORC_DESC1") & " </td><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("GRC_DESC1") & "</td></tr>")
+                                            testContent.Append("<tr><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("ORC_DESC1") & " </td><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("GRC_DESC1") & "</td></tr>")
                                         End If
 
                                         If Not IsDBNull(MicroTable.Rows(0).Item("ORC_DESC2")) Or Not IsDBNull(MicroTable.Rows(0).Item("GRC_DESC2")) Then
-                                            scm.Append("<tr><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("ORC_DESC2") & " </td><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("GRC_DESC2") & "</td></tr>")
+                                            testContent.Append("<tr><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("ORC_DESC2") & " </td><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("GRC_DESC2") & "</td></tr>")
                                         End If
 
                                         If Not IsDBNull(MicroTable.Rows(0).Item("ORC_DESC3")) Or Not IsDBNull(MicroTable.Rows(0).Item("GRC_DESC3")) Then
-                                            scm.Append("<tr><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("ORC_DESC3") & " </td><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("GRC_DESC3") & "</td></tr>")
+                                            testContent.Append("<tr><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("ORC_DESC3") & " </td><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("GRC_DESC3") & "</td></tr>")
                                         End If
 
                                         If Not IsDBNull(MicroTable.Rows(0).Item("ORC_DESC4")) Or Not IsDBNull(MicroTable.Rows(0).Item("GRC_DESC4")) Then
-                                            scm.Append("<tr><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("ORC_DESC4") & " </td><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("GRC_DESC4") & "</td></tr>")
+                                            testContent.Append("<tr><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("ORC_DESC4") & " </td><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("GRC_DESC4") & "</td></tr>")
                                         End If
 
-                                        scm.Append("</tbody></table>")
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                                        testContent.Append("</tbody></table>")
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
 
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                                        scm.Append("<tr><td class='TableHead' width='40%'><b>Antibiotics</b></td><td class='TableHead' colspan='4' width='40%' align='left'><b>Sensitivity</b></td><td class='TableHead' width='20%'><b>Min. Zone</b></td></tr>")
+                                        testContent.Append("<tr><td class='TableHead' width='40%'><b>Antibiotics</b></td><td class='TableHead' colspan='4' width='40%' align='left'><b>Sensitivity</b></td><td class='TableHead' width='20%'><b>Min. Zone</b></td></tr>")
 
                                     End If
 
                                     For Counter1 As Integer = 0 To MicroTable.Rows.Count - 1
-                                        scm.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN1") & "</td>")
-                                        scm.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN2") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN3") & "</td>")
+                                        testContent.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN1") & "</td>")
+                                        testContent.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN2") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN3") & "</td>")
 
-                                        scm.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN4") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_MINIMUM") & "</td></tr>")
+                                        testContent.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN4") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_MINIMUM") & "</td></tr>")
                                     Next
                                     If MicroTable.Rows.Count > 0 Then
-                                        scm.Append("</tbody></table>")
-                                        scm.Append("<div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
+                                        testContent.Append("</tbody></table>")
+                                        testContent.Append("<div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
 
                                     End If
 
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "G"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     GtcTable = objCLabresult.GetGlucoseToleranceTest(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If GtcTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
 
                                         Dim vdate1 As Date = GtcTable.Rows(0)("BMD_COLL")
                                         Dim datetimeStr1 As String = vdate1.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Sample Date:</div><div style='font-size:13px;padding: 3px;'>" & objGen.GetDateString(GtcTable.Rows(0).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Time:</div><div style='font-size:13px;padding: 3px;'>" & datetimeStr1 & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Sample Date:</div><div style='font-size:13px;padding: 3px;'>" & objGen.GetDateString(GtcTable.Rows(0).Item("BMD_COLL"), "dd/MM/yyyy") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Time:</div><div style='font-size:13px;padding: 3px;'>" & datetimeStr1 & "</div><br />")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Result Verified:</div><div style='font-size:13px;padding: 3px;'>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "</div><br />")
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>GTT Report</b></h4>")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Result Verified:</div><div style='font-size:13px;padding: 3px;'>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "</div><br />")
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>GTT Report</b></h4>")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                                        scm.Append("<tr><td class='' width='30%'> </td>")
-                                        scm.Append("<td class='' colspan='2' width='10%' align='center'>Blood Glouse</td>")
-                                        scm.Append("<td class=''  width='10%' align='center'></td>")
-                                        scm.Append("<td class='' colspan='2' width='10%' align='center'>Urine Glouse</td></tr>")
-                                        scm.Append("<tr><td class='TableHead' > Test</td>")
-                                        scm.Append("<td class='TableHead'  align='right'>Result</td>")
-                                        scm.Append("<td class='TableHead'  align='left'>Unit</td>")
-                                        scm.Append("<td class='TableHead'  align='center'>Normal</td>")
-                                        scm.Append("<td class='TableHead' align='right'>Result</td></td>")
-                                        scm.Append("<td class='TableHead' align='left'>Unit</td></tr>")
+                                        testContent.Append("<tr><td class='' width='30%'> </td>")
+                                        testContent.Append("<td class='' colspan='2' width='10%' align='center'>Blood Glouse</td>")
+                                        testContent.Append("<td class=''  width='10%' align='center'></td>")
+                                        testContent.Append("<td class='' colspan='2' width='10%' align='center'>Urine Glouse</td></tr>")
+                                        testContent.Append("<tr><td class='TableHead' > Test</td>")
+                                        testContent.Append("<td class='TableHead'  align='right'>Result</td>")
+                                        testContent.Append("<td class='TableHead'  align='left'>Unit</td>")
+                                        testContent.Append("<td class='TableHead'  align='center'>Normal</td>")
+                                        testContent.Append("<td class='TableHead' align='right'>Result</td></td>")
+                                        testContent.Append("<td class='TableHead' align='left'>Unit</td></tr>")
 
                                     End If
 
                                     For Counter1 As Integer = 0 To GtcTable.Rows.Count - 1
 
-                                        scm.Append("<tr><td class='TableData'>" & GtcTable.Rows(Counter1).Item("gtc_desc") & " </td>")
-                                        scm.Append("<td class='TableData' align='right'>" & GtcTable.Rows(Counter1).Item("GTC_FAST") & "</td><td class='TableData' align='left'>" & GtcTable.Rows(Counter1).Item("GTC_UNIT") & "</td>")
-                                        scm.Append("<td class='TableData' align='center'>" & GtcTable.Rows(Counter1).Item("GTC_NORMAL") & "</td><td class='TableData' align='right'>" & GtcTable.Rows(Counter1).Item("GTC_URINE") & "</td>")
-                                        scm.Append("<td class='TableData' align='left'>" & GtcTable.Rows(Counter1).Item("gtc_urunit") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & GtcTable.Rows(Counter1).Item("gtc_desc") & " </td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & GtcTable.Rows(Counter1).Item("GTC_FAST") & "</td><td class='TableData' align='left'>" & GtcTable.Rows(Counter1).Item("GTC_UNIT") & "</td>")
+                                        testContent.Append("<td class='TableData' align='center'>" & GtcTable.Rows(Counter1).Item("GTC_NORMAL") & "</td><td class='TableData' align='right'>" & GtcTable.Rows(Counter1).Item("GTC_URINE") & "</td>")
+                                        testContent.Append("<td class='TableData' align='left'>" & GtcTable.Rows(Counter1).Item("gtc_urunit") & "</td></tr>")
 
                                     Next
 
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "D"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     DifferentialTable = objCLabresult.GetDifferentialCountResult(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If DifferentialTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
-                                        scm.Append("<tr><td class='TableHead' width='10%'  align='right'>Neutro</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Lymph</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Eosin</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Mono</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Baso</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Blast</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>P.Myelo</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Myelo</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='right'>Mmyelo</td>")
-                                        scm.Append("<td class='TableHead'  width='10%' align='left'>Others</td></tr>")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<tr><td class='TableHead' width='10%'  align='right'>Neutro</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Lymph</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Eosin</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Mono</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Baso</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Blast</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>P.Myelo</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Myelo</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='right'>Mmyelo</td>")
+                                        testContent.Append("<td class='TableHead'  width='10%' align='left'>Others</td></tr>")
                                     End If
 
                                     For Counter1 As Integer = 0 To DifferentialTable.Rows.Count - 1
-                                        scm.Append("<tr><td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_neutro") & " </td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_lymph") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_eosin") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_mono") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_baso") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_blast") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_pmyelo") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_myelo") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_mmyelo") & "</td>")
-                                        scm.Append("<td class='TableData' align='left'>" & DifferentialTable.Rows(Counter1).Item("dcc_others") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_neutro") & " </td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_lymph") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_eosin") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_mono") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_baso") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_blast") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_pmyelo") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_myelo") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & DifferentialTable.Rows(Counter1).Item("dcc_mmyelo") & "</td>")
+                                        testContent.Append("<td class='TableData' align='left'>" & DifferentialTable.Rows(Counter1).Item("dcc_others") & "</td></tr>")
                                     Next
 
                                     If DifferentialTable.Rows.Count > 0 Then
-                                        scm.Append("</tbody></table>")
+                                        testContent.Append("</tbody></table>")
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "P"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
 
                                     MicroTable = objCLabresult.GetMicrobiology(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString, "", "")
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
                                     If MicroTable.Rows.Count > 0 Then
 
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
-                                        scm.Append("<tr><td class='TableHead' width='10%'>Antibiotics Taken </td><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead'  width='20%' align='right'>Doze</td><td class='TableHead' align='right' width='20%'>Duration</td></tr>")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<tr><td class='TableHead' width='10%'>Antibiotics Taken </td><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead'  width='20%' align='right'>Doze</td><td class='TableHead' align='right' width='20%'>Duration</td></tr>")
                                     End If
 
                                     For Counter1 As Integer = 0 To MicroTable.Rows.Count - 1
-                                        scm.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_ANTITAKEN") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & "</td>")
-                                        scm.Append("<td class='TableData' align='right'>" & MicroTable.Rows(Counter1).Item("DOZE") & "</td><td class='TableData'align='right' >" & MicroTable.Rows(Counter1).Item("DURATION") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_ANTITAKEN") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & "</td>")
+                                        testContent.Append("<td class='TableData' align='right'>" & MicroTable.Rows(Counter1).Item("DOZE") & "</td><td class='TableData'align='right' >" & MicroTable.Rows(Counter1).Item("DURATION") & "</td></tr>")
                                     Next
 
                                     If MicroTable.Rows.Count > 0 Then
-                                        scm.Append("</tbody></table>")
-                                        scm.Append(" <div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Opinion:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_OPINION") & "</div><br/>")
+                                        testContent.Append("</tbody></table>")
+                                        testContent.Append(" <div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Opinion:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MRC_OPINION") & "</div><br/>")
 
                                     End If
 
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "L"
 
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     MicroTable = objCLabresult.GetMicrobiology(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString, "", "")
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If MicroTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
-                                        scm.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
-                                        scm.Append("<tr><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("ORC_DESC1") & " </td><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("GRC_DESC1") & "</td></tr>")
-                                        scm.Append("<tr><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("ORC_DESC2") & " </td><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("GRC_DESC2") & "</td></tr>")
-                                        scm.Append("<tr><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("ORC_DESC3") & " </td><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("GRC_DESC3") & "</td></tr>")
-                                        scm.Append("<tr><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("ORC_DESC4") & " </td><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("GRC_DESC4") & "</td></tr>")
-                                        scm.Append("</tbody></table>")
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
-                                        scm.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Investigation:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("MIC_DESC") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader' style='font-size:15px;'>Specimen:</div><div style='font-size:13px;padding: 3px;'>" & MicroTable.Rows(0).Item("SMC_DESC") & "</div><br />")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                                        testContent.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("ORC_DESC1") & " </td><td class='TableData'>" & "1." & MicroTable.Rows(0).Item("GRC_DESC1") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("ORC_DESC2") & " </td><td class='TableData'>" & "2." & MicroTable.Rows(0).Item("GRC_DESC2") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("ORC_DESC3") & " </td><td class='TableData'>" & "3." & MicroTable.Rows(0).Item("GRC_DESC3") & "</td></tr>")
+                                        testContent.Append("<tr><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("ORC_DESC4") & " </td><td class='TableData'>" & "4." & MicroTable.Rows(0).Item("GRC_DESC4") & "</td></tr>")
+                                        testContent.Append("</tbody></table>")
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                                        testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                                        scm.Append("<tr><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead' colspan='4' width='40%' align='center'>Sensitivity</td><td class='TableHead' width='20%'>Comments</td></tr>")
+                                        testContent.Append("<tr><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead' colspan='4' width='40%' align='center'>Sensitivity</td><td class='TableHead' width='20%'>Comments</td></tr>")
                                     End If
 
                                     For Counter1 As Integer = 0 To MicroTable.Rows.Count - 1
-                                        scm.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN1") & "</td>")
-                                        scm.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN2") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN3") & "</td>")
+                                        testContent.Append("<tr><td class='TableData'>" & MicroTable.Rows(Counter1).Item("ANC_DESC") & " </td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN1") & "</td>")
+                                        testContent.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN2") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN3") & "</td>")
 
-                                        scm.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN4") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_OPINION") & "</td></tr>")
+                                        testContent.Append("<td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_SEN4") & "</td><td class='TableData'>" & MicroTable.Rows(Counter1).Item("MRC_OPINION") & "</td></tr>")
                                     Next
                                     If MicroTable.Rows.Count > 0 Then
-                                        scm.Append("</tbody></table>")
-                                        scm.Append("<div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
+                                        testContent.Append("</tbody></table>")
+                                        testContent.Append("<div style='padding:1px;'><span style='color:red;'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span></div><br />")
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "F"
-                                    ansik = ansik + NIXString(Flag, "")
-                                    ansik = ansik + "<br/>"
-                                    ansik = ansik + "<table class='SubText' style='height: 15px;width:100%'><tr>"
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + "<br/>"
+                                    groupbycontent = groupbycontent + "<table class='SubText' style='height: 15px;width:100%'><tr>"
 
-                                    ansik = ansik & "<td>Test : <b>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</b></td>"
-                                    ansik = ansik & "<td></td>"
-                                    ansik = ansik & "</table></tr><br/>"
+                                    groupbycontent = groupbycontent & "<td>Test : <b>" & FilteredLabResult(Counter).Item("PDC_PRINT").ToString & "</b></td>"
+                                    groupbycontent = groupbycontent & "<td></td>"
+                                    groupbycontent = groupbycontent & "</table></tr><br/>"
                                     Dim vFreeform As String = String.Empty
 
                                     FreeFormTable = objCLabresult.GetFreeFormResult(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
                                     If FreeFormTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
                                         vFreeform = IIf(IsDBNull(FreeFormTable.Rows(0).Item("FREEFORMRESULT")), "", FreeFormTable.Rows(0).Item("FREEFORMRESULT"))
 
 
                                         If vFreeform.Trim <> "" Then
                                             vFreeform = vFreeform.Replace("<br />", Chr(13)).Replace("<", "@@^^@@@").Replace(">", "##^^###").Replace("&", " & ")
                                             vFreeform = NL2BR(vFreeform)
-                                            scm.Append(vFreeform.Replace("@@^^@@@", "&lt;").Replace("##^^###", "&gt;"))
+                                            testContent.Append(vFreeform.Replace("@@^^@@@", "&lt;").Replace("##^^###", "&gt;"))
                                         End If
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "R"
-                                    ansik = ansik + NIXString(Flag, "")
-                                    ansik = ansik + "</div>"
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + "</div>"
 
                                     Dim vScandata As String = String.Empty
                                     FreeFormTable = objCLabresult.GetFormatedFormResult(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString, FilteredLabResult(Counter).Item("pd_code").ToString, FilteredLabResult(Counter).Item("tsc_pdcodesub").ToString)
 
 
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If FreeFormTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
 
 
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
                                         For Counter1 As Integer = 0 To FreeFormTable.Rows.Count - 1
                                             vScandata = String.Empty
                                             If FreeFormTable.Rows(Counter1).Item("tsc_resultinfile") = "Y" Then
@@ -946,22 +946,22 @@ Partial Public Class EMR_PrintPreview
                                                 Next
                                             End If
 
-                                            scm.Append(vScandata)
+                                            testContent.Append(vScandata)
                                         Next
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "S"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     Dim vStool As String = String.Empty
 
                                     FreeFormTable = objCLabresult.GetStoolTestResult(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If FreeFormTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
                                         vStool = vStool & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                                         vStool = vStool & "   <tr>"
                                         vStool = vStool & "   <td width='14%' class='TableHead'>PusCells</td>"
@@ -982,166 +982,166 @@ Partial Public Class EMR_PrintPreview
                                         vStool = vStool & "   <td class='TableData'>" & FreeFormTable.Rows(0).Item("SRC_OCCULT") & "</td>"
                                         vStool = vStool & "   </tr></tbody>"
                                         vStool = vStool & "</Table>"
-                                        scm.Append(vStool)
+                                        testContent.Append(vStool)
 
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "Y"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                 Case "E"
                                     'semen analysis report starts here
-                                    ansik = ansik + NIXString(Flag, "")
-                                    Dim vespss As String = String.Empty
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
+                                    Dim vSemen As String = String.Empty
 
                                     FreeFormTable = objCLabresult.GetSemenAnalysis(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If FreeFormTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
 
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Physical Examination</b></h4>")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Colour:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("COLOUR") & "</div><br />")
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Physical Examination</b></h4>")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Colour:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("COLOUR") & "</div><br />")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Volume:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("VOLUME") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Reaction:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("REACTION") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Odour:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("ODOUR") & "</div><br />")
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Liquifaction:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("LIQUIFICATION") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Volume:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("VOLUME") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Reaction:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("REACTION") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Odour:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("ODOUR") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Liquifaction:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("LIQUIFICATION") & "</div><br />")
 
-                                        scm.Append("<div class='ReportHeader'style='font-size:15px;'>Viscosity:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("VISCOSITY") & "</div><br />")
+                                        testContent.Append("<div class='ReportHeader'style='font-size:15px;'>Viscosity:</div><div style='font-size:13px;padding: 3px;'>" & FreeFormTable.Rows(0).Item("VISCOSITY") & "</div><br />")
 
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Microscopic Examination</b></h4>")
-                                        vespss = vespss & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                        vespss = vespss & "   <tr>"
-                                        vespss = vespss & "   <td width='20%' class='TableHead' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableHead'align='right'>Second Hr.</td>"
-                                        vespss = vespss & "   </tr>"
-                                        vespss = vespss
-                                        vespss = vespss & "   <tr>"
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Microscopic Examination</b></h4>")
+                                        vSemen = vSemen & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
+                                        vSemen = vSemen & "   <tr>"
+                                        vSemen = vSemen & "   <td width='20%' class='TableHead' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableHead'align='right'>Second Hr.</td>"
+                                        vSemen = vSemen & "   </tr>"
+                                        vSemen = vSemen
+                                        vSemen = vSemen & "   <tr>"
 
-                                        vespss = vespss & "   <td width='20%' class='TableData'  >Actively Motile</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ACT_MOTLE_FIRST") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ACT_MOTLE_SECOND") & "</td>"
-                                        vespss = vespss & "   </tr><tr>"
-                                        vespss = vespss & "   <td width='20%' class='TableData'  >Sluggishly Motile</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SLUG_MOTLE_FIRST") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SLUG_MOTLE_SECOND") & "</td>"
-                                        vespss = vespss & "   </tr><tr>"
-                                        vespss = vespss & "   <td width='20%' class='TableData'  >Non-Motile</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NON_MOTLE_FIRST") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NON_MOTLE_SECOND") & "</td>"
-                                        vespss = vespss & "   </tr></tbody>"
-                                        vespss = vespss & "</table>"
-                                        scm.Append(vespss)
-                                        vespss = ""
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Sperm Morphology</b></h4>")
-                                        vespss = vespss & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                        vespss = vespss & "   <tr>"
-                                        vespss = vespss & "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
-                                        vespss = vespss & "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
-                                        vespss = vespss & "   </tr>"
-                                        vespss = vespss
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NORMAL_FORMS") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Oval</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_OVAL").ToString & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Round</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_ROUND").ToString & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Abnormal Forms</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABNORMAL_FORMS") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Double</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_DOUBLE").ToString & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Giant Head</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("GIANT_HEAD") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Tapering</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_TAPERING").ToString & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Micro Head</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("MICRO_HEAD") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Double Head</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("DOUBLE_HEAD") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Rudimentary</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_RUDIMENTARY").ToString & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Long Neck</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("LONG_NECK") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Long & Bifid Tail</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("LONG_BIFID_TAIL") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   </tr></tbody>"
-                                        vespss = vespss & "</table>"
-                                        scm.Append(vespss)
-                                        scm.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
-                                        vespss = ""
-                                        vespss = vespss & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                        vespss = vespss
-                                        vespss = vespss & "   <tr>"
-                                        vespss = vespss & "   <td width='20%' class='TableData'  >Pus Cells</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUS_CELLS") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUC_CELLS_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUC_CELLS_NORMAL") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData' >RBCs</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS_NORMAL") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Parasites</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES_NORMAL") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Epithelial Cells</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Immature Cells</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("IMMATURE_CELLS") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Approx. Sperm Count</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APPROX_SPERM") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APRX_SPERM_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APRX_SPERM_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData'  >Absolute Sperm Count</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_COUNT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_UNIT") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData' >Fructose Estimation</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("FRUCT_ESTIMATION") & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("FRUCT_ESTIMATION_NORMAL") & "</td>"
-                                        vespss = vespss & "   </tr>"
-                                        vespss = vespss & "   <tr><td width='20%' class='TableData' >Sperm Agglutination</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_SPERMAUG").ToString & "</td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' ></td>"
-                                        vespss = vespss & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_SPERMAUGNORMAL").ToString & "</td>"
-                                        vespss = vespss & "   </tr></tbody>"
-                                        vespss = vespss & "</table>"
-                                        scm.Append(vespss)
+                                        vSemen = vSemen & "   <td width='20%' class='TableData'  >Actively Motile</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ACT_MOTLE_FIRST") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ACT_MOTLE_SECOND") & "</td>"
+                                        vSemen = vSemen & "   </tr><tr>"
+                                        vSemen = vSemen & "   <td width='20%' class='TableData'  >Sluggishly Motile</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SLUG_MOTLE_FIRST") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SLUG_MOTLE_SECOND") & "</td>"
+                                        vSemen = vSemen & "   </tr><tr>"
+                                        vSemen = vSemen & "   <td width='20%' class='TableData'  >Non-Motile</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NON_MOTLE_FIRST") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NON_MOTLE_SECOND") & "</td>"
+                                        vSemen = vSemen & "   </tr></tbody>"
+                                        vSemen = vSemen & "</table>"
+                                        testContent.Append(vSemen)
+                                        vSemen = ""
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Sperm Morphology</b></h4>")
+                                        vSemen = vSemen & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
+                                        vSemen = vSemen & "   <tr>"
+                                        vSemen = vSemen & "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
+                                        vSemen = vSemen & "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
+                                        vSemen = vSemen & "   </tr>"
+                                        vSemen = vSemen
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("NORMAL_FORMS") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Oval</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_OVAL").ToString & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Round</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_ROUND").ToString & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Abnormal Forms</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABNORMAL_FORMS") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Double</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_DOUBLE").ToString & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Giant Head</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("GIANT_HEAD") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Tapering</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_TAPERING").ToString & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Micro Head</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("MICRO_HEAD") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Double Head</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("DOUBLE_HEAD") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Rudimentary</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_RUDIMENTARY").ToString & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Long Neck</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("LONG_NECK") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Long & Bifid Tail</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("LONG_BIFID_TAIL") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   </tr></tbody>"
+                                        vSemen = vSemen & "</table>"
+                                        testContent.Append(vSemen)
+                                        testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
+                                        vSemen = ""
+                                        vSemen = vSemen & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
+                                        vSemen = vSemen
+                                        vSemen = vSemen & "   <tr>"
+                                        vSemen = vSemen & "   <td width='20%' class='TableData'  >Pus Cells</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUS_CELLS") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUC_CELLS_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PUC_CELLS_NORMAL") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData' >RBCs</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("RBCS_NORMAL") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Parasites</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("PARASITES_NORMAL") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Epithelial Cells</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("EPITH_CELLS_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Immature Cells</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("IMMATURE_CELLS") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Approx. Sperm Count</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APPROX_SPERM") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APRX_SPERM_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("APRX_SPERM_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData'  >Absolute Sperm Count</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_COUNT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_UNIT") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("ABS_SPERM_NORMAL").ToString.Replace("<", "&lt;").Replace(">", "&gt;") & "</td></tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData' >Fructose Estimation</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("FRUCT_ESTIMATION") & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("FRUCT_ESTIMATION_NORMAL") & "</td>"
+                                        vSemen = vSemen & "   </tr>"
+                                        vSemen = vSemen & "   <tr><td width='20%' class='TableData' >Sperm Agglutination</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_SPERMAUG").ToString & "</td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' ></td>"
+                                        vSemen = vSemen & "   <td width='25%' class='TableData' align='right' >" & FreeFormTable.Rows(0).Item("SAC_SPERMAUGNORMAL").ToString & "</td>"
+                                        vSemen = vSemen & "   </tr></tbody>"
+                                        vSemen = vSemen & "</table>"
+                                        testContent.Append(vSemen)
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "U"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     Dim vUrineMicro As String = String.Empty
 
                                     FreeFormTable = objCLabresult.GetUrineMicroResult(FilteredLabResult(Counter).Item("BMC_SLNO"), FilteredLabResult(Counter).Item("BMC_CNT").ToString)
 
-                                    scm.Clear()
-                                    scm.Append("")
+                                    testContent.Clear()
+                                    testContent.Append("")
 
                                     If FreeFormTable.Rows.Count > 0 Then
-                                        scm.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
-                                        scm.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
+                                        testContent.Append(Categorize(vPrevColl, vCurColl, FilteredLabResult(Counter).Item("PGC_DESC"), FilteredLabResult(Counter).Item("BMD_DATE"), FilteredLabResult(Counter).Item("PDC_PRINT")))
+                                        testContent.Append("<div class='ReportHeader'>Result Verified:</div>" & IIf(IsDBNull(FilteredLabResult(Counter).Item("ResultVerifiedDate")), "", FilteredLabResult(Counter).Item("ResultVerifiedDate")) & "<br />")
                                         vUrineMicro = vUrineMicro & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                                         vUrineMicro = vUrineMicro & "   <tr>"
                                         vUrineMicro = vUrineMicro & "   <td width='15%' class='TableHead' align='right'>Pus Cells</td>"
@@ -1164,11 +1164,11 @@ Partial Public Class EMR_PrintPreview
                                         vUrineMicro = vUrineMicro & "</Table>"
 
 
-                                        scm.Append(vUrineMicro)
+                                        testContent.Append(vUrineMicro)
                                     End If
-                                    ansik = ansik & scm.ToString
+                                    groupbycontent = groupbycontent & testContent.ToString
                                 Case "T"
-                                    ansik = ansik + NIXString(Flag, "")
+                                    groupbycontent = groupbycontent + NIXString(Flag, "")
                                     Dim tblcytology As String = String.Empty
                                     Dim strPdCodeSub As String = ""
                                     Dim StrCnt As String = ""
@@ -1188,7 +1188,7 @@ Partial Public Class EMR_PrintPreview
                                     Dim trimChar As Char() = New Char(0) {","c}
                                     strPdCodeSub = strPdCodeSub.TrimEnd(trimChar)
                                     StrCnt = StrCnt.TrimEnd(trimChar)
-                                    ansik = ansik + objCLabresult.DrawCytologyTest(FilteredLabResult(Counter).Item("BMC_SLNO"), StrCnt, strPdCodeSub, tblcytology)
+                                    groupbycontent = groupbycontent + objCLabresult.DrawCytologyTest(FilteredLabResult(Counter).Item("BMC_SLNO"), StrCnt, strPdCodeSub, tblcytology)
                             End Select
 
                             If Request("ViewType") = "G" Then
@@ -1205,20 +1205,20 @@ Partial Public Class EMR_PrintPreview
                 Next
             End If
         End If
-        ansik = ansik + NIXString(Flag, vTestitemCode)
+        groupbycontent = groupbycontent + NIXString(Flag, vTestitemCode)
 
         If ShowLegend = True Then
-            ansik = ansik + "<div id='DivLegend' style='text-align:Left;color: black;background-color: white;padding: 5px;float: left; '>"
-            ansik = ansik + "<span style='display:inline-block;width:138px;background-color:rgb(215, 235, 250);padding: 4px 4px 6px 5px;border-left: 8px solid rgb(153, 198, 231);"
-            ansik = ansik + "border-bottom-left-radius: 10px;border-right: 8px solid rgb(153, 198, 231);border-top-right-radius: 10px;'><span class='Provisional' title='Provisional Result'>P</span>- Provisional Result"
-            ansik = ansik + "</span>"
-            ansik = ansik + "<span style='display:inline-block;width:134px;padding: 1px 4px 6px 5px;;border-left: 8px solid rgb(153, 198, 231);border-bottom-left-radius: 10px;border-bottom: 1px solid rgb(153, 198, 231);"
-            ansik = ansik + "border-top: 1px solid rgb(153, 198, 231);border-right: 1px solid rgb(153, 198, 231);border-right: 8px solid rgb(153, 198, 231);border-top-right-radius: 10px;'><img src='../img/hidden.png' alt='' />- Restricted Result"
-            ansik = ansik + "</span>"
-            ansik = ansik + "</div><br /><br /><br />"
+            groupbycontent = groupbycontent + "<div id='DivLegend' style='text-align:Left;color: black;background-color: white;padding: 5px;float: left; '>"
+            groupbycontent = groupbycontent + "<span style='display:inline-block;width:138px;background-color:rgb(215, 235, 250);padding: 4px 4px 6px 5px;border-left: 8px solid rgb(153, 198, 231);"
+            groupbycontent = groupbycontent + "border-bottom-left-radius: 10px;border-right: 8px solid rgb(153, 198, 231);border-top-right-radius: 10px;'><span class='Provisional' title='Provisional Result'>P</span>- Provisional Result"
+            groupbycontent = groupbycontent + "</span>"
+            groupbycontent = groupbycontent + "<span style='display:inline-block;width:134px;padding: 1px 4px 6px 5px;;border-left: 8px solid rgb(153, 198, 231);border-bottom-left-radius: 10px;border-bottom: 1px solid rgb(153, 198, 231);"
+            groupbycontent = groupbycontent + "border-top: 1px solid rgb(153, 198, 231);border-right: 1px solid rgb(153, 198, 231);border-right: 8px solid rgb(153, 198, 231);border-top-right-radius: 10px;'><img src='../img/hidden.png' alt='' />- Restricted Result"
+            groupbycontent = groupbycontent + "</span>"
+            groupbycontent = groupbycontent + "</div><br /><br /><br />"
         End If
 
-        Return ansik
+        Return groupbycontent
 
     End Function
 #End Region

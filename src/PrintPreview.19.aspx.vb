@@ -41,7 +41,7 @@ Partial Class EMR_PrintPreview
         Dim con As New ClassDbFunctions
         Dim groupbycontent As String = ""
         Dim PrevViewtype As String = ""
-        Dim gralsesttind As New StringBuilder
+        Dim testContent As New StringBuilder
         Dim checkrp As Boolean = False
         Dim VdtNorNull As Boolean = False
         Dim FromdateNewj, todateNew As Date
@@ -431,8 +431,8 @@ Partial Class EMR_PrintPreview
                         Or DRTest(j).Item("PDC_REPTYPE") = "K" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
 
                         Dim objHosdto = New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto()
                         objHosdto = objSettingsBLL.GetHospitalSettings()
@@ -447,27 +447,27 @@ Partial Class EMR_PrintPreview
 
                         For history As Integer = 0 To dtHistopathology.Rows.Count - 1
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
-                            gralsesttind.Append("<tr>")
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<tr>")
 
 
                             If Not IsDBNull(dtHistopathology.Rows(history)("HPD_COLLECT")) Then
-                                gralsesttind.Append("<td class='TableData'>" & "Collected Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_COLLECT"), "dd/MM/yyyy") & "</td>")
+                                testContent.Append("<td class='TableData'>" & "Collected Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_COLLECT"), "dd/MM/yyyy") & "</td>")
                             Else
-                                gralsesttind.Append("<td></td>")
+                                testContent.Append("<td></td>")
                             End If
                             If Not IsDBNull(dtHistopathology.Rows(history)("HPD_RECVD")) Then
-                                gralsesttind.Append("<td class='TableData'>" & "Received Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
+                                testContent.Append("<td class='TableData'>" & "Received Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
                             Else
-                                gralsesttind.Append("<td></td>")
+                                testContent.Append("<td></td>")
                             End If
                             If Not IsDBNull(dtHistopathology.Rows(history)("HPD_REPORTON")) Then
-                                gralsesttind.Append("<td class='TableData'>" & "Reported Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_REPORTON"), "dd/MM/yyyy") & "</td>")
+                                testContent.Append("<td class='TableData'>" & "Reported Date:" & objGenFunction.GetDateString(dtHistopathology.Rows(history)("HPD_REPORTON"), "dd/MM/yyyy") & "</td>")
                             Else
-                                gralsesttind.Append("<td></td>")
+                                testContent.Append("<td></td>")
                             End If
-                            gralsesttind.Append("</tr>")
+                            testContent.Append("</tr>")
 
 
                             Dim Pattern As String = "<(?=.*? .*?\/ ?>|br|hr|input|!--|wbr)[a-z]+.*?>|<([a-z]+).*?<\/\1>"
@@ -486,13 +486,13 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceString = dtHistopathology.Rows(history)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & sourceString & _
+                            testContent.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & sourceString & _
                                                 "</td></tr>")
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<div class='ReportHeader'>" & IIf(objHosdto.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
-                            gralsesttind.Append("<div><article>" & dtHistopathology.Rows(history)("LAB_NO").ToString & "</article></div>")
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<div class='ReportHeader'>" & IIf(objHosdto.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
+                            testContent.Append("<div><article>" & dtHistopathology.Rows(history)("LAB_NO").ToString & "</article></div>")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
+                            testContent.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
                             'To maintain tab format save
 
 
@@ -505,8 +505,8 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceType = dtHistopathology.Rows(history)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div><article>" & sourceType & "</article></div>")
-                            gralsesttind.Append("<div class='ReportHeader'>Clinical Details:</div><br />")
+                            testContent.Append("<div><article>" & sourceType & "</article></div>")
+                            testContent.Append("<div class='ReportHeader'>Clinical Details:</div><br />")
                             'To maintain tab format save
                             Dim sourceClin As String
 
@@ -520,9 +520,9 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceClin = dtHistopathology.Rows(history)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div ><article>" & sourceClin & "</article></div>")
+                            testContent.Append("<div ><article>" & sourceClin & "</article></div>")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Provisional Clinical Diagnosis:</div><br />")
+                            testContent.Append("<div class='ReportHeader'>Provisional Clinical Diagnosis:</div><br />")
                             'To maintain tab format save
                             Dim sourceHist As String
 
@@ -536,9 +536,9 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceHist = dtHistopathology.Rows(history)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div><article>" & sourceHist & "</article></div>")
+                            testContent.Append("<div><article>" & sourceHist & "</article></div>")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Gross Description:</div><br />")
+                            testContent.Append("<div class='ReportHeader'>Gross Description:</div><br />")
                             'To maintain tab format save
                             Dim sourceMACRO As String
 
@@ -552,8 +552,8 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceMACRO = dtHistopathology.Rows(history)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div ><article>" & sourceMACRO & "</article></div>")
-                            gralsesttind.Append("<div class='ReportHeader'>Microscopic Description:</div><br />")
+                            testContent.Append("<div ><article>" & sourceMACRO & "</article></div>")
+                            testContent.Append("<div class='ReportHeader'>Microscopic Description:</div><br />")
                             'To maintain tab format save
                             Dim CsourceMICROSCO As String
 
@@ -567,8 +567,8 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 CsourceMICROSCO = dtHistopathology.Rows(history)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div ><article>" & CsourceMICROSCO & "</article></div>")
-                            gralsesttind.Append("<div class='ReportHeader'>Diagnosis:</div><br />")
+                            testContent.Append("<div ><article>" & CsourceMICROSCO & "</article></div>")
+                            testContent.Append("<div class='ReportHeader'>Diagnosis:</div><br />")
                             'To maintain tab format save
                             Dim sourceDxony As String
 
@@ -582,9 +582,9 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceDxony = dtHistopathology.Rows(history)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div><article>" & sourceDxony & "</article></div>")
+                            testContent.Append("<div><article>" & sourceDxony & "</article></div>")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Comment:</div><br />")
+                            testContent.Append("<div class='ReportHeader'>Comment:</div><br />")
                             Dim sourceCommnt As String
 
                             sourceCommnt = "" & dtHistopathology.Rows(history)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
@@ -597,9 +597,9 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceCommnt = dtHistopathology.Rows(history)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div ><article>" & sourceCommnt & "</article></div>")
+                            testContent.Append("<div ><article>" & sourceCommnt & "</article></div>")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Addendum:</div><br />")
+                            testContent.Append("<div class='ReportHeader'>Addendum:</div><br />")
                             'To maintain tab format save
                             Dim sourceAddendum As String
 
@@ -613,29 +613,29 @@ Partial Class EMR_PrintPreview
                                 isanHtml = False
                                 sourceAddendum = dtHistopathology.Rows(history)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
                             End If
-                            gralsesttind.Append("<div ><article>" & sourceAddendum & "</article></div>")
+                            testContent.Append("<div ><article>" & sourceAddendum & "</article></div>")
 
                             Dim dtInterpretation As DataTable = (New Cylaza.Sysatro.CAS.Domain.LabResultBLL()).GetInterPretation(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT"), DRTest(j).Item("PD_CODE"), DRTest(j).Item("PD_CODE"), "N"c, "Y"c, "P")
 
                             If (dtInterpretation IsNot Nothing AndAlso dtInterpretation.Rows.Count > 0) _
                             AndAlso Not IsDBNull(dtInterpretation.Rows(0)("interepretation")) Then
-                                gralsesttind.Append("<div class='ReportHeader'>Footer Note:</div><br />")
-                                gralsesttind.Append("<div style='white-space: pre-wrap;'><article>" & dtInterpretation.Rows(0)("interepretation") & "</article></div>")
+                                testContent.Append("<div class='ReportHeader'>Footer Note:</div><br />")
+                                testContent.Append("<div style='white-space: pre-wrap;'><article>" & dtInterpretation.Rows(0)("interepretation") & "</article></div>")
                             End If
 
                             If dtHistopathology.Rows(history)("Tsc_Addendumentered") <> "N" Then
-                                gralsesttind.Append("<div class='ReportHeader'>Addendum:</div>")
+                                testContent.Append("<div class='ReportHeader'>Addendum:</div>")
                                 Dim dtAddendumEntry_HO = BLL.GetAddendumResultEntry(dtHistopathology.Rows(history)("bmc_slno"), dtHistopathology.Rows(history)("bmc_cnt"), dtHistopathology.Rows(history)("pd_code"), dtHistopathology.Rows(history)("tsc_pdcodesub"), "EMR")
 
                                 For AddHitorpoth As Integer = 0 To dtAddendumEntry_HO.Rows.Count - 1
-                                    gralsesttind.Append("<div ><article>" & dtAddendumEntry_HO.Rows(AddHitorpoth).Item("Aec_Data") & "</article></div><br/>")
+                                    testContent.Append("<div ><article>" & dtAddendumEntry_HO.Rows(AddHitorpoth).Item("Aec_Data") & "</article></div><br/>")
                                 Next
 
                             End If
 
                         Next
 
-                        groupbycontent = groupbycontent & gralsesttind.ToString()
+                        groupbycontent = groupbycontent & testContent.ToString()
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "M" _
                         Or DRTest(j).Item("PDC_REPTYPE") = "C" Then
@@ -649,241 +649,241 @@ Partial Class EMR_PrintPreview
                             & "<td></td>" _
                             & "</tr></table><br/>"
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMicrobio.Rows.Count > 0 Then
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
-                            gralsesttind.Append("<div class='ReportHeader'>Investigation:</div>" _
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append("<div class='ReportHeader'>Investigation:</div>" _
                                                 & dtMicrobio.Rows(0)("MIC_DESC") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Date:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Date:</div>" _
                                                 & dtMicrobio.Rows(0)("BMD_COLL") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Specimen:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Specimen:</div>" _
                                                 & dtMicrobio.Rows(0)("SMC_DESC") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Specimen Type:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Specimen Type:</div>" _
                                                 & dtMicrobio.Rows(0)("MRC_FLUIDTYPE") _
                                                 & "<br />")
                             If Not IsDBNull(dtMicrobio.Rows(0)("MRC_SMEAR")) Then
-                                gralsesttind.Append("<div class='ReportHeader'>Smear/Deposit:</div>" _
+                                testContent.Append("<div class='ReportHeader'>Smear/Deposit:</div>" _
                                                     & dtMicrobio.Rows(0)("MRC_SMEAR") _
                                                     & "<br />")
                             End If
                             If Not IsDBNull(dtMicrobio.Rows(0)("MRC_CULTUREREPORT")) Then
-                                gralsesttind.Append("<div class='ReportHeader'>Culture Report:</div>" _
+                                testContent.Append("<div class='ReportHeader'>Culture Report:</div>" _
                                                     & dtMicrobio.Rows(0)("MRC_CULTUREREPORT") _
                                                     & "<br />")
                             End If
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
-                            gralsesttind.Append("<tr>" _
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<tr>" _
                                                 & "<td class='TableHead'>Organism Isolated: </td>" _
                                                 & "<td class='TableHead'>Growth/Colony/ml:</td>" _
                                                 & "</tr>")
                             If Not IsDBNull(dtMicrobio.Rows(0)("ORC_DESC1")) Or Not IsDBNull(dtMicrobio.Rows(0)("GRC_DESC1")) Then
-                                gralsesttind.Append("<tr><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("ORC_DESC1") & " </td><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("GRC_DESC1") & "</td></tr>")
+                                testContent.Append("<tr><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("ORC_DESC1") & " </td><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("GRC_DESC1") & "</td></tr>")
 
                             End If
                             If Not IsDBNull(dtMicrobio.Rows(0)("ORC_DESC2")) Or Not IsDBNull(dtMicrobio.Rows(0)("GRC_DESC2")) Then
-                                gralsesttind.Append("<tr><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("ORC_DESC2") & " </td><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("GRC_DESC2") & "</td></tr>")
+                                testContent.Append("<tr><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("ORC_DESC2") & " </td><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("GRC_DESC2") & "</td></tr>")
 
                             End If
                             If Not IsDBNull(dtMicrobio.Rows(0)("ORC_DESC3")) Or Not IsDBNull(dtMicrobio.Rows(0)("GRC_DESC3")) Then
-                                gralsesttind.Append("<tr><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("ORC_DESC3") & " </td><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("GRC_DESC3") & "</td></tr>")
+                                testContent.Append("<tr><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("ORC_DESC3") & " </td><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("GRC_DESC3") & "</td></tr>")
                             End If
                             If Not IsDBNull(dtMicrobio.Rows(0)("ORC_DESC4")) Or Not IsDBNull(dtMicrobio.Rows(0)("GRC_DESC4")) Then
-                                gralsesttind.Append("<tr><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("ORC_DESC4") & " </td><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("GRC_DESC4") & "</td></tr>")
+                                testContent.Append("<tr><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("ORC_DESC4") & " </td><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("GRC_DESC4") & "</td></tr>")
                             End If
 
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
 
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
 
-                            gralsesttind.Append("<tr><td class='TableHead' width='40%'><b>Antibiotics</b></td><td class='TableHead' colspan='4' width='40%' align='left'><b>Sensitivity</b></td><td class='TableHead' width='20%'><b>Min. Zone</b></td></tr>")
+                            testContent.Append("<tr><td class='TableHead' width='40%'><b>Antibiotics</b></td><td class='TableHead' colspan='4' width='40%' align='left'><b>Sensitivity</b></td><td class='TableHead' width='20%'><b>Min. Zone</b></td></tr>")
 
                         End If
 
                         For Micro As Integer = 0 To dtMicrobio.Rows.Count - 1
 
-                            gralsesttind.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN1") & "</td>")
-                            gralsesttind.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN2") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN3") & "</td>")
-                            gralsesttind.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN4") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_MINIMUM") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN1") & "</td>")
+                            testContent.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN2") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN3") & "</td>")
+                            testContent.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN4") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_MINIMUM") & "</td></tr>")
 
 
                         Next
                         If dtMicrobio.Rows.Count > 0 Then
 
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "G" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
                         dtGTTResult = BLL.GetGlucoseToleranceTest(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtGTTResult.Rows.Count > 0 Then
 
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
 
                             FromDate = CDate(dtGTTResult.Rows(0)("BMD_COLL"))
                             FooterN = FromDate.ToString("hh:mm:ss tt", CultureInfo.InvariantCulture)
-                            gralsesttind.Append("<div class='ReportHeader'>Sample Date:</div>" & objGenFunction.GetDateString(dtGTTResult.Rows(0)("BMD_COLL"), "dd/MM/yyyy") _
+                            testContent.Append("<div class='ReportHeader'>Sample Date:</div>" & objGenFunction.GetDateString(dtGTTResult.Rows(0)("BMD_COLL"), "dd/MM/yyyy") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Time:</div>" & FooterN _
+                            testContent.Append("<div class='ReportHeader'>Time:</div>" & FooterN _
                                                 & "<br />")
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>GTT Report</b></h4>")
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>GTT Report</b></h4>")
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                            gralsesttind.Append("<tr><td class='' width='30%'> </td>")
-                            gralsesttind.Append("<td class='' colspan='2' width='10%' align='center'>Blood Glouse</td>")
-                            gralsesttind.Append("<td class=''  width='10%' align='center'></td>")
-                            gralsesttind.Append("<td class='' colspan='2' width='10%' align='center'>Urine Glouse</td></tr>")
+                            testContent.Append("<tr><td class='' width='30%'> </td>")
+                            testContent.Append("<td class='' colspan='2' width='10%' align='center'>Blood Glouse</td>")
+                            testContent.Append("<td class=''  width='10%' align='center'></td>")
+                            testContent.Append("<td class='' colspan='2' width='10%' align='center'>Urine Glouse</td></tr>")
 
-                            gralsesttind.Append("<tr><td class='TableHead' > Test</td>")
-                            gralsesttind.Append("<td class='TableHead'  align='right'>Result</td>")
-                            gralsesttind.Append("<td class='TableHead'  align='left'>Unit</td>")
-                            gralsesttind.Append("<td class='TableHead'  align='center'>Normal</td>")
-                            gralsesttind.Append("<td class='TableHead' align='right'>Result</td></td>")
-                            gralsesttind.Append("<td class='TableHead' align='left'>Unit</td></tr>")
+                            testContent.Append("<tr><td class='TableHead' > Test</td>")
+                            testContent.Append("<td class='TableHead'  align='right'>Result</td>")
+                            testContent.Append("<td class='TableHead'  align='left'>Unit</td>")
+                            testContent.Append("<td class='TableHead'  align='center'>Normal</td>")
+                            testContent.Append("<td class='TableHead' align='right'>Result</td></td>")
+                            testContent.Append("<td class='TableHead' align='left'>Unit</td></tr>")
 
                         End If
                         For GGT As Integer = 0 To dtGTTResult.Rows.Count - 1
 
-                            gralsesttind.Append("<tr><td class='TableData'>" & dtGTTResult.Rows(GGT)("gtc_desc") & " </td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtGTTResult.Rows(GGT)("GTC_FAST") & "</td><td class='TableData' align='left'>" & dtGTTResult.Rows(GGT)("GTC_UNIT") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='center'>" & dtGTTResult.Rows(GGT)("GTC_NORMAL") & "</td><td class='TableData' align='right'>" & dtGTTResult.Rows(GGT)("GTC_URINE") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='left'>" & dtGTTResult.Rows(GGT)("gtc_urunit") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & dtGTTResult.Rows(GGT)("gtc_desc") & " </td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtGTTResult.Rows(GGT)("GTC_FAST") & "</td><td class='TableData' align='left'>" & dtGTTResult.Rows(GGT)("GTC_UNIT") & "</td>")
+                            testContent.Append("<td class='TableData' align='center'>" & dtGTTResult.Rows(GGT)("GTC_NORMAL") & "</td><td class='TableData' align='right'>" & dtGTTResult.Rows(GGT)("GTC_URINE") & "</td>")
+                            testContent.Append("<td class='TableData' align='left'>" & dtGTTResult.Rows(GGT)("gtc_urunit") & "</td></tr>")
                         Next
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "D" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
                         dtDCC = BLL.GetDifferentialCountResult(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtDCC.Rows.Count > 0 Then
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                            gralsesttind.Append("<tr><td class='TableHead' width='10%'  align='right'>Neutro</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Lymph</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Eosin</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Mono</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Baso</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Blast</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>P.Myelo</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Myelo</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='right'>Mmyelo</td>")
-                            gralsesttind.Append("<td class='TableHead'  width='10%' align='left'>Others</td></tr>")
+                            testContent.Append("<tr><td class='TableHead' width='10%'  align='right'>Neutro</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Lymph</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Eosin</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Mono</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Baso</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Blast</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>P.Myelo</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Myelo</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='right'>Mmyelo</td>")
+                            testContent.Append("<td class='TableHead'  width='10%' align='left'>Others</td></tr>")
 
                         End If
                         For Diff As Integer = 0 To dtDCC.Rows.Count - 1
 
-                            gralsesttind.Append("<tr><td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_neutro") & " </td>")
+                            testContent.Append("<tr><td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_neutro") & " </td>")
 
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_lymph") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_eosin") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_mono") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_baso") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_blast") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_pmyelo") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_myelo") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_mmyelo") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='left'>" & dtDCC.Rows(Diff)("dcc_others") & "</td></tr>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_lymph") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_eosin") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_mono") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_baso") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_blast") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_pmyelo") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_myelo") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtDCC.Rows(Diff)("dcc_mmyelo") & "</td>")
+                            testContent.Append("<td class='TableData' align='left'>" & dtDCC.Rows(Diff)("dcc_others") & "</td></tr>")
                         Next
                         If dtDCC.Rows.Count > 0 Then
-                            gralsesttind.Append("</tbody></table>")
+                            testContent.Append("</tbody></table>")
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "P" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
 
                         dtMicrobio = BLL.GetMicrobiology(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString, "", "")
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMicrobio.Rows.Count > 0 Then
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
-                            gralsesttind.Append("<div class='ReportHeader'>Investigation:</div>" _
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append("<div class='ReportHeader'>Investigation:</div>" _
                                                 & dtMicrobio.Rows(0)("MIC_DESC") & _
                                                 "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Specimen:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Specimen:</div>" _
                                                 & dtMicrobio.Rows(0)("SMC_DESC") _
                                                 & "<br />")
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                            gralsesttind.Append("<tr><td class='TableHead' width='10%'>Antibiotics Taken </td><td class='TableHead' width='40%'>Antibiotics </td>" _
+                            testContent.Append("<tr><td class='TableHead' width='10%'>Antibiotics Taken </td><td class='TableHead' width='40%'>Antibiotics </td>" _
                                                 & "<td class='TableHead'  width='20%' align='right'>Doze</td><td class='TableHead' align='right' width='20%'>Duration</td></tr>")
 
                         End If
                         For Micro As Integer = 0 To dtMicrobio.Rows.Count - 1
 
-                            gralsesttind.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_ANTITAKEN") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & "</td>")
-                            gralsesttind.Append("<td class='TableData' align='right'>" & dtMicrobio.Rows(Micro)("DOZE") & "</td><td class='TableData'align='right' >" & dtMicrobio.Rows(Micro)("DURATION") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_ANTITAKEN") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & "</td>")
+                            testContent.Append("<td class='TableData' align='right'>" & dtMicrobio.Rows(Micro)("DOZE") & "</td><td class='TableData'align='right' >" & dtMicrobio.Rows(Micro)("DURATION") & "</td></tr>")
 
 
                         Next
                         If dtMicrobio.Rows.Count > 0 Then
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Opinion:</div>" _
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
+                            testContent.Append("<div class='ReportHeader'>Opinion:</div>" _
                   & dtMicrobio.Rows(0)("MRC_OPINION") _
                   & "<br/>")
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "L" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
 
                         dtMicrobio = BLL.GetMicrobiology(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString, "", "")
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMicrobio.Rows.Count > 0 Then
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
 
-                            gralsesttind.Append("<div class='ReportHeader'>Investigation:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Investigation:</div>" _
                                                & dtMicrobio.Rows(0)("MIC_DESC") & _
                                                "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Specimen:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Specimen:</div>" _
                                                 & dtMicrobio.Rows(0)("SMC_DESC") _
                                                 & "<br />")
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                            gralsesttind.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
+                            testContent.Append("<tr><td class='TableHead'>Organism Isolated: </td><td class='TableHead'>Growth/Colony/ml:</td></tr>")
 
-                            gralsesttind.Append("<tr><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("ORC_DESC1") & " </td><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("GRC_DESC1") & "</td></tr>")
-                            gralsesttind.Append("<tr><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("ORC_DESC2") & " </td><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("GRC_DESC2") & "</td></tr>")
-                            gralsesttind.Append("<tr><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("ORC_DESC3") & " </td><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("GRC_DESC3") & "</td></tr>")
-                            gralsesttind.Append("<tr><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("ORC_DESC4") & " </td><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("GRC_DESC4") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("ORC_DESC1") & " </td><td class='TableData'>" & "1." & dtMicrobio.Rows(0)("GRC_DESC1") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("ORC_DESC2") & " </td><td class='TableData'>" & "2." & dtMicrobio.Rows(0)("GRC_DESC2") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("ORC_DESC3") & " </td><td class='TableData'>" & "3." & dtMicrobio.Rows(0)("GRC_DESC3") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("ORC_DESC4") & " </td><td class='TableData'>" & "4." & dtMicrobio.Rows(0)("GRC_DESC4") & "</td></tr>")
 
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
-                            gralsesttind.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>ANTIBIOTIC SENSITIVITY</b></h4>")
+                            testContent.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
 
-                            gralsesttind.Append("<tr><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead' colspan='4' width='40%' align='center'>Sensitivity</td><td class='TableHead' width='20%'>Comments</td></tr>")
+                            testContent.Append("<tr><td class='TableHead' width='40%'>Antibiotics </td><td class='TableHead' colspan='4' width='40%' align='center'>Sensitivity</td><td class='TableHead' width='20%'>Comments</td></tr>")
 
 
                         End If
                         For Micro As Integer = 0 To dtMicrobio.Rows.Count - 1
 
-                            gralsesttind.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN1") & "</td>")
-                            gralsesttind.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN2") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN3") & "</td>")
-                            gralsesttind.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN4") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_OPINION") & "</td></tr>")
+                            testContent.Append("<tr><td class='TableData'>" & dtMicrobio.Rows(Micro)("ANC_DESC") & " </td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN1") & "</td>")
+                            testContent.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN2") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN3") & "</td>")
+                            testContent.Append("<td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_SEN4") & "</td><td class='TableData'>" & dtMicrobio.Rows(Micro)("MRC_OPINION") & "</td></tr>")
 
 
                         Next
                         If dtMicrobio.Rows.Count > 0 Then
-                            gralsesttind.Append("</tbody></table>")
-                            gralsesttind.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
+                            testContent.Append("</tbody></table>")
+                            testContent.Append("<span style='color:red'>*</span><span> S - Sensitive R - Resistant I - Intermediate MS - Moderately sensitive</span><br />")
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "F" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
@@ -895,11 +895,11 @@ Partial Class EMR_PrintPreview
 
                         HtmlAfter = String.Empty
                         dtFreeFormResult = BLL.GetFreeFormResult(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtFreeFormResult.Rows.Count > 0 Then
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
                             HtmlAfter = If(IsDBNull(dtFreeFormResult.Rows(0)("FREEFORMRESULT")), "", dtFreeFormResult.Rows(0)("FREEFORMRESULT"))
 
                             'replace the html tags
@@ -907,10 +907,10 @@ Partial Class EMR_PrintPreview
                                 HtmlAfter = HtmlAfter.Replace("<br />", vbCr).Replace("<", "@@^^@@@").Replace(">", "##^^###").Replace("&", " & ")
                                 HtmlAfter = NL2BR(HtmlAfter)
                                 'put the escaped angle brackets back as entities
-                                gralsesttind.Append(HtmlAfter.Replace("@@^^@@@", "&lt;").Replace("##^^###", "&gt;"))
+                                testContent.Append(HtmlAfter.Replace("@@^^@@@", "&lt;").Replace("##^^###", "&gt;"))
                             End If
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "R" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
@@ -920,12 +920,12 @@ Partial Class EMR_PrintPreview
                         dtMultiResult = BLL.GetFormatedFormResult(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString, DRTest(j).Item("pd_code").ToString, DRTest(j).Item("tsc_pdcodesub").ToString)
 
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
 
                         If dtMultiResult.Rows.Count > 0 Then
 
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
 
                             For Formated As Integer = 0 To dtMultiResult.Rows.Count - 1
                                 html = String.Empty
@@ -1034,20 +1034,20 @@ Partial Class EMR_PrintPreview
                                     Next
 
                                 End If
-                                gralsesttind.Append(html)
+                                testContent.Append(html)
                             Next
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "S" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
 
                         html = String.Empty
                         dtMultiResult = BLL.GetStoolTestResult(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMultiResult.Rows.Count > 0 Then
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
                             html = html & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                             html = html & "   <tr>"
                             html = html & "   <td width='14%' class='TableHead'>PusCells</td>"
@@ -1068,9 +1068,9 @@ Partial Class EMR_PrintPreview
                             html = html & "   <td class='TableData'>" & dtMultiResult.Rows(0)("SRC_OCCULT") & "</td>"
                             html = html & "   </tr></tbody>"
                             html = html & "</Table>"
-                            gralsesttind.Append(html)
+                            testContent.Append(html)
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
 
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "Y" Then
                         groupbycontent = groupbycontent & NIXString(grpby, "")
@@ -1081,33 +1081,33 @@ Partial Class EMR_PrintPreview
                         html = String.Empty
                         dtMultiResult = BLL.GetSemenAnalysis(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMultiResult.Rows.Count > 0 Then
 
                             '=================Physical Examination=================
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Physical Examination</b></h4>")
-                            gralsesttind.Append("<div class='ReportHeader'>Colour:</div>" _
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Physical Examination</b></h4>")
+                            testContent.Append("<div class='ReportHeader'>Colour:</div>" _
                                                 & dtMultiResult.Rows(0)("COLOUR") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Volume:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Volume:</div>" _
                                                 & dtMultiResult.Rows(0)("VOLUME") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Reaction:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Reaction:</div>" _
                                                 & dtMultiResult.Rows(0)("REACTION") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Odour:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Odour:</div>" _
                                                 & dtMultiResult.Rows(0)("ODOUR") _
                                                 & "<br />")
-                            gralsesttind.Append("<div class='ReportHeader'>Liquifaction:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Liquifaction:</div>" _
                                                 & dtMultiResult.Rows(0)("LIQUIFICATION") _
                                                 & "<br />")
 
-                            gralsesttind.Append("<div class='ReportHeader'>Viscosity:</div>" _
+                            testContent.Append("<div class='ReportHeader'>Viscosity:</div>" _
                                                 & dtMultiResult.Rows(0)("VISCOSITY") _
                                                 & "<br />")
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Microscopic Examination</b></h4>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Microscopic Examination</b></h4>")
                             html = html & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                             html = html & "   <tr>"
                             html = html & "   <td width='20%' class='TableHead' ></td>"
@@ -1129,11 +1129,11 @@ Partial Class EMR_PrintPreview
                             html = html & "   <td width='25%' class='TableData' align='right' >" & dtMultiResult.Rows(0)("NON_MOTLE_SECOND") & "</td>"
                             html = html & "   </tr></tbody>"
                             html = html & "</table>"
-                            gralsesttind.Append(html)
+                            testContent.Append(html)
 
                             html = ""
                             '=================Sperm Morphology=================
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Sperm Morphology</b></h4>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Sperm Morphology</b></h4>")
                             html = html & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                             html = html & "   <tr>"
                             html = html & "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
@@ -1186,10 +1186,10 @@ Partial Class EMR_PrintPreview
                             html = html & "   </tr></tbody>"
                             html = html & "</table>"
 
-                            gralsesttind.Append(html)
+                            testContent.Append(html)
 
                             '=================General Microscopic Examination=================
-                            gralsesttind.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
+                            testContent.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
 
                             html = ""
                             html = html & " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
@@ -1243,10 +1243,10 @@ Partial Class EMR_PrintPreview
                             html = html & "   </tr></tbody>"
                             html = html & "</table>"
 
-                            gralsesttind.Append(html)
+                            testContent.Append(html)
 
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
                         'To initialize End-----
                     ElseIf DRTest(j).Item("PDC_REPTYPE") = "U" Then ' to initialize urine micro Result
                         groupbycontent = groupbycontent & NIXString(grpby, "")
@@ -1254,12 +1254,12 @@ Partial Class EMR_PrintPreview
                         html = String.Empty
                         dtMultiResult = BLL.GetUrineMicroResult(DRTest(j).Item("BMC_SLNO"), DRTest(j).Item("BMC_CNT").ToString)
 
-                        gralsesttind.Clear()
-                        gralsesttind.Append("")
+                        testContent.Clear()
+                        testContent.Append("")
                         If dtMultiResult.Rows.Count > 0 Then
 
                             '=================Urine Microscopic=================
-                            gralsesttind.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
+                            testContent.Append(Categorize(PrevGroup, PGroup, DRTest(j).Item("PGC_DESC"), DRTest(j).Item("BMD_DATE"), DRTest(j).Item("PDC_PRINT")))
                             html = html & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
                             html = html & "   <tr>"
                             html = html & "   <td width='15%' class='TableHead' align='right'>Pus Cells</td>"
@@ -1280,10 +1280,10 @@ Partial Class EMR_PrintPreview
                             html = html & "   <td  class='TableData'>" & dtMultiResult.Rows(0)("remarks") & "</td>"
                             html = html & "   </tr></tbody>"
                             html = html & "</Table>"
-                            gralsesttind.Append(html)
+                            testContent.Append(html)
 
                         End If
-                        groupbycontent = groupbycontent & gralsesttind.ToString
+                        groupbycontent = groupbycontent & testContent.ToString
                     End If
                     PrevGroup = PGroup
                     PrevSlNo = CGN
