@@ -47,11 +47,9 @@ Partial Class EMR_PrintPreview
 
         Dim PhysioRequest As String = ""
         Dim OPIPTYP As String = ""
-        Dim hddneonatal As String = ""
         Dim stringBuilder As New StringBuilder()
         stringBuilder.Append("")
         Dim increment As Integer = 1
-        Dim BAR_SPage As String = ""
         Dim visittype As String = ""
         Dim date2 As Date
         Try

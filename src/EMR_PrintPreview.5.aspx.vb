@@ -19,7 +19,6 @@ Partial Public Class EMR_PrintPreview
 
         Dim objGen As New GenFunction
         Dim testContent As New System.Text.StringBuilder
-        Dim haavahh As New DataTable
         Dim Hopital As New DataTable
         Dim objHosp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL()
         Dim resPath As String = ""

@@ -29,7 +29,6 @@ Partial Public Class EMR_PrintPreview
         Dim strURL As New StringBuilder
         Dim dttemp As New DataTable
         Dim sr As StreamReader
-        Dim tvNVO As String = ""
         Dim userName As String = ""
         bsDoctor = New Cylaza.Sysatro.CAS.Domain.DoctorBLL()
         dt = New DataTable()

@@ -19,10 +19,8 @@ Partial Public Class EMR_PrintPreview
         Dim BycatCode As String = ""
         HtmlTable = String.Empty
         Dim stringout = New System.Text.StringBuilder
-        Dim hifound As Integer
         Dim objGenFunc As New GenFunction
         stringout.Append("")
-        hifound = 0
         Dim PDFFORMAT As String = "N"
 
         Dim tempdt As New DataTable
