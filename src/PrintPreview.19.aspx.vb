@@ -46,8 +46,8 @@ Partial Class EMR_PrintPreview
         Dim VdtNorNull As Boolean = False
         Dim FromdateNewj, todateNew As Date
         Dim FooterN As String
-        Dim templbmc_Slno As String = ""
-        Dim ReferenceNoteDefaultValue As String = ""
+        Dim vpdcode As String = ""
+        Dim vbmcslno As String = ""
         Dim PrevCount_styleBold As String = ""
         Dim objSettingsBLL As New SettingsBLL
         Dim objDoctorSettingsDto As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto()
@@ -61,10 +61,10 @@ Partial Class EMR_PrintPreview
 
                     If Request("pdcode") <> "" Then
 
-                        templbmc_Slno = Request("pdcode").Replace("'", "''").Replace(",", "','")
-                        ReferenceNoteDefaultValue = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
+                        vpdcode = Request("pdcode").Replace("'", "''").Replace(",", "','")
+                        vbmcslno = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
 
-                        Dim drPick() As DataRow = dtResult.Select("pd_code in ('" & templbmc_Slno & "') and bmc_slno in ('" & ReferenceNoteDefaultValue & "')", "")
+                        Dim drPick() As DataRow = dtResult.Select("pd_code in ('" & vpdcode & "') and bmc_slno in ('" & vbmcslno & "')", "")
                         dtResult = If(drPick.Length > 0, drPick.CopyToDataTable, dtResult.Clone())
                     End If
                     If Request("ViewType") = "G" Then

@@ -27,11 +27,11 @@ Partial Public Class EMR_PrintPreview
         sbprint.Append("")
 
         Dim strHTML As String = ""
-        Dim Date_To_Review As String = ""
+        Dim sTotalQty As String = ""
         Dim tokenNo As String = ""
 
         Dim prescription As New StringBuilder
-        Dim sReviewDate As String = ""
+        Dim sPeriod As String = ""
         Dim printTableList As New PrintTableList
         Dim printTable As New PrintTable
         Try
@@ -516,14 +516,14 @@ Partial Public Class EMR_PrintPreview
 
                         If Not IsDBNull(row("Period")) Then
                             If Val(row("Period")) > 0 Then
-                                sReviewDate = row("Period")
+                                sPeriod = row("Period")
                             Else
-                                sReviewDate = ""
+                                sPeriod = ""
                             End If
                         Else
-                            sReviewDate = ""
+                            sPeriod = ""
                         End If
-                        prescription.AppendLine("<td class='TableData EMRPrescPeriod'>" & sReviewDate & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
+                        prescription.AppendLine("<td class='TableData EMRPrescPeriod'>" & sPeriod & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
                         If Not IsDBNull(row("Remarks")) Then
                             prescription.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'>" & Web.HttpUtility.HtmlEncode(StrConv(row("Remarks"), VbStrConv.ProperCase)) & "</td>")
                         Else
@@ -531,14 +531,14 @@ Partial Public Class EMR_PrintPreview
                         End If
                         If Not IsDBNull(row("Total_Qty")) Then
                             If Val(row("Total_Qty")) > 0 Then
-                                Date_To_Review = row("Total_Qty")
+                                sTotalQty = row("Total_Qty")
                             Else
-                                Date_To_Review = ""
+                                sTotalQty = ""
                             End If
                         Else
-                            Date_To_Review = ""
+                            sTotalQty = ""
                         End If
-                        prescription.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & Date_To_Review & "</td>")
+                        prescription.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & sTotalQty & "</td>")
                         prescription.AppendLine("</tr>")
                     Next
                     prescription.AppendLine("</table>")
