@@ -69,18 +69,18 @@ Partial Class EMR_PrintPreview
     Private Function NIXString(ByRef NIXcnt As Integer, Optional ByVal type As String = "") As String
 
         Dim NIXTypes As String() = {"I", "N", "X"}
-        Dim Variabledeclaration As String = ""
+        Dim closingTags As String = ""
         If NIXcnt <> 0 Then
-            Variabledeclaration = "</tbody></table><br/>"
+            closingTags = "</tbody></table><br/>"
             NIXcnt = 0 ' re-initialize each NIX sub category
             If (type <> "" And NIXTypes.Contains(type)) Then
-                Variabledeclaration += "</div>"
+                closingTags += "</div>"
 
             End If
 
         End If
 
-        Return Variabledeclaration
+        Return closingTags
     End Function
 
     ''' <summary>

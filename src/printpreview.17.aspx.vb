@@ -29,7 +29,7 @@ Partial Public Class EMR_PrintPreview
         Dim DoctorDto As New DoctorDto
         Dim DoctorBLL As New DoctorBLL
         Dim AppointmentBLL As New AppointmentBLL
-        Dim TemplatePath As String = ""
+        Dim strTemplate As String = ""
         Dim doctorname As String = docode
         Dim speciality As String
         Dim qualification As String
@@ -53,33 +53,33 @@ Partial Public Class EMR_PrintPreview
             sr = fil1.OpenText()
             ' The template is HTML-decoded once on read, so entities written in the file are
             ' already plain characters before any placeholder is replaced.
-            TemplatePath = Server.HtmlDecode(sr.ReadToEnd())
+            strTemplate = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
-            GenFunction.HospitalInformation(TemplatePath, "")
-            TemplatePath = TemplatePath.Replace("[TITLE]", "Gynecology Summary")
+            GenFunction.HospitalInformation(strTemplate, "")
+            strTemplate = strTemplate.Replace("[TITLE]", "Gynecology Summary")
             dt = PBLL.GetPatientById(Request("PT_NO"), "", "", "", "")
             ' When no patient row comes back, the patient placeholders are never replaced and show
             ' in the output as literal bracketed text.
             If dt.Rows.Count > 0 Then
-                TemplatePath = TemplatePath.Replace("[PatientID]", EncodeCell(dt.Rows(0)("PT_NO")))
-                TemplatePath = TemplatePath.Replace("[PatientName]", HttpUtility.HtmlEncode(StrConv(dt.Rows(0)("PTC_PTNAME"), vbProperCase)))
+                strTemplate = strTemplate.Replace("[PatientID]", EncodeCell(dt.Rows(0)("PT_NO")))
+                strTemplate = strTemplate.Replace("[PatientName]", HttpUtility.HtmlEncode(StrConv(dt.Rows(0)("PTC_PTNAME"), vbProperCase)))
 
                 ' The comma is added only when both parts are present. Otherwise the two parts are
                 ' joined as they are, and a DBNull part turns into an empty string, e.g. LOADD1
                 ' "A" with LOADD2 null gives "A".
                 If Not IsDBNull(dt.Rows(0)("PTC_LOADD1")) And Not IsDBNull(dt.Rows(0)("PTC_LOADD2")) Then
-                    TemplatePath = TemplatePath.Replace("[Address1]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD1").ToString() & "," & dt.Rows(0)("PTC_LOADD2").ToString()))
+                    strTemplate = strTemplate.Replace("[Address1]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD1").ToString() & "," & dt.Rows(0)("PTC_LOADD2").ToString()))
                 Else
-                    TemplatePath = TemplatePath.Replace("[Address1]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD1").ToString() & dt.Rows(0)("PTC_LOADD2").ToString()))
+                    strTemplate = strTemplate.Replace("[Address1]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD1").ToString() & dt.Rows(0)("PTC_LOADD2").ToString()))
                 End If
 
                 If Not IsDBNull(dt.Rows(0)("PTC_LOADD3")) And Not IsDBNull(dt.Rows(0)("PTC_LOADD4")) Then
-                    TemplatePath = TemplatePath.Replace("[Address2]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD3").ToString() & "," & dt.Rows(0)("PTC_LOADD4").ToString()))
+                    strTemplate = strTemplate.Replace("[Address2]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD3").ToString() & "," & dt.Rows(0)("PTC_LOADD4").ToString()))
                 Else
-                    TemplatePath = TemplatePath.Replace("[Address2]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD3").ToString() & dt.Rows(0)("PTC_LOADD4").ToString()))
+                    strTemplate = strTemplate.Replace("[Address2]", HttpUtility.HtmlEncode(dt.Rows(0)("PTC_LOADD3").ToString() & dt.Rows(0)("PTC_LOADD4").ToString()))
                 End If
 
-                TemplatePath = TemplatePath.Replace("[Sex]", GetGender(dt.Rows(0)("PTC_SEX")))
+                strTemplate = strTemplate.Replace("[Sex]", GetGender(dt.Rows(0)("PTC_SEX")))
 
                 ' Replace is case-sensitive and adds no spaces, e.g. "25Y 3M" becomes "25Years
                 ' 3Months". Lowercase letters are left alone. None of the inserted words contains
@@ -89,17 +89,17 @@ Partial Public Class EMR_PrintPreview
                 AgeText = AgeText.Replace("Y", "Years")
                 AgeText = AgeText.Replace("M", "Months")
                 AgeText = AgeText.Replace("D", "Days")
-                TemplatePath = TemplatePath.Replace("[Age]", AgeText)
+                strTemplate = strTemplate.Replace("[Age]", AgeText)
 
             End If
             ' The invariant culture with a 12-hour pattern keeps the AM/PM marker fixed whatever
             ' the server locale, e.g. 14:05 prints as "02:05:00 PM".
-            TemplatePath = TemplatePath.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", InvariantCulture))
-            TemplatePath = TemplatePath.Replace("[UserName]", StrConv(Session("UserName"), vbProperCase))
+            strTemplate = strTemplate.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", InvariantCulture))
+            strTemplate = strTemplate.Replace("[UserName]", StrConv(Session("UserName"), vbProperCase))
 
 
-            TemplatePath = TemplatePath.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", InvariantCulture))
-            TemplatePath = TemplatePath.Replace("[UserName]", StrConv(Session("UserName"), vbProperCase))
+            strTemplate = strTemplate.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", InvariantCulture))
+            strTemplate = strTemplate.Replace("[UserName]", StrConv(Session("UserName"), vbProperCase))
 
 
             ' A DoCode in the request takes priority. Retrieve(...)(0) takes the first match. If
@@ -108,40 +108,40 @@ Partial Public Class EMR_PrintPreview
             If Len(Request("DoCode")) > 0 Then
                 Criteria.Add("DoCode", "=", Request("DoCode"), "")
                 DoctorDto = DoctorBLL.Retrieve(Criteria)(0)
-                TemplatePath = TemplatePath.Replace("[DoctorName]", HttpUtility.HtmlEncode(DoctorDto.DocName.ToString()))
-                TemplatePath = TemplatePath.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
-                TemplatePath = TemplatePath.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
-                TemplatePath = TemplatePath.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
+                strTemplate = strTemplate.Replace("[DoctorName]", HttpUtility.HtmlEncode(DoctorDto.DocName.ToString()))
+                strTemplate = strTemplate.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
+                strTemplate = strTemplate.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
+                strTemplate = strTemplate.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
 
             ElseIf Len(doctorname) > 0 Then
                 Criteria.Add("DoCode", "=", doctorname, "")
                 DoctorDto = DoctorBLL.Retrieve(Criteria)(0)
                 ' Only this branch puts "Dr." in front of the name. The request-code branch prints
                 ' the stored name as it is.
-                TemplatePath = TemplatePath.Replace("[DoctorName]", HttpUtility.HtmlEncode("Dr." & DoctorDto.DocName.ToString()))
-                TemplatePath = TemplatePath.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
-                TemplatePath = TemplatePath.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
-                TemplatePath = TemplatePath.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
+                strTemplate = strTemplate.Replace("[DoctorName]", HttpUtility.HtmlEncode("Dr." & DoctorDto.DocName.ToString()))
+                strTemplate = strTemplate.Replace("[DocQualification]", HttpUtility.HtmlEncode(DoctorDto.DocQualification.ToString()))
+                strTemplate = strTemplate.Replace("[Speciality]", HttpUtility.HtmlEncode(DoctorDto.Speciality.ToString()))
+                strTemplate = strTemplate.Replace("[Department]", HttpUtility.HtmlEncode("Department of " & StrConv(DoctorDto.DepartmentName.ToString(), vbProperCase)))
             Else
                 ' With no doctor, the doctor label is hidden on the client and the four doctor
                 ' placeholders are emptied, so no brackets are left in the printout.
                 Dim genfn As New GenFunction
                 genfn.RunScript(Me, "$('#hideAbleDRLbl').hide()", True)
-                TemplatePath = TemplatePath.Replace("[DoctorName]", "")
-                TemplatePath = TemplatePath.Replace("[DocQualification]", "")
-                TemplatePath = TemplatePath.Replace("[Speciality]", "")
-                TemplatePath = TemplatePath.Replace("[Department]", "")
+                strTemplate = strTemplate.Replace("[DoctorName]", "")
+                strTemplate = strTemplate.Replace("[DocQualification]", "")
+                strTemplate = strTemplate.Replace("[Speciality]", "")
+                strTemplate = strTemplate.Replace("[Department]", "")
             End If
 
 
-            PatientDetails(TemplatePath)
+            PatientDetails(strTemplate)
             ' Comparing a String with Nothing in VB treats Nothing as "", so a missing or empty
             ' VisitDate leaves [DoVisit] blank.
             If Request("VisitDate") <> Nothing AndAlso Request("VisitDate") <> "" Then
                 GenFunction.ConvertToDate(Request("VisitDate"), visitdate1, "dd/MM/yyyy")
-                TemplatePath = TemplatePath.Replace("[DoVisit]", visitdate1.ToString("dd/MM/yyyy", InvariantCulture))
+                strTemplate = strTemplate.Replace("[DoVisit]", visitdate1.ToString("dd/MM/yyyy", InvariantCulture))
             Else
-                TemplatePath = TemplatePath.Replace("[DoVisit]", "")
+                strTemplate = strTemplate.Replace("[DoVisit]", "")
             End If
 
 
@@ -324,10 +324,10 @@ Partial Public Class EMR_PrintPreview
             End If
             ' With no visit rows, sb holds only the initial empty string, so [Details] is replaced
             ' with nothing.
-            TemplatePath = TemplatePath.Replace("[Details]", sb.ToString)
+            strTemplate = strTemplate.Replace("[Details]", sb.ToString)
             sb.Clear()
             sb.Clear()
-            PrintAreaDiv.InnerHtml = TemplatePath
+            PrintAreaDiv.InnerHtml = strTemplate
         Catch ex As Exception
             Dim GenFunc As New GenFunction
             GenFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & _

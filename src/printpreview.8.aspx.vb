@@ -176,11 +176,11 @@ Partial Public Class EMR_PrintPreview
 
                 If CertificateSettings.Rows(0)("ShowSignature").ToString() = "Y" Then
                     sInnerHtml = sInnerHtml.Replace("[SignDoCode]", CertificateSettings.Rows(0)("DoctorCode").ToString())
-                    Dim cldrClass As New DoctorBLL()
+                    Dim objDoctorBLL As New DoctorBLL()
                     Dim ibyte As Byte()
                     Dim imgsign As New DataTable()
                     Dim bf As New System.Text.StringBuilder()
-                    imgsign = cldrClass.GetDoctorSignature(CertificateSettings.Rows(0)("DoctorCode").ToString())
+                    imgsign = objDoctorBLL.GetDoctorSignature(CertificateSettings.Rows(0)("DoctorCode").ToString())
 
                     If imgsign.Rows.Count > 0 Then
                         If Not IsDBNull(imgsign.Rows(0)("SIG")) Then
