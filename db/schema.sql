@@ -904,7 +904,7 @@ CREATE TABLE ermedication (
     checkedby text
 );
 
--- prescription, investigation and certificate printouts (issue 3)
+-- prescription, investigation and certificate printouts
 CREATE TABLE opheightweight (
     visitslno text NOT NULL,
     pt_no text NOT NULL,
@@ -1243,7 +1243,7 @@ CREATE TABLE graphicalradiology (
     PRIMARY KEY (pt_no, visit_no, do_code, vsd_date, cpt_code)
 );
 
--- women's health: infertility, gynecology, antenatal (issue 8)
+-- women's health: infertility, gynecology, antenatal
 
 CREATE TABLE infertility (
     pt_no text NOT NULL,
