@@ -18,7 +18,7 @@ Partial Class EMR_PrintPreview
             Dim objFX As New GenFunction
             Select Case Request("Page").ToUpper()
                 Case "APIPRESCRIPTIONDET"
-                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "ElAPISession", True) = Request("Session").ToString() Then
+                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString() + Request("HoCode"), "ElAPISession", True) = Request("Session").ToString() Then
                         Dim objPortalUserBLL = New PortalUserBLL()
                         Dim dtUserDet As DataTable
                         dtUserDet = objPortalUserBLL.GetPortalSettings(Request("HoCode"))
@@ -39,7 +39,7 @@ Partial Class EMR_PrintPreview
                         Exit Sub
                     End If
                 Case "INVESTIGATIONDETAPI"
-                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "ElAPISession", True) = Request("Session").ToString() Then
+                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString() + Request("HoCode"), "ElAPISession", True) = Request("Session").ToString() Then
 
                         Dim objPortalUserBLL = New PortalUserBLL()
                         Dim dtUserDet As DataTable
@@ -60,7 +60,7 @@ Partial Class EMR_PrintPreview
                         Exit Sub
                     End If
                 Case "CERTIFICATEPRINTAPI"
-                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString(), "ElAPISession", True) = Request("Session").ToString() Then
+                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString() + Request("HoCode"), "ElAPISession", True) = Request("Session").ToString() Then
                         Dim objPortalUserBLL = New PortalUserBLL()
                         Dim dtUserDet As DataTable
                         dtUserDet = objPortalUserBLL.GetPortalSettings(Request("HoCode"))
@@ -81,7 +81,7 @@ Partial Class EMR_PrintPreview
                     End If
 
                 Case "LABPRINTPREVIEW"
-                    If objFX.GetHMACSHA256(Request("PT_NO").ToString(), "ElAPISession", True) = Request("Session").ToString() Then
+                    If objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("HoCode"), "ElAPISession", True) = Request("Session").ToString() Then
                         Dim objPortalUserBLL = New PortalUserBLL()
                         Dim dtUserDet As DataTable
                         dtUserDet = objPortalUserBLL.GetPortalSettings(Request("HoCode"))
@@ -132,7 +132,7 @@ Partial Class EMR_PrintPreview
                         End If
 
                         sPresDet = sApiurl & "/EMR/PrintPreview.aspx?Page=APIPRESCRIPTIONDET&PT_NO=" + Request("PT_NO") + "&OpnKey=" + Request("OpnKey") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&IncludeDiag=" + Request("IncludeDiag") + "&Popup=Y&IncludePresc=" + Request("IncludePresc") + "&From=WE&HoCode=" + Session("HoCode")
-                        sPresDet = sPresDet + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "ElAPISession", True)
+                        sPresDet = sPresDet + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString() + Session("HoCode"), "ElAPISession", True)
                         sSendWhatsapp = sUrl + "?AuthId=YOUR_AUTH_ID" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode") + "&ptno=" & Request("PT_NO") + "&sUrlpath=" & objFX.GetEncriptData(sPresDet, "A") & "&API=Y&Module=OPPRESC"
 
                         If objFX.SendRequest(sSendWhatsapp, "", "GET", sMessage) = True Then
@@ -171,7 +171,7 @@ Partial Class EMR_PrintPreview
                         End If
 
                         sInvestigationDet = sApiurl & "/EMR/PrintPreview.aspx?Page=INVESTIGATIONDETAPI&PT_NO=" + Request("PT_NO") + "&OpnKey=" + Request("OpnKey") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&IncludeDiag=" + Request("IncludeDiag") + "&Popup=Y&IncludePresc=" + Request("IncludePresc") + "&From=WE&HoCode=" + Session("HoCode")
-                        sInvestigationDet = sInvestigationDet + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "ElAPISession", True)
+                        sInvestigationDet = sInvestigationDet + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString() + Session("HoCode"), "ElAPISession", True)
                         sSendWhatsapp = sUrl + "?AuthId=YOUR_AUTH_ID" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode") + "&ptno=" & Request("PT_NO") + "&sUrlpath=" & objFX.GetEncriptData(sInvestigationDet, "A") & "&API=Y&Module=OPINVGST"
 
                         If objFX.SendRequest(sSendWhatsapp, "", "GET", sMessage) = True Then
@@ -203,7 +203,7 @@ Partial Class EMR_PrintPreview
                         End If
 
                         sCert = sApiurl & "/EMR/PrintPreview.aspx?Page=CERTIFICATEPRINTAPI&CertID=" + Request("CertID") + "&PT_NO=" + Request("PT_NO") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&Popup=Y&From=WE&HoCode=" + Session("HoCode")
-                        sCert = sCert + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString(), "ElAPISession", True)
+                        sCert = sCert + "&Session=" + objFX.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString() + Session("HoCode"), "ElAPISession", True)
                         sSendWhatsapp = sUrl + "?AuthId=YOUR_AUTH_ID" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode") + "&ptno=" & Request("PT_NO") + "&sUrlpath=" & objFX.GetEncriptData(sCert, "A") & "&API=Y&Module=CERT"
 
                         If objFX.SendRequest(sSendWhatsapp, "", "GET", sMessage) = True Then

@@ -126,13 +126,15 @@ Public Class ConsultationPrintTests
 
 
     <Fact>
-    Public Sub ApiFormsPrintOnlyWithTheRightSessionHashAndAHospitalWithPortalSettings()
-        Dim v As Visit = NewVisit()
+    Public Sub ApiFormsPrintOnlyWithTheSessionHashOfTheirHospitalAndAHospitalWithPortalSettings()
+        Dim v As Visit = NewVisit(), other As String = NewKey("H"), none As String = NewKey("H")
+        Sql("INSERT INTO portalsettings (mh_code, psc_defportaluscode) VALUES (@p0, 'TESTUSER')", other)
         For Each api As String() In New String()() {New String() {"APIPRESCRIPTIONDET", v.Opn.ToString(), "Paracetamol"}, New String() {"INVESTIGATIONDETAPI&Type=All&IncludeDiag=false&IncludePresc=false", v.Opn.ToString(), "Chest X-Ray"}, New String() {"CERTIFICATEPRINTAPI", v.Cert, "Fit to resume work"}}
             Dim path As String = v.Query(api(0)) & "&HoCode=TH&Session="
-            Assert.Contains(api(2), GetPage(path & ApiSession(v.Pt & api(1)), signIn:=False))
-            Assert.StartsWith("Authentication failed", GetPage(path & ApiSession(v.Pt & "x"), signIn:=False))
-            Assert.DoesNotContain(api(2), GetPage(path.Replace("HoCode=TH", "HoCode=" & NewKey("H")) & ApiSession(v.Pt & api(1)), signIn:=False))
+            Assert.Contains(api(2), GetPage(path & ApiSession(v.Pt & api(1) & "TH"), signIn:=False))
+            Assert.StartsWith("Authentication failed", GetPage(path & ApiSession(v.Pt & "x" & "TH"), signIn:=False))
+            Assert.StartsWith("Authentication failed", GetPage(path.Replace("HoCode=TH", "HoCode=" & other) & ApiSession(v.Pt & api(1) & "TH"), signIn:=False))
+            Assert.DoesNotContain(api(2), GetPage(path.Replace("HoCode=TH", "HoCode=" & none) & ApiSession(v.Pt & api(1) & none), signIn:=False))
         Next
     End Sub
 

@@ -87,20 +87,22 @@ Public Class LabRadiologyTests
     End Sub
 
     <Fact>
-    Public Sub LabPrintPreviewSignsInThePortalUserOnlyWithTheSessionOfThePatient()
+    Public Sub LabPrintPreviewSignsInThePortalUserOnlyWithTheSessionOfThePatientAndHospital()
         Dim doCode As String = Nothing, ptNo As String = NewPatient(doCode), s As String = NewKey("S"), ho As String = NewKey("H"), user As String = NewKey("U")
         Sql("INSERT INTO multihospital (mh_code, mhc_desc) VALUES (@p0, 'Portal Hospital')", ho)
         Sql("INSERT INTO users VALUES (@p0, 'portal user', @p1)", user, ho)
         Sql("INSERT INTO portalsettings (mh_code, psc_defportaluscode) VALUES (@p0, @p1)", ho, user)
+        Sql("INSERT INTO portalsettings VALUES ('TH', 'TESTUSER') ON CONFLICT DO NOTHING")
         LabTest(ptNo, s, 1, "GLU", "N")
         Sql("UPDATE labresult SET tsn_result = 93 WHERE bmc_slno = @p0", s)
         Dim path As String = "/EMR/PrintPreview.aspx?Page=LABPRINTPREVIEW&HoCode=" & ho & "&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit & "&Session="
-        Dim text As String = PlainText(GetPage(path & ApiSession(ptNo), signIn:=False))
+        Dim text As String = PlainText(GetPage(path & ApiSession(ptNo & ho), signIn:=False))
         Assert.Contains("Portal Hospital", text)
         Assert.Contains("Dora Labtest", text)
         Assert.Contains("GLU test 93", text)
         Assert.Contains("Portal User", text)
-        Assert.DoesNotContain("Dora Labtest", GetPage(path & ApiSession(ptNo & "X"), signIn:=False))
+        Assert.DoesNotContain("Dora Labtest", GetPage(path & ApiSession(ptNo & "X" & ho), signIn:=False))
+        Assert.DoesNotContain("Dora Labtest", GetPage(path.Replace("HoCode=" & ho, "HoCode=TH") & ApiSession(ptNo & ho), signIn:=False))
     End Sub
 
     ''' <summary>Two scans of the patient: an RTF chest X-ray on 4 March 2024 (bill serial 1) and an HTML ultrasound on 5 March (serial 2).</summary>
