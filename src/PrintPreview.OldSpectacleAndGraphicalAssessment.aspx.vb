@@ -71,7 +71,7 @@ Partial Class EMR_PrintPreview
 
             If spectacledt.Rows.Count > 0 Then
                 html = html.Replace("[PTNO]", spectacledt.Rows(0)("pt_no"))
-                html = html.Replace("[PTNAME]", spectacledt.Rows(0)("ptname"))
+                html = html.Replace("[PTNAME]", HttpUtility.HtmlEncode(spectacledt.Rows(0)("ptname") & ""))
                 If Not IsDBNull(spectacledt.Rows(0)("ptn_yearage")) Then
                     html = html.Replace("[AGE]", (spectacledt.Rows(0)("ptn_yearage") & "Y"))
                 Else
@@ -98,10 +98,10 @@ Partial Class EMR_PrintPreview
                 If Not IsDBNull(spectacledt.Rows(0)("ptc_loadd3")) Then
                     address = address & "," & spectacledt.Rows(0)("ptc_loadd3")
                 End If
-                html = html.Replace("[ADDRESS]", address)
+                html = html.Replace("[ADDRESS]", HttpUtility.HtmlEncode(address))
 
                 'Spec DVR
-                If Not IsDBNull(spectacledt.Rows(0)("SPHRIGHT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("SP_RIGHT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("SP_RIGHT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("SPHRIGHT_PLUS")) Then
                         html = html.Replace("[SPHDVR]", spectacledt.Rows(0)("SPHRIGHT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("SP_RIGHT_VAL")).ToString("0.00"))
                     Else
@@ -113,7 +113,7 @@ Partial Class EMR_PrintPreview
 
 
                 'Cyl DVR
-                If Not IsDBNull(spectacledt.Rows(0)("CYLRIGHT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("CYL_RIGHT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("CYL_RIGHT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("CYLRIGHT_PLUS")) Then
                         html = html.Replace("[CYLDVR]", spectacledt.Rows(0)("CYLRIGHT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("CYL_RIGHT_VAL")).ToString("0.00"))
                     Else
@@ -136,7 +136,7 @@ Partial Class EMR_PrintPreview
 
 
                 'Spec NVR
-                If Not IsDBNull(spectacledt.Rows(0)("NEAR_RIGHT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("RIGHT_NEAR")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("RIGHT_NEAR")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("NEAR_RIGHT_PLUS")) Then
                         html = html.Replace("[SPHNVR]", spectacledt.Rows(0)("NEAR_RIGHT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("RIGHT_NEAR")).ToString("0.00"))
                         html = html.Replace("[SPHNVRADD]", "(Add)")
@@ -151,7 +151,7 @@ Partial Class EMR_PrintPreview
 
                 'Cyl NVR
 
-                If Not IsDBNull(spectacledt.Rows(0)("CYLRIGHT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("CYL_RIGHT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("CYL_RIGHT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("CYLRIGHT_PLUS")) Then
                         html = html.Replace("[CYLNVR]", spectacledt.Rows(0)("CYLRIGHT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("CYL_RIGHT_VAL")).ToString("0.00"))
                     Else
@@ -173,7 +173,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 'Spec DVL
-                If Not IsDBNull(spectacledt.Rows(0)("SPHLEFT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("SP_LEFT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("SP_LEFT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("SPHLEFT_PLUS")) Then
                         html = html.Replace("[SPHDVL]", spectacledt.Rows(0)("SPHLEFT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("SP_LEFT_VAL")).ToString("0.00"))
                     Else
@@ -184,7 +184,7 @@ Partial Class EMR_PrintPreview
                 End If
                 'Cyl DVL
 
-                If Not IsDBNull(spectacledt.Rows(0)("CYLLEFT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("CYL_LEFT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("CYL_LEFT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("CYLLEFT_PLUS")) Then
                         html = html.Replace("[CYLDVL]", spectacledt.Rows(0)("CYLLEFT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("CYL_LEFT_VAL")).ToString("0.00"))
                     Else
@@ -205,7 +205,7 @@ Partial Class EMR_PrintPreview
                     html = html.Replace("[AXISDVL]", "")
                 End If
                 'Spec NVL
-                If Not IsDBNull(spectacledt.Rows(0)("NEAR_LEFT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("LEFT_NEAR")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("LEFT_NEAR")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("NEAR_LEFT_PLUS")) Then
                         html = html.Replace("[SPHNVL]", spectacledt.Rows(0)("NEAR_LEFT_PLUS") & Convert.ToDecimal(spectacledt.Rows(0)("LEFT_NEAR")).ToString("0.00"))
                         html = html.Replace("[SPHNVLADD]", "(Add)")
@@ -219,7 +219,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 'Cyl NVL
-                If Not IsDBNull(spectacledt.Rows(0)("CYLLEFT_PLUS")) Or Not IsDBNull(spectacledt.Rows(0)("CYL_LEFT_VAL")) Then
+                If Not IsDBNull(spectacledt.Rows(0)("CYL_LEFT_VAL")) Then
                     If Not IsDBNull(spectacledt.Rows(0)("CYLLEFT_PLUS")) Then
                         html = html.Replace("[CYLNVL]", spectacledt.Rows(0)("CYLLEFT_PLUS").ToString() + Convert.ToDecimal(spectacledt.Rows(0)("CYL_LEFT_VAL")).ToString("0.00"))
                     Else
@@ -242,14 +242,14 @@ Partial Class EMR_PrintPreview
 
                 'LeftEyeRemarks
                 If Not IsDBNull(spectacledt.Rows(0)("ANT_LEFT_REMARK")) Then
-                    html = html.Replace("[LEFTEYEREMARKS]", spectacledt.Rows(0)("ANT_LEFT_REMARK"))
+                    html = html.Replace("[LEFTEYEREMARKS]", HttpUtility.HtmlEncode(spectacledt.Rows(0)("ANT_LEFT_REMARK")))
                 Else
                     html = html.Replace("[LEFTEYEREMARKS]", "")
                 End If
 
                 'RightEyeRemarks
                 If Not IsDBNull(spectacledt.Rows(0)("ANT_RIGHT_REMARK")) Then
-                    html = html.Replace("[RIGHTEYEREMARKS]", spectacledt.Rows(0)("ANT_RIGHT_REMARK"))
+                    html = html.Replace("[RIGHTEYEREMARKS]", HttpUtility.HtmlEncode(spectacledt.Rows(0)("ANT_RIGHT_REMARK")))
                 Else
                     html = html.Replace("[RIGHTEYEREMARKS]", "")
                 End If
@@ -279,7 +279,7 @@ Partial Class EMR_PrintPreview
                 End If
                 'advice
                 If Not IsDBNull(spectacledt.Rows(0)("eec_Advice")) Then
-                    html = html.Replace("[ADVICE]", spectacledt.Rows(0)("eec_Advice"))
+                    html = html.Replace("[ADVICE]", HttpUtility.HtmlEncode(spectacledt.Rows(0)("eec_Advice")))
                 Else
                     html = html.Replace("[ADVICE]", "")
                 End If
@@ -356,8 +356,8 @@ Partial Class EMR_PrintPreview
             dtimage = Opconbll.GetSavedPatientImages(Request("Pt_No"), Request("VisitNo"), Request("IPNo"), Request("DoCode"), 0)
             If dtimage.Rows.Count > 0 Then
                 For Each dr As DataRow In dtimage.Rows
-                    _details = _details & "<img src='" & setdto.WebImagePath & "/" & System.Web.HttpUtility.HtmlEncode(Request("Pt_no")) & "/" & dr("Phy_DESC") & "/" & dr("FILENAME") & "' /><br />"
-                    _details = _details & "<div>" & dr("Description") & "</div><br /><br />"
+                    _details = _details & "<img src='" & setdto.WebImagePath & "/" & System.Web.HttpUtility.HtmlEncode(Request("Pt_no")) & "/" & System.Web.HttpUtility.HtmlEncode(dr("Phy_DESC") & "") & "/" & System.Web.HttpUtility.HtmlEncode(dr("FILENAME") & "") & "' /><br />"
+                    _details = _details & "<div>" & System.Web.HttpUtility.HtmlEncode(dr("Description") & "") & "</div><br /><br />"
                 Next
             End If
             Dim strPDF As String

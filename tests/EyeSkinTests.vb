@@ -42,13 +42,19 @@ Public Class EyeSkinTests
     End Sub
 
     <Fact>
-    Public Sub OldSpectaclePrescriptionPrintsSignsAndRemarksAndAddOnlyForASignedNearValue()
+    Public Sub OldSpectaclePrescriptionPrintsSignsAndRemarksAndAddOnlyForASignedNearValueAndNoSignWithoutAValue()
         Dim k As String() = PatientAndDoctor("EVE OLDLAYOUT")
         EyeExam(k, NewNumber(), "Recheck")
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=SPECTACLEPRESCRIPTIONOLD&OPIP=OP&pt_no=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1)))
         Assert.Contains("Right distance +1.25 -0.50 90&#176; 6/6 Right near 1.50 -0.50 90&#176; ", text)
         Assert.Contains("Left near +2.00 (Add)", text)
         Assert.Contains("Remarks: right Clear cornea, left Mild cataract Advice: Recheck", text)
+        Sql("UPDATE eyeexamination SET sp_right_val = NULL, near_right_plus = '+', right_near = NULL, ant_left_remark = 'VA <6/60' WHERE pt_no = @p0", k(0))
+        Sql("UPDATE patient SET ptc_loadd1 = 'Rose & Crown Yard' WHERE pt_no = @p0", k(0))
+        Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=SPECTACLEPRESCRIPTIONOLD&OPIP=OP&pt_no=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1))
+        Assert.Contains("Right distance -0.50 90&#176; 6/6 Right near -0.50 90&#176; ", PlainText(html))
+        Assert.Contains("Rose &amp; Crown Yard", html)
+        Assert.Contains("left VA &lt;6/60", html)
     End Sub
 
     <Fact>
@@ -151,10 +157,10 @@ Public Class EyeSkinTests
             IO.File.WriteAllBytes(IO.Path.Combine(folder, "Skin", "front.png"), png)
             IO.File.WriteAllBytes(IO.Path.Combine(folder, "Skin", "back.png"), png)
             Sql("INSERT INTO patientimage (pt_no, vsc_slno, do_code, phy_desc, filename, description) VALUES (@p0, @p1, @p2, 'Skin', 'front.png', 'Lesion front'), " &
-                "(@p0, @p1, @p2, 'Skin', 'back.png', 'Lesion back'), (@p0, 'OTHERVISIT', @p2, 'Skin', 'other.png', 'Other visit')", k(0), k(2), k(1))
+                "(@p0, @p1, @p2, 'Skin', 'back.png', 'Lesion back <2 cm'), (@p0, 'OTHERVISIT', @p2, 'Skin', 'other.png', 'Other visit')", k(0), k(2), k(1))
             Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=GRAPHICALASESS&Pt_No=" & k(0) & "&VisitNo=" & k(2) & "&DoCode=" & k(1))
             Dim src As String = webPath & "/" & k(0) & "/Skin/"
-            Assert.Matches("<img src='" & src & "front.png' /><br /><div>Lesion front</div>[\s\S]*<img src='" & src & "back.png' /><br /><div>Lesion back</div>", html)
+            Assert.Matches("<img src='" & src & "front.png' /><br /><div>Lesion front</div>[\s\S]*<img src='" & src & "back.png' /><br /><div>Lesion back &lt;2 cm</div>", html)
             Assert.DoesNotContain("Other visit", html)
             Using response As HttpWebResponse = Send(src & "back.png")
                 Assert.Equal(HttpStatusCode.OK, response.StatusCode)
