@@ -85,7 +85,7 @@ Partial Class EMR_PrintPreview
                             sb.AppendLine("<td>")
                             sb.AppendLine("<div class='TSDashBoard ThirtyPerW LGBorder  W98' style='box-sizing: border-box;'>")
                             sb.AppendLine("<h4>Diagnosis</h4>")
-                            sb.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" + OpConsultDtoObj.OtherDiagnosis + "")
+                            sb.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" + HttpUtility.HtmlEncode(OpConsultDtoObj.OtherDiagnosis) + "")
                             sb.AppendLine("</div>")
                             sb.AppendLine("</div>")
                             sb.AppendLine("</td>")
@@ -135,7 +135,7 @@ Partial Class EMR_PrintPreview
                             sb.AppendLine("<td class='TableData'>" & prdr("PP_BIRTHPLACE") & "</td>")
                             sb.AppendLine("<td class='TableData'>" & prdr("PP_DURATION") & "</td>")
                             sb.AppendLine("<td class='TableData'>" & prdr("PPC_CURRSTATUS") & "</td>")
-                            sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & prdr("PP_COMMENTS") & "</td>")
+                            sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(prdr("PP_COMMENTS") & "") & "</td>")
                             sb.AppendLine("</tr>")
                             ppindex += 1
                         Next
@@ -196,7 +196,7 @@ Partial Class EMR_PrintPreview
                             sb.AppendLine("<td class='TableData clsNewFormat'>" & dr1("AND_RETVISIT") & "</td>")
                             sb.AppendLine("<td class='TableData clsNewFormat' style='text-align:center;'>" & dr1("AC_SIGN") & "</td>")
                             sb.AppendLine("<td class='TableData clsNewFormat'>" & dr1("AC_HRISK") & "</td>")
-                            sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr1("AC_COMM") & "</td>")
+                            sb.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(dr1("AC_COMM") & "") & "</td>")
                             sb.AppendLine("</tr>")
                         Next
                         sb.AppendLine("</table>")
@@ -404,7 +404,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_HEAD") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Head/Neck/Thyroid</td>")
-                                        sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("PE_HEAD_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_HEAD_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -412,7 +412,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_ENT") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>ENT</td>")
-                                        sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("PE_ENT_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_ENT_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -420,7 +420,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_TEETH") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Teeth</td>")
-                                        sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("PE_TEETH_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_TEETH_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -428,7 +428,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_BREAST") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Breast/Nipple</td>")
-                                        sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("PE_BREAST_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_BREAST_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -436,7 +436,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_RESP") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Respiratory System</td>")
-                                        sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("PE_RESP_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_RESP_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -444,7 +444,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_ABDOMEN") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Abdomen</td>")
-                                        sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("PE_ABDOMEN_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_ABDOMEN_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -452,7 +452,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_CYTOLOGY") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>CVS</td>")
-                                        sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("PE_CYTOLOGY_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_CYTOLOGY_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -460,7 +460,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_NEURO") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Neurology</td>")
-                                        sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("PE_NEURO_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_NEURO_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -468,7 +468,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_HEART") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Heart/Vascular</td>")
-                                        sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("PE_HEART_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_HEART_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -480,7 +480,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_PELVIS") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Vulva</td>")
-                                        sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("PE_PELVIS_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_PELVIS_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -488,7 +488,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_VAGINA") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Vagina</td>")
-                                        sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("PE_VAGINA_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_VAGINA_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -496,7 +496,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_FORNICES") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Fornices</td>")
-                                        sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("PE_FORNICES_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_FORNICES_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -504,7 +504,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_UTERUS") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Uterus</td>")
-                                        sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("PE_UTERUS_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_UTERUS_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -513,7 +513,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_CERVIX") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Cervix</td>")
-                                        sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("PE_CERVIX_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_CERVIX_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -521,7 +521,7 @@ Partial Class EMR_PrintPreview
                                     If DtTable.Rows(0)("PE_ADNEXA") = "Y" Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Adnexa</td>")
-                                        sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("PE_ADNEXA_REM") & "</td>")
+                                        sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("PE_ADNEXA_REM") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                 End If
@@ -733,7 +733,7 @@ Partial Class EMR_PrintPreview
                                     If Not IsDBNull(DtTable.Rows(0)("US_COMMENTS")) Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td>Comments</td>")
-                                        sb.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & DtTable.Rows(0)("US_COMMENTS") & "</td>")
+                                        sb.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("US_COMMENTS") & "") & "</td>")
                                         sb.AppendLine("</tr>")
                                     End If
                                     If Not IsDBNull(DtTable.Rows(0)("US_GENDER")) Then
@@ -937,7 +937,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_SMOKE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Smoking</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_SMOKEREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_SMOKEREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -945,7 +945,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_ALCOHOL") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Alcohol</td>")
-                                            sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("DT_ALCOHOLREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_ALCOHOLREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -953,7 +953,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_DRUG") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Drug use</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_DRUGREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_DRUGREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -961,7 +961,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_WORKPLAN") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Work plan</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_WORKPLANREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_WORKPLANREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -969,7 +969,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_EXERCISE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Exercise</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_EXERCISEREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_EXERCISEREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -977,7 +977,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_COITUS") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Coitus</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_COITUSREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_COITUSREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -985,7 +985,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_REST") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Rest</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_RESTREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_RESTREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -993,7 +993,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_TRAVEL") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Travel</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_TRAVELREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_TRAVELREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1001,7 +1001,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_PREMATURE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Premature labour</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_PREMATUREREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_PREMATUREREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1009,7 +1009,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_PREGNANCY") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Pregnancy Complications</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_PREGNANCYREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_PREGNANCYREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1017,7 +1017,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_PRENATAL") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Prenatal classes</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_PRENATALREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_PRENATALREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1025,7 +1025,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_DENTAL") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Dental care</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_DENTALREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_DENTALREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1033,7 +1033,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("ANC_RSKJVD") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Risk of IVD</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("ANC_RSKJVDREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("ANC_RSKJVDREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1041,7 +1041,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_BREASTFEED") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Breast feeding</td>")
-                                            sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("DT_BREASTFEEDREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_BREASTFEEDREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1049,7 +1049,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_NUTRITION") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Nutrition</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_NUTRITIONREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_NUTRITIONREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1057,7 +1057,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_DIET") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Diet</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_DIETREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_DIETREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1065,7 +1065,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_BREASTCARE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Breast care</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_BREASTCAREREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_BREASTCAREREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1073,7 +1073,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_FMCOUNTS") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>FM Counts</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_FMCOUNTSREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_FMCOUNTSREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1081,7 +1081,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_PAINRELIEF") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Pain relief</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_PAINRELIEFREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_PAINRELIEFREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1089,7 +1089,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_DELIVERYTYPE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Delivery type</td>")
-                                            sb.AppendLine("<td colspan='3'> :" & DtTable.Rows(0)("DT_DELIVERYTYPEREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_DELIVERYTYPEREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1097,7 +1097,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_LABOURSUPP") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Labour support</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_LABOURSUPPREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_LABOURSUPPREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1105,7 +1105,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_EARLYDISCHARGE") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Early discharge</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_EARLYDISCHARGEREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_EARLYDISCHARGEREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1113,7 +1113,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_CIRCUMREM").ToString() <> "" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Circumcision</td>")
-                                            sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("DT_CIRCUMREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_CIRCUMREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1121,7 +1121,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("DT_ROOM") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Room -in</td>")
-                                            sb.AppendLine("<td colspan='3'>: " & DtTable.Rows(0)("DT_ROOMREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(DtTable.Rows(0)("DT_ROOMREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1129,7 +1129,7 @@ Partial Class EMR_PrintPreview
                                         If DtTable.Rows(0)("ANC_DTOTHER") = "Y" Then
                                             sb.AppendLine("<tr>")
                                             sb.AppendLine("<td>Others</td>")
-                                            sb.AppendLine("<td colspan='3'>:" & DtTable.Rows(0)("ANC_DTOTHERSREM") & "</td>")
+                                            sb.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(DtTable.Rows(0)("ANC_DTOTHERSREM") & "") & "</td>")
                                             sb.AppendLine("</tr>")
                                         End If
                                     End If
@@ -1470,7 +1470,7 @@ Partial Class EMR_PrintPreview
                                 strGYN = strGYN + "                          <td>"
                                 strGYN = strGYN + "                              Diagnosis"
                                 strGYN = strGYN + "                          </td>"
-                                strGYN = strGYN + "                          <td>" + .Rows(0)("ANC_GYNDIAGNOSIS").ToString + "</td>"
+                                strGYN = strGYN + "                          <td>" + HttpUtility.HtmlEncode(.Rows(0)("ANC_GYNDIAGNOSIS").ToString) + "</td>"
                                 strGYN = strGYN + "                      </tr>"
                             End If
 
@@ -1479,7 +1479,7 @@ Partial Class EMR_PrintPreview
                                 strGYN = strGYN + "                          <td>"
                                 strGYN = strGYN + "                              Special Comments"
                                 strGYN = strGYN + "                          </td>"
-                                strGYN = strGYN + "                          <td>" + .Rows(0)("ANC_GYNSPCOMMENTS").ToString + "</td>"
+                                strGYN = strGYN + "                          <td>" + HttpUtility.HtmlEncode(.Rows(0)("ANC_GYNSPCOMMENTS").ToString) + "</td>"
                                 strGYN = strGYN + "                      </tr>"
                             End If
 
@@ -1686,7 +1686,7 @@ Partial Class EMR_PrintPreview
                     strInfert = strInfert + "                               <td>"
                     strInfert = strInfert + "                                   Remarks"
                     strInfert = strInfert + "                               </td>"
-                    strInfert = strInfert + "                               <td>" + dtOPDetails.Rows(dtOP)("IFC_CYCLEREMARKS").ToString + "</td>"
+                    strInfert = strInfert + "                               <td>" + HttpUtility.HtmlEncode(dtOPDetails.Rows(dtOP)("IFC_CYCLEREMARKS").ToString) + "</td>"
                     strInfert = strInfert + "                           </tr>"
                     strInfert = strInfert + "                       </table>"
 
@@ -1759,7 +1759,7 @@ Partial Class EMR_PrintPreview
                     strInfert = strInfert + "                               <td>"
                     strInfert = strInfert + "                                   Remarks"
                     strInfert = strInfert + "                               </td>"
-                    strInfert = strInfert + "                               <td>" + dtOPDetails.Rows(dtOP)("IFC_INFERTREMARKS").ToString + " </td>"
+                    strInfert = strInfert + "                               <td>" + HttpUtility.HtmlEncode(dtOPDetails.Rows(dtOP)("IFC_INFERTREMARKS").ToString) + " </td>"
                     strInfert = strInfert + "                           </tr>"
                     strInfert = strInfert + "                           <tr>"
                     strInfert = strInfert + "                               <td>"
@@ -1865,7 +1865,7 @@ Partial Class EMR_PrintPreview
                     strInfert = strInfert + "                               <td>"
                     strInfert = strInfert + "                                   Remarks"
                     strInfert = strInfert + "                               </td>"
-                    strInfert = strInfert + "                               <td>" + dtOPDetails.Rows(dtOP)("IFC_LOCALREMARKS").ToString + "</td>"
+                    strInfert = strInfert + "                               <td>" + HttpUtility.HtmlEncode(dtOPDetails.Rows(dtOP)("IFC_LOCALREMARKS").ToString) + "</td>"
                     strInfert = strInfert + "                           </tr>"
                     strInfert = strInfert + "                           <tr>"
                     strInfert = strInfert + "                               <td>"

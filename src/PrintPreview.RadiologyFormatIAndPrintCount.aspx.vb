@@ -153,8 +153,8 @@ Partial Class EMR_PrintPreview
                     stbRadOrder.AppendLine("<br/><b>CPT Desc :</b>" & dr("pdc_desc") & "</td>")
                     stbRadOrder.AppendLine("<td>" & dr("Direction") & "</td>")
                     stbRadOrder.AppendLine("<td style='display:none;'>" & dr("TotalView") & "</td>")
-                    stbRadOrder.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & dr("ClinicalInfo") & "</td>")
-                    stbRadOrder.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & dr("Instructions") & "</td>")
+                    stbRadOrder.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & HttpUtility.HtmlEncode(dr("ClinicalInfo") & "") & "</td>")
+                    stbRadOrder.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & HttpUtility.HtmlEncode(dr("Instructions") & "") & "</td>")
                     stbRadOrder.AppendLine("<td style='text-align:right;display:none;'>" & dr("PDN_RATE") & "</td>")
                     stbRadOrder.AppendLine("</tr>")
                     PrevDate = dr("vsd_date")
@@ -270,14 +270,14 @@ Partial Class EMR_PrintPreview
                     strHtml &= "<div style='position:absolute;right:10px; width:50%; float:right;margin-top:-10px'>"
                     If Not IsDBNull(dtScan.Rows(0)("DoctorViewRemarks")) Then
                         strHtml &= "    <span class='TLabel'>Doctor Viewed Remarks</span> "
-                        strHtml &= "    <span class='TValue'>" + Trim(dtScan.Rows(0)("DoctorViewRemarks")) + "</span> "
+                        strHtml &= "    <span class='TValue'>" + Server.HtmlEncode(Trim(dtScan.Rows(0)("DoctorViewRemarks"))) + "</span> "
                     End If
                     If Not IsDBNull(dtScan.Rows(0)("PatientInformRemarks")) Then
                         If strHtml.ToString.Length > 0 Then
                             strHtml &= "<br/>"
                         End If
                         strHtml &= "    <span class='TLabel'>Patient Informed Remarks</span> "
-                        strHtml &= "   <span class='TValue'>" + Trim(dtScan.Rows(0)("PatientInformRemarks")) + "</span> "
+                        strHtml &= "   <span class='TValue'>" + Server.HtmlEncode(Trim(dtScan.Rows(0)("PatientInformRemarks"))) + "</span> "
                     End If
                     strHtml &= "</div>"
                 End If

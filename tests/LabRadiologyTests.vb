@@ -131,7 +131,9 @@ Public Class LabRadiologyTests
     <Fact>
     Public Sub RadiologyFormatIPrintsEveryScanOfThePeriod()
         Dim doCode As String = Nothing, bill As String = Nothing, ptNo As String = TwoScans(doCode, bill)
+        Sql("UPDATE scanresult SET doctorviewremarks = 'Seen & signed' WHERE bill_no = @p0 AND serial = '2'", bill)
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=RADIOLOGY&RadFormat=FormatI&PT_NO=" & ptNo & "&DoCode=" & doCode & Visit))
+        Assert.Contains("Doctor Viewed Remarks Seen &amp; signed", text)
         Assert.Contains("Dora Labtest", text)
         Assert.Contains("Examination Date : 05/03/2024 Liver normal size Examination Date : 04/03/2024", text)
         Assert.Contains("Lungs are clear Heart normal Impression p { margin: 0; } No active disease", text)
@@ -140,14 +142,14 @@ Public Class LabRadiologyTests
     <Fact>
     Public Sub RadiologyOrderListsTheVisitsOrdersWithLaterOnesAsFutureOrders()
         Dim doCode As String = Nothing, ptNo As String = NewPatient(doCode)
-        Sql("INSERT INTO graphicalradiology VALUES (@p0, 'V1', @p1, '2024-03-12', '70450', 'Head', 'CT Head', 'Axial', '3', 'Headache', 'Plain', 300), " &
+        Sql("INSERT INTO graphicalradiology VALUES (@p0, 'V1', @p1, '2024-03-12', '70450', 'Head', 'CT Head', 'Axial', '3', 'Headache & vomiting', 'Plain', 300), " &
             "(@p0, 'V1', @p1, '2024-03-05', '71045', 'Chest', 'Chest X-Ray', 'PA', '1', 'Cough', 'Erect film', 100), " &
             "(@p0, 'V1', @p1, '2024-03-05', '74018', 'Abdomen', 'Abdomen X-Ray', 'AP', '1', 'Pain', 'Supine', 120)", ptNo, doCode)
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=RADIOLOGYORDER&PT_NO=" & ptNo & "&DoCode=" & doCode & "&VisitDate=05/03/2024&VisitNo=V1"))
         Assert.Contains("Radiology Order", text)
         Assert.Contains("Dora Labtest", text)
         Assert.Contains("05/03/2024 1 71045 Chest CPT Desc : Chest X-Ray PA 1 Cough Erect film 100 2 74018 Abdomen CPT Desc : Abdomen X-Ray AP 1 Pain Supine 120 " &
-                        "Future Orders 12/03/2024 3 70450 Head CPT Desc : CT Head Axial 3 Headache Plain 300", text)
+                        "Future Orders 12/03/2024 3 70450 Head CPT Desc : CT Head Axial 3 Headache &amp; vomiting Plain 300", text)
         Assert.Contains("Electronically signed by Dr. Ravi Path, MD, Pathology", text)
         Dim none As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=RADIOLOGYORDER&PT_NO=" & ptNo & "&DoCode=" & doCode & "&VisitDate=05/03/2024&VisitNo=V2"))
         Assert.Contains("Dora Labtest", none)
