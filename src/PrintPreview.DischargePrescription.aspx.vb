@@ -172,11 +172,11 @@ Partial Class EMR_PrintPreview
                                 sb.AppendLine("<tr>")
                                 sb.AppendLine("<td class='TableData' style='font-weight: bold; color :rgb(196, 192, 101);'>" + dtipPrTime.ToString("hh:mm:ss tt") + "</td>")
                                 sb.AppendLine("</tr>")
-                            ElseIf tmCount > 0 AndAlso ipDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) = CDate(dtMedicines.Rows(tmCount - 1)("PrescDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) AndAlso dtMedicines.Rows(tmCount - 1)("PrescDate") <> rowNew("PrescDate") Then
+                            ElseIf tmCount > 0 AndAlso ipDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) = CDate(dtMedicines.Rows(dtMedicines.Rows.IndexOf(rowNew) - 1)("PrescDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) AndAlso dtMedicines.Rows(dtMedicines.Rows.IndexOf(rowNew) - 1)("PrescDate") <> rowNew("PrescDate") Then
                                 sb.AppendLine("<tr>")
                                 sb.AppendLine("<td class='TableData' style='font-weight: bold;color:rgb(196, 192, 101);'>" + dtipPrTime.ToString("hh:mm:ss tt") + " </td>")
                                 sb.AppendLine("</tr>")
-                            ElseIf Not (tmCount > 0 AndAlso dtMedicines.Rows.Item(tmCount)("PrescDate") = rowNew("PrescDate")) Then
+                            ElseIf Not (tmCount > 0 AndAlso dtMedicines.Rows.Item(dtMedicines.Rows.IndexOf(rowNew))("PrescDate") = rowNew("PrescDate")) Then
                                 sb.AppendLine("<tr>")
                                 sb.AppendLine("<td class='TableData' style='font-weight: bold;color:rgb(196, 192, 101);'>" + dtipPrTime.ToString("hh:mm:ss tt") + " </td>")
                                 sb.AppendLine("</tr>")
@@ -205,6 +205,7 @@ Partial Class EMR_PrintPreview
                                     sb.AppendLine("<td class='TableData'>" & rowNew("UOM") & "</td>")
                                 Else
                                     sb.AppendLine("<td class='TableData'>" & IIf(IsDBNull(rowNew("Dosage")), "", rowNew("Dosage")) & "</td>")
+                                    sb.AppendLine("<td class='TableData'>" & IIf(IsDBNull(rowNew("UOM")), "", rowNew("UOM")) & "</td>")
                                 End If
                                 sb.AppendLine("<td class='TableData'>" & MultiDos & "</td>")
                             Else

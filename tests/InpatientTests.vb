@@ -146,9 +146,9 @@ Public Class InpatientTests
     End Function
 
     <Fact>
-    Public Sub DischargePrescriptionPrintsTheMedicinesDiagnosesAndTheAdviceAsTextOrAsATable()
+    Public Sub DischargePrescriptionPrintsTheMedicinesByDateAndTimeDiagnosesAndTheAdviceAsTextOrAsATable()
         Dim s As Stay = Admit(Nothing)
-        Discharge(s)
+        Dim dsSlno As Long = Discharge(s)
         Dim text As String = Print("DISCHARGEPRESCRIPTION", s.Query)
         Assert.Contains("05/03/2024 09:00:00 AM 1 Cefixime 200 1 Tab BD Oral 5 Days 10 After food", text)
         Assert.Contains("2 Insulin Glargine 10 Units Night 10Days SC 10 Days 1 At bedtime", text)
@@ -157,6 +157,13 @@ Public Class InpatientTests
         Dim tabular As String = Print("DISCHARGEPRESCRIPTION", s.Query & "&TabularOtherAdv=Y")
         Assert.Contains("1 Steam inhalation TID Inhaled As needed 3Days", tabular)
         Assert.DoesNotContain("Review after one week", tabular)
+        Sql("INSERT INTO dischargemedicinedose VALUES (@p0, @p1, @p2, 'IT2', '0', 'Morning', '10', 'Days')", NewKey("DD"), dsSlno, s.IpNo)
+        Sql("INSERT INTO dischargemedicine (dm_slno, ds_slno, ip_no, pt_no, itemcode, medicinename, multifrequency, prescdate) VALUES (@p0, @p2, @p3, @p4, 'IT4', 'Zinc', 'N', '2024-03-06 10:00'), " &
+            "(@p1, @p2, @p3, @p4, 'IT5', 'Iron', 'N', '2024-03-06 10:00')", NewKey("DA"), NewKey("DB"), dsSlno, s.IpNo, s.PtNo)
+        Dim later As String = Print("DISCHARGEPRESCRIPTION", s.Query)
+        Assert.Contains("2 Insulin Glargine 0 Units ", later)
+        Assert.Contains("06/03/2024 10:00:00 AM 3 Zinc 4 Iron", later)
+        Assert.Single(Regex.Matches(later, "10:00:00 AM"))
     End Sub
 
     <Fact>
