@@ -399,7 +399,7 @@ CREATE TABLE physioresult (
     phycnt integer NOT NULL,
     slno integer NOT NULL,
     phy_resultdate date NOT NULL,
-    sessioncode integer NOT NULL DEFAULT 0,
+    sessioncode integer DEFAULT 0,
     pdc_desc text,
     machine text,
     sresult text,

@@ -100,6 +100,8 @@ Partial Public Class EMR_PrintPreview
                     'Procedure name
                     If Not IsDBNull(dr("Procedure")) Then
                         strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: top; padding: 5px;'>" & HttpUtility.HtmlEncode(dr("Procedure").ToString()) & "</td>")
+                    Else
+                        strResult.AppendLine("<td class='TableData'></td>")
                     End If
 
                     'Machine
@@ -124,6 +126,8 @@ Partial Public Class EMR_PrintPreview
                     'Result
                     If Not IsDBNull(dr("Result")) Then
                         strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: top; padding: 5px;'>" & HttpUtility.HtmlEncode(dr("Result").ToString()) & "</td>")
+                    Else
+                        strResult.AppendLine("<td class='TableData'></td>")
                     End If
                     'Advice
                     If Not IsDBNull(dr("Advice")) Then
@@ -147,6 +151,8 @@ Partial Public Class EMR_PrintPreview
                             Next
                         End If
                         strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; vertical-align: top; padding: 5px;'>" & strPhyDocName.ToString() & "</td>")
+                    Else
+                        strResult.AppendLine("<td class='TableData'></td>")
                     End If
 
                     strResult.AppendLine("</tr>")
@@ -344,7 +350,7 @@ Partial Public Class EMR_PrintPreview
                     ' the date as it is printed.
                     StrResultDate = genFun.GetDateString(dr("PHY_RESULTDATE"), "dd/MM/yyyy")
                     genFun.ConvertToDate(StrResultDate, NoteDate, "dd/MM/yyyy")
-                    strResult.AppendLine("<div'><br/><b>Physiotherapy Note Date : " & genFun.GetDateString(NoteDate, "dd/MM/yyyy") & "</b>")
+                    strResult.AppendLine("<div><br/><b>Physiotherapy Note Date : " & genFun.GetDateString(NoteDate, "dd/MM/yyyy") & "</b>")
                     If Not IsDBNull(dr("PSC_DESC")) Then
                         strResult.AppendLine(String.Concat("<br/> <br/> Session :", HttpUtility.HtmlEncode(dr("PSC_DESC").ToString), "<br/>"))
                     End If
@@ -377,6 +383,8 @@ Partial Public Class EMR_PrintPreview
 
                             If Not IsDBNull(drPhy("Procedure")) Then
                                 strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify;width:20%; white-space:pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(drPhy("Procedure").ToString()) & "</td>")
+                            Else
+                                strResult.AppendLine("<td class='TableData' style='width:20%;'></td>")
                             End If
 
                             'Machine
@@ -399,6 +407,8 @@ Partial Public Class EMR_PrintPreview
                             'Result
                             If Not IsDBNull(drPhy("Result")) Then
                                 strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify;width:20%; white-space:pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(drPhy("Result").ToString()) & "</td>")
+                            Else
+                                strResult.AppendLine("<td class='TableData' style='width:20%;'></td>")
                             End If
                             'Advice
                             If Not IsDBNull(drPhy("Advice")) Then
@@ -419,6 +429,8 @@ Partial Public Class EMR_PrintPreview
                                     Next
                                 End If
                                 strResult.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; vertical-align: top;width:20%;'>" & strPhyDocName.ToString() & "</td>")
+                            Else
+                                strResult.AppendLine("<td class='TableData' style='width:20%;'></td>")
                             End If
 
                             strResult.AppendLine("</tr>")

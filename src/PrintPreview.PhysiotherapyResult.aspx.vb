@@ -186,7 +186,7 @@ Partial Public Class EMR_PrintPreview
 
 
                             Date2 = CType(oPhysiotherapyTable1.Rows(viRow)("PHY_RESULTDATE"), DateTime).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                            sessioncode = oPhysiotherapyTable1.Rows(viRow)("sessioncode")
+                            sessioncode = Val(oPhysiotherapyTable1.Rows(viRow)("sessioncode") & "")
                             iSessionDataFound = 0
                         Next
 
@@ -264,7 +264,7 @@ Partial Public Class EMR_PrintPreview
                         End If
                         oPhysiotherapyResultBuilder.AppendLine("</tr>")
                         Date2 = CType(oPhysiotherapyTable1.Rows(viRow)("PHY_RESULTDATE"), DateTime).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                        sessioncode = oPhysiotherapyTable1.Rows(viRow)("sessioncode")
+                        sessioncode = Val(oPhysiotherapyTable1.Rows(viRow)("sessioncode") & "")
 
                         iSessionDataFound = 0
                     Next

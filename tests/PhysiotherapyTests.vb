@@ -18,6 +18,12 @@ Public Class PhysiotherapyTests
         Return {ptNo, physio}
     End Function
 
+    ''' <summary>The number of cells of the table row that holds the text.</summary>
+    Private Shared Function CellsOfTheRowOf(ByVal text As String, ByVal html As String) As Integer
+        Dim row As String = System.Text.RegularExpressions.Regex.Match(html, "<tr>(?:(?!<tr>)[\s\S])*?" & text & "[\s\S]*?</tr>").Value
+        Return System.Text.RegularExpressions.Regex.Matches(row, "<td").Count
+    End Function
+
     <Fact>
     Public Sub PreviewPrintsTheLinesOfTheNoteOfThatDateAndCount()
         Dim p As String() = NewPhysiotherapy()
@@ -33,10 +39,13 @@ Public Class PhysiotherapyTests
     End Sub
 
     <Fact>
-    Public Sub PreviewOfARequestWithNoDoctorAndNoSessionLeavesTheirCaptionsOut()
+    Public Sub PreviewOfARequestWithNoDoctorAndNoSessionLeavesTheirCaptionsOutAndALineWithEmptyColumnsItsCells()
         Dim p As String() = NewPhysiotherapy(withDoctor:=False)
-        Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=PHYSIOTHERAPYPREVIEW&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&Resultdate=07/03/2024&phycnt=2"))
+        Sql("INSERT INTO physioresult VALUES (@p0, 2, 2, '2024-03-07', 0, NULL, NULL, 'Walked well', NULL, NULL)", p(1))
+        Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=PHYSIOTHERAPYPREVIEW&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&Resultdate=07/03/2024&phycnt=2")
+        Dim text As String = PlainText(html)
         Assert.Contains("1 TENS Less stiffness Binu", text)
+        Assert.Equal(6, CellsOfTheRowOf("Walked well", html))
         Assert.DoesNotContain("Reference Doctor", text)
         Assert.DoesNotContain("Session", text)
         Assert.DoesNotMatch("\[\w+\]", text)
@@ -45,8 +54,11 @@ Public Class PhysiotherapyTests
     <Fact>
     Public Sub PreviousResultsListEveryNoteInTheRangeNumberedAcrossDates()
         Dim p As String() = NewPhysiotherapy()
-        Sql("INSERT INTO physioresult VALUES (@p0, 3, 1, '2024-04-10', 0, 'Traction', NULL, 'Out of range', NULL, NULL)", p(1))
-        Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=PHYSIOTHERAPYPREVRESULTS&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&FromDate=01/03/2024&ToDate=31/03/2024"))
+        Sql("INSERT INTO physioresult VALUES (@p0, 3, 1, '2024-04-10', 0, 'Traction', NULL, 'Out of range', NULL, NULL), (@p0, 2, 2, '2024-03-07', 0, NULL, NULL, 'Walked well', NULL, NULL)", p(1))
+        Dim html As String = GetPage("/EMR/PrintPreview.aspx?Page=PHYSIOTHERAPYPREVRESULTS&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&FromDate=01/03/2024&ToDate=31/03/2024")
+        Dim text As String = PlainText(html)
+        Assert.Contains("<div><br/><b>Physiotherapy Note Date : 05/03/2024</b>", html)
+        Assert.Equal(6, CellsOfTheRowOf("Walked well", html))
         Assert.Contains("Requested Doctor: : Dr. Meera Nair,MD", text)
         Assert.Contains("Requested Date: : 01/03/2024", text)
         Assert.Contains("Start Date : 02/03/2024", text)
@@ -91,18 +103,21 @@ Public Class PhysiotherapyTests
         Dim p As String() = NewPhysiotherapy()
         Dim reqDoctor As String = NewKey("D")
         Sql("INSERT INTO doctor (do_code, docname, docqualification, docspeciality) VALUES (@p0, 'Ravi Kumar', 'MBBS', 'Orthopaedics')", reqDoctor)
+        Sql("INSERT INTO physioresult (physiocode, phycnt, slno, phy_resultdate, sessioncode, pdc_desc, sresult) VALUES (@p0, 3, 1, '2024-03-09', NULL, 'Walking', 'Steady gait')", p(1))
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=PHYSIORESULTPRINT&PT_NO=" & p(0) & "&PhysioCode=" & p(1) & "&ReqDoCode=" & reqDoctor))
         Assert.Contains("Requested by Ravi Kumar MBBS Speciality Orthopaedics", text)
         Assert.Contains("Diagnosis Lumbar spondylosis(chronic),Frozen shoulder(left),", text)
         Assert.Contains("Treatment Hot packs and stretching", text)
-        Assert.Contains("05/03/2024 Session: Morning session IFT Pain reduced Continue exercises Ultrasound Mobility better Rest 07/03/2024 TENS Less stiffness", text)
+        Assert.Contains("05/03/2024 Session: Morning session IFT Pain reduced Continue exercises Ultrasound Mobility better Rest 07/03/2024 TENS Less stiffness 09/03/2024 Walking Steady gait", text)
     End Sub
 
     <Fact>
     Public Sub ClosedResultPrintNamesEachSessionOnceAndSaysWhenNoNoteHasData()
         Dim p As String() = NewPhysiotherapy()
+        Sql("INSERT INTO physioresult (physiocode, phycnt, slno, phy_resultdate, sessioncode, pdc_desc, sresult) VALUES (@p0, 3, 1, '2024-03-09', NULL, 'Walking', 'Steady gait')", p(1))
         Dim text As String = PlainText(GetPage("/EMR/PrintPreview.aspx?Page=PHYSIORESULTPRINT&PhyClose=Y&PT_NO=" & p(0) & "&PhysioCode=" & p(1)))
         Assert.Contains("05/03/2024 Session: Morning session IFT Pain reduced Continue exercises Ultrasound Mobility better Rest", text)
+        Assert.Contains("09/03/2024 Walking Steady gait", text)
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(text, "Session: Morning session").Count)
         Dim empty As String = NewKey("PHY")
         Sql("INSERT INTO physioresult (physiocode, phycnt, slno, phy_resultdate) VALUES (@p0, 1, 1, '2024-03-05')", empty)
