@@ -369,12 +369,12 @@ Partial Public Class EMR_PrintPreview
                                                 groupbycontent = groupbycontent + "<div>"
                                                 groupbycontent = groupbycontent + "    <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Investigation status remarks : </span>"
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("DoctorViewRemarks")) Then
-                                                    groupbycontent = groupbycontent + "    <span>" & Trim(FilteredLabResult(Counter).Item("DoctorViewRemarks")) & "</span> "
+                                                    groupbycontent = groupbycontent + "    <span>" & Server.HtmlEncode(Trim(FilteredLabResult(Counter).Item("DoctorViewRemarks"))) & "</span> "
                                                 End If
                                                 groupbycontent = groupbycontent + "</div></td>"
                                                 If Not IsDBNull(FilteredLabResult(Counter).Item("PatientInformRemarks")) Then
                                                     groupbycontent = groupbycontent + "   <td colspan='4' style='white-space: normal;word-break: break-word;'><div> <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Patient Informed remarks : </span>"
-                                                    groupbycontent = groupbycontent + "    <span>" & Trim(FilteredLabResult(Counter).Item("PatientInformRemarks")) & "</span> </div></td>"
+                                                    groupbycontent = groupbycontent + "    <span>" & Server.HtmlEncode(Trim(FilteredLabResult(Counter).Item("PatientInformRemarks"))) & "</span> </div></td>"
                                                 End If
                                                 groupbycontent = groupbycontent + "</tr>"
                                                 groupbycontent = groupbycontent + "<div class='Clear'></div>"

@@ -409,13 +409,13 @@ Partial Class EMR_PrintPreview
                                     groupbycontent = groupbycontent & "    <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Investigation status remarks : </span>"
 
                                     If Not IsDBNull(DRTest(j).Item("DoctorViewRemarks")) Then
-                                        groupbycontent = groupbycontent & "    <span>" & Trim(DRTest(j).Item("DoctorViewRemarks")) & "</span> "
+                                        groupbycontent = groupbycontent & "    <span>" & Server.HtmlEncode(Trim(DRTest(j).Item("DoctorViewRemarks"))) & "</span> "
                                     End If
                                     groupbycontent = groupbycontent & "</td></div>"
 
                                     If Not IsDBNull(DRTest(j).Item("PatientInformRemarks")) Then
                                         groupbycontent = groupbycontent & "   <td colspan='4' style='white-space: normal;word-break: break-word;'><div> <span style='border-radius: 0px 10px 10px 0px;font-weight:bold;'>Patient Informed remarks : </span>"
-                                        groupbycontent = groupbycontent & "    <span>" & Trim(DRTest(j).Item("PatientInformRemarks")) & "</span> </td></div>"
+                                        groupbycontent = groupbycontent & "    <span>" & Server.HtmlEncode(Trim(DRTest(j).Item("PatientInformRemarks"))) & "</span> </td></div>"
                                     End If
 
                                     groupbycontent = groupbycontent & "</tr></div>"

@@ -24,7 +24,7 @@ Public Class LabRadiologyTests
                                    ({"7", "FMT", "R"}), ({"8", "STO", "S"}), ({"9", "SEM", "E"}), ({"10", "URI", "U"}), ({"11", "CYT", "T"})}
             LabTest(ptNo, s, CInt(t(0)), t(1), t(2))
         Next
-        Sql("UPDATE labresult SET tsc_result = 'Positive' WHERE bmc_slno = @p0 AND bmc_cnt = 1", s)
+        Sql("UPDATE labresult SET tsc_result = 'Positive', doctorviewremarks = 'Seen & noted' WHERE bmc_slno = @p0 AND bmc_cnt = 1", s)
         Sql("INSERT INTO labnormalvalue VALUES (@p0, 1, 'IMM', 1, 'I', 'Negative', 'NR', 0, 0), (@p0, 1, 'IMM', 2, 'I', 'Borderline', NULL, 1, 5)", s)
         Sql("INSERT INTO labhistopathology (bmc_slno, bmc_cnt, pd_code, tsc_pdcodesub, tsc_main_pdcodesub, hpd_collect, lab_no, hpc_specimen, hpc_sitetaken, hpc_clinical, hpc_history, " &
             "hpc_macroscopic, hpc_microscopic, hpc_diagnosis, hdc_commentdetl, hpc_addendum, tsc_addendumentered) VALUES (@p0, 2, 'HIS', 'HIS', 'HIS', '2024-03-05', 'LAB-42', " &
@@ -53,6 +53,7 @@ Public Class LabRadiologyTests
         Assert.Contains("Ravi Path MD", text)
         Assert.Contains("Member ID POL-9", text)
         Assert.Contains("IMM test Positive Negative (NR) Borderline 1 - 5 verified IMM", text)
+        Assert.Contains("Investigation status remarks : Seen &amp; noted", text)
         For Each part As String In {"Specimen#: Skin piece", "LAB-42", "Specimen#: Second piece", "Right arm", "Second lipoma", "Left arm", "Lump", "Lipoma?", "2 cm grey", "Fat cells", "Benign lipoma", "No malignancy",
                                     "Footer Note: Histo footer note Addendum: Histo addendum",
                                     "Investigation: Culture", "1.E. coli 1.10^5", "Amikacin S 17", "Ampicillin R 14",
